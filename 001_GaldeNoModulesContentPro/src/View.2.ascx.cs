@@ -1,0 +1,918 @@
+using System.Web;
+using System.Data.SqlClient;
+using System.Web.UI;
+using System.Web.UI.WebControls;
+
+using galdeno.Modules.ContentPro.Components;
+using System.Web.UI.HtmlControls;
+
+
+using DotNetNuke;
+using DotNetNuke.Common;
+using DotNetNuke.Common.Utilities;
+using DotNetNuke.Services.Exceptions;
+using DotNetNuke.Entities.Modules;
+using DotNetNuke.Entities.Modules.Actions;
+using DotNetNuke.Entities.Portals;
+using DotNetNuke.Entities.Host;
+
+namespace galdeno.Modules.ContentPro
+{
+    /// -----------------------------------------------------------------------------
+    /// <summary>
+    /// The View.ascx.cs ist used for all view operations
+    /// </summary>
+    /// -----------------------------------------------------------------------------
+    ///
+    public partial class View : ContentProModuleBase, IActionable
+    {
+        /// <summary>
+        /// Builds the numbered page links and the first, previous, next and last links for page
+        /// NPage of TotPages. Each link keeps the active filter from the query string. A tag or
+        /// category filter (cptag, then cpcat) wins over a month/year filter. Page 1 is linked
+        /// without a p parameter, and every other page is linked with p=n. When
+        /// objView1.AbsoluteUrl is set, URLs come from NavigateURL; otherwise they come from
+        /// Helper.RelativeURL.
+        /// </summary>
+        public void Paging(int TotPages, int NPage, Views objView1)
+        {
+
+            // Reset all four arrow panels on every call, because the checks below only ever hide
+            // them. This way a panel hidden on an earlier call does not stay hidden.
+            pnlNext.Visible = pnlLast.Visible = pnlPrev.Visible = pnlFirst.Visible = true;
+            if (TotPages > 1)
+            {
+                int i = 1;
+                int x = 11;
+                int y = 1;
+
+
+                pnlList.Visible = true;
+                pnlPages.Visible = true;
+
+                // catOrtag and cat_tag are refilled in each section from the request before use,
+                // so their values never depend on the order of the sections.
+                string url = "", catOrtag = "", cat_tag = "";
+
+                // Recognition, which pageindex is selected
+                if(NPage == TotPages)
+                {
+                    pnlNext.Visible = pnlLast.Visible = false;
+                }
+                if (NPage == 1)
+                {
+                    pnlPrev.Visible = pnlFirst.Visible = false;
+                }
+
+                // ---------- Pageindex 1 (FirstPage) ------------
+                if (TotPages > 10)
+                {
+                    // Up to page 9 the window is fixed at pages 1 to 10. Example: 30 pages,
+                    // current page 5 lists 1 to 10, and TotPages becomes 10.
+                    if (NPage < 10)
+                    {
+                        i = 1; TotPages = 10;
+                    }
+                    else
+                    {
+                        // From page 10 on, the window starts one before the current page. Here x
+                        // is the page the last-link jumps to and y is the page the first-link
+                        // jumps to.
+                        i = NPage - 1;
+                        // The window fits, so it spans NPage-1 to NPage+9. Example: 30 pages,
+                        // NPage 12 lists 11 to 21, and gives x = 22 and y = 2.
+                        if ((NPage - 1) + 10 <= TotPages)
+                        {
+                            TotPages = (NPage - 1) + 10;
+                            x = NPage + 10;
+                            y = NPage - 10;
+                        }
+                        else
+                        {
+                            // The window runs to the real last page, so the last-link points
+                            // there. Example: 15 pages, NPage 12 lists 11 to 15, and gives x = 15
+                            // and y = 2.
+                            x = TotPages; y = NPage - 10;
+                        }
+                    }
+                }
+
+                // Pages run from i to the window end inclusive. With i = 1 and no cap, every page
+                // from 1 to TotPages is listed.
+                for (int p = i; p <= TotPages; p++)
+                {
+                    switch (p)
+                    {
+                        // Page 1 gets no p parameter, so its URL matches the unpaged listing.
+                        case 1:
+                            // cptag is checked before cpcat, so only one filter is carried into
+                            // the link when both are present.
+                            if (Request["cptag"] != null || Request["cpcat"] != null)
+                            {
+                                if (Request["cptag"] != null)
+                                {
+                                    catOrtag = "cptag=";
+                                    cat_tag = Request["cptag"];
+                                }
+                                else
+                                {
+                                    catOrtag = "cpcat=";
+                                    cat_tag = Request["cpcat"];
+                                }
+
+                                if (!objView1.AbsoluteUrl)
+                                {
+                                    url = Helper.RelativeURL(TabId, PortalSettings, "", catOrtag+cat_tag);
+                                }
+                                else
+                                {
+                                    url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", catOrtag+cat_tag);
+                                }
+                            }
+                            else if (Request["month"] != null || Request["year"] != null)
+                            {
+                                if (!objView1.AbsoluteUrl)
+                                {
+                                    // The page 1 year/month string starts with "&" because no p=
+                                    // precedes it. The p= variants further down join with
+                                    // "&year=".
+                                    url = Helper.RelativeURL(TabId, PortalSettings, "", "&year=" + Request["year"] + "&month="+Request["month"]);
+                                }
+                                else
+                                {
+                                    url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "&year=" + Request["year"] + "&month=" + Request["month"]);
+                                }
+                            }
+                            else
+                            {
+                                if (!objView1.AbsoluteUrl)
+                                {
+                                    url = Helper.RelativeURL(TabId, PortalSettings, "", "");
+                                }
+                                else
+                                {
+                                    url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "");
+                                }
+                            }
+                            break;
+                        // Pages above 1 add p=n to whichever filter is active.
+                        default:
+                            if (Request["cptag"] != null || Request["cpcat"] != null)
+                            {
+                                if (Request["cptag"] != null)
+                                {
+                                    catOrtag = "cptag=";
+                                    cat_tag = Request["cptag"];
+                                }
+                                else
+                                {
+                                    catOrtag = "cpcat=";
+                                    cat_tag = Request["cpcat"];
+                                }
+
+                                if (!objView1.AbsoluteUrl)
+                                {
+                                    url = Helper.RelativeURL(TabId, PortalSettings, "p=" + p, catOrtag + cat_tag);
+                                }
+                                else
+                                {
+                                    url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + p, catOrtag + cat_tag);
+                                }
+                            }
+                            else if (Request["month"] != null || Request["year"] != null)
+                            {
+                                if (!objView1.AbsoluteUrl)
+                                {
+                                    url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + p + "&year=" + Request["year"] + "&month=" + Request["month"]);
+                                }
+                                else
+                                {
+                                    url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p="+p+"&year=" + Request["year"] + "&month=" + Request["month"]);
+                                }
+                            }
+                            else
+                            {
+                                if (!objView1.AbsoluteUrl)
+                                {
+                                    url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + p);
+                                }
+                                else
+                                {
+                                    url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + p);
+                                }
+                            }
+                            break;
+                    }
+
+                    // The ID "link"+p stays unique inside pnlPages, because each page number
+                    // appears at most once per window.
+                    HyperLink link1 = new HyperLink();
+                    link1.ID = "link" + p;
+                    link1.Text = p.ToString();
+                    link1.NavigateUrl = url;
+
+                    // Marks the current page so it can be styled apart from the other numbers.
+                    if (NPage == p)
+                    {
+                        link1.CssClass = "currentPage";
+                    }
+
+                    pnlPages.Controls.Add(link1);
+                }
+
+                // ------------- First-Link --------------
+
+                HyperLink linkFirst = new HyperLink();
+                linkFirst.ID = "linkFirst";
+                // Both tests use the window end held in TotPages after the capping above, not the
+                // real page count.
+                if (TotPages > 9 && NPage > 9)
+                {
+                    if (NPage + 10 >= TotPages)
+                    {
+                        linkFirst.Visible = false;
+                    }
+                    else
+                    {
+                        linkFirst.Text = "...";
+                    }
+                }
+                else
+                {
+                    linkFirst.Text = "|<";
+                }
+
+                // With a capped window, the first-link jumps ten pages back to y. Otherwise it
+                // goes to page 1 with no p parameter.
+                if (TotPages > 10)
+                {
+                    if (Request["cptag"] != null || Request["cpcat"] != null)
+                    {
+                        if (Request["cptag"] != null)
+                        {
+                            catOrtag = "cptag=";
+                            cat_tag = Request["cptag"];
+                        }
+                        else
+                        {
+                            catOrtag = "cpcat=";
+                            cat_tag = Request["cpcat"];
+                        }
+
+                        if (!objView1.AbsoluteUrl)
+                        {
+                            url = Helper.RelativeURL(TabId, PortalSettings, "p=" + y, catOrtag + cat_tag);
+                        }
+                        else
+                        {
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + y, catOrtag + cat_tag);
+                        }
+                    }
+                    else if (Request["month"] != null || Request["year"] != null)
+                    {
+                        if (!objView1.AbsoluteUrl)
+                        {
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + y + "&year=" + Request["year"] + "&month=" + Request["month"]);
+                        }
+                        else
+                        {
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p="+y+"&year=" + Request["year"] + "&month=" + Request["month"]);
+                        }
+                    }
+                    else
+                    {
+                        if (!objView1.AbsoluteUrl)
+                        {
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p="+y);
+                        }
+                        else
+                        {
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + y);
+                        }
+                    }
+                }
+                else
+                {
+                    if (Request["cptag"] != null || Request["cpcat"] != null)
+                    {
+                        if (Request["cptag"] != null)
+                        {
+                            catOrtag = "cptag=";
+                            cat_tag = Request["cptag"];
+                        }
+                        else
+                        {
+                            catOrtag = "cpcat=";
+                            cat_tag = Request["cpcat"];
+                        }
+
+                        if (!objView1.AbsoluteUrl)
+                        {
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "");
+                        }
+                        else
+                        {
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "");
+                        }
+                    }
+                    else if (Request["month"] != null || Request["year"] != null)
+                    {
+                        if (!objView1.AbsoluteUrl)
+                        {
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "year=" + Request["year"] + "&month=" + Request["month"]);
+                        }
+                        else
+                        {
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "year=" + Request["year"] + "&month=" + Request["month"]);
+                        }
+                    }
+                    else
+                    {
+                        if (!objView1.AbsoluteUrl)
+                        {
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "");
+                        }
+                        else
+                        {
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "");
+                        }
+                    }
+                }
+
+                // Every branch above assigns url, so no value from the numbered loop leaks into
+                // this link.
+                linkFirst.NavigateUrl = url;
+                pnlFirst.Controls.Add(linkFirst);
+                // ------------------------------------------------
+
+                // ------------- Previous-Link --------------
+
+                HyperLink linkPrev = new HyperLink();
+                linkPrev.ID = "linkPrev";
+                linkPrev.Text = "<";
+
+                // The three blocks below run in sequence, so the last one that matches decides
+                // linkPrev.NavigateUrl. After the window step TotPages is at least 2, so the test
+                // before the third block is always true, and its NPage-1 target always wins. On
+                // page 1 pnlPrev is already hidden.
+                if (NPage == TotPages)
+                {
+                    // NPage == TotPages together with NPage == 1 needs a single page, which the
+                    // outer TotPages > 1 test rules out.
+                    if (NPage == 1)
+                    {
+                        if (Request["cptag"] != null || Request["cpcat"] != null)
+                        {
+                            if (Request["cptag"] != null)
+                            {
+                                catOrtag = "cptag=";
+                                cat_tag = Request["cptag"];
+                            }
+                            else
+                            {
+                                catOrtag = "cpcat=";
+                                cat_tag = Request["cpcat"];
+                            }
+
+                            if (!objView1.AbsoluteUrl)
+                            {
+                                url = Helper.RelativeURL(TabId, PortalSettings, "", catOrtag + cat_tag);
+                            }
+                            else
+                            {
+                                url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", catOrtag + cat_tag);
+                            }
+                        }
+                        else if (Request["month"] != null || Request["year"] != null)
+                        {
+                            if (!objView1.AbsoluteUrl)
+                            {
+                                url = Helper.RelativeURL(TabId, PortalSettings, "", "year=" + Request["year"] + "&month=" + Request["month"]);
+                            }
+                            else
+                            {
+                                url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "year=" + Request["year"] + "&month=" + Request["month"]);
+                            }
+                        }
+                        else
+                        {
+                            if (!objView1.AbsoluteUrl)
+                            {
+                                url = Helper.RelativeURL(TabId, PortalSettings, "", "");
+                            }
+                            else
+                            {
+                                url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "");
+                            }
+                        }
+                    }
+                    else
+                    {
+                        if (Request["cptag"] != null || Request["cpcat"] != null)
+                        {
+                            if (Request["cptag"] != null)
+                            {
+                                catOrtag = "cptag=";
+                                cat_tag = Request["cptag"];
+                            }
+                            else
+                            {
+                                catOrtag = "cpcat=";
+                                cat_tag = Request["cpcat"];
+                            }
+
+                            if (!objView1.AbsoluteUrl)
+                            {
+                                url = Helper.RelativeURL(TabId, PortalSettings, "p=" + (NPage - 1), catOrtag + cat_tag);
+                            }
+                            else
+                            {
+                                url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + (NPage - 1), catOrtag + cat_tag);
+                            }
+                        }
+                        else if (Request["month"] != null || Request["year"] != null)
+                        {
+                            if (!objView1.AbsoluteUrl)
+                            {
+                                url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + (NPage - 1) + "&year=" + Request["year"] + "&month=" + Request["month"]);
+                            }
+                            else
+                            {
+                                url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + (NPage - 1) + "&year=" + Request["year"] + "&month=" + Request["month"]);
+                            }
+                        }
+                        else
+                        {
+                            if (!objView1.AbsoluteUrl)
+                            {
+                                url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + (NPage - 1));
+                            }
+                            else
+                            {
+                                url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + (NPage - 1));
+                            }
+                        }
+                    }
+                    linkPrev.NavigateUrl = url;
+                }
+
+                if (NPage == 1)
+                {
+                    if (Request["cptag"] != null || Request["cpcat"] != null)
+                    {
+                        if (Request["cptag"] != null)
+                        {
+                            catOrtag = "cptag=";
+                            cat_tag = Request["cptag"];
+                        }
+                        else
+                        {
+                            catOrtag = "cpcat=";
+                            cat_tag = Request["cpcat"];
+                        }
+
+                        if (!objView1.AbsoluteUrl)
+                        {
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", catOrtag + cat_tag);
+                        }
+                        else
+                        {
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", catOrtag + cat_tag);
+                        }
+                    }
+                    else if (Request["month"] != null || Request["year"] != null)
+                    {
+                        if (!objView1.AbsoluteUrl)
+                        {
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "year=" + Request["year"] + "&month=" + Request["month"]);
+                        }
+                        else
+                        {
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "year=" + Request["year"] + "&month=" + Request["month"]);
+                        }
+                    }
+                    else
+                    {
+                        if (!objView1.AbsoluteUrl)
+                        {
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "");
+                        }
+                        else
+                        {
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "");
+                        }
+                    }
+                    linkPrev.NavigateUrl = url;
+                }
+
+                // True for every NPage here, as explained above, so this URL is the one linkPrev
+                // keeps.
+                if (NPage < TotPages || NPage > 1)
+                {
+                    // Previous from page 2 points at page 1 without a p parameter, matching the
+                    // URL the numbered page 1 link uses.
+                    if (NPage - 1 == 1)
+                    {
+                        if (Request["cptag"] != null || Request["cpcat"] != null)
+                        {
+                            if (Request["cptag"] != null)
+                            {
+                                catOrtag = "cptag=";
+                                cat_tag = Request["cptag"];
+                            }
+                            else
+                            {
+                                catOrtag = "cpcat=";
+                                cat_tag = Request["cpcat"];
+                            }
+
+                            if (!objView1.AbsoluteUrl)
+                            {
+                                url = Helper.RelativeURL(TabId, PortalSettings, "", catOrtag + cat_tag);
+                            }
+                            else
+                            {
+                                url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", catOrtag + cat_tag);
+                            }
+                        }
+                        else if (Request["month"] != null || Request["year"] != null)
+                        {
+                            if (!objView1.AbsoluteUrl)
+                            {
+                                url = Helper.RelativeURL(TabId, PortalSettings, "", "year=" + Request["year"] + "&month=" + Request["month"]);
+                            }
+                            else
+                            {
+                                url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "year=" + Request["year"] + "&month=" + Request["month"]);
+                            }
+                        }
+                        else
+                        {
+                            if (!objView1.AbsoluteUrl)
+                            {
+                                url = Helper.RelativeURL(TabId, PortalSettings, "", "");
+                            }
+                            else
+                            {
+                                url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "");
+                            }
+                        }
+                    }
+                    else
+                    {
+                        if (Request["cptag"] != null || Request["cpcat"] != null)
+                        {
+                            if (Request["cptag"] != null)
+                            {
+                                catOrtag = "cptag=";
+                                cat_tag = Request["cptag"];
+                            }
+                            else
+                            {
+                                catOrtag = "cpcat=";
+                                cat_tag = Request["cpcat"];
+                            }
+
+                            if (!objView1.AbsoluteUrl)
+                            {
+                                url = Helper.RelativeURL(TabId, PortalSettings, "p=" + (NPage - 1), catOrtag + cat_tag);
+                            }
+                            else
+                            {
+                                url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + (NPage - 1), catOrtag + cat_tag);
+                            }
+                        }
+                        else if (Request["month"] != null || Request["year"] != null)
+                        {
+                            if (!objView1.AbsoluteUrl)
+                            {
+                                url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + (NPage - 1) + "&year=" + Request["year"] + "&month=" + Request["month"]);
+                            }
+                            else
+                            {
+                                url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + (NPage - 1) + "&year=" + Request["year"] + "&month=" + Request["month"]);
+                            }
+                        }
+                        else
+                        {
+                            if (!objView1.AbsoluteUrl)
+                            {
+                                url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + (NPage - 1));
+                            }
+                            else
+                            {
+                                url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + (NPage - 1));
+                            }
+                        }
+                    }
+                    linkPrev.NavigateUrl = url;
+                }
+
+                pnlPrev.Controls.Add(linkPrev);
+
+                // ------------------------------------------------
+
+                // -------------- Next-Link -----------------------
+
+                HyperLink linkNext = new HyperLink();
+                linkNext.ID = "linkNext";
+                linkNext.Text = ">";
+
+                // As with linkPrev, the last matching block sets the URL. The third block always
+                // matches and points to NPage+1. On the last page pnlNext is hidden at the start.
+                if (NPage == TotPages)
+                {
+                    if (Request["cptag"] != null || Request["cpcat"] != null)
+                    {
+                        if (Request["cptag"] != null)
+                        {
+                            catOrtag = "cptag=";
+                            cat_tag = Request["cptag"];
+                        }
+                        else
+                        {
+                            catOrtag = "cpcat=";
+                            cat_tag = Request["cpcat"];
+                        }
+
+                        if (!objView1.AbsoluteUrl)
+                        {
+                            // On the last page the next-link would point at the current page, so
+                            // it goes nowhere new.
+                            url = Helper.RelativeURL(TabId, PortalSettings, "p=" + NPage, catOrtag + cat_tag);
+                        }
+                        else
+                        {
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + NPage, catOrtag + cat_tag);
+                        }
+                    }
+                    else if (Request["month"] != null || Request["year"] != null)
+                    {
+                        if (!objView1.AbsoluteUrl)
+                        {
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + NPage + "&year=" + Request["year"] + "&month=" + Request["month"]);
+                        }
+                        else
+                        {
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + NPage + "&year=" + Request["year"] + "&month=" + Request["month"]);
+                        }
+                    }
+                    else
+                    {
+                        if (!objView1.AbsoluteUrl)
+                        {
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p="+NPage);
+                        }
+                        else
+                        {
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + NPage);
+                        }
+                    }
+                    linkNext.NavigateUrl = url;
+                }
+
+                if (NPage == 1)
+                {
+                    if (Request["cptag"] != null || Request["cpcat"] != null)
+                    {
+                        if (Request["cptag"] != null)
+                        {
+                            catOrtag = "cptag=";
+                            cat_tag = Request["cptag"];
+                        }
+                        else
+                        {
+                            catOrtag = "cpcat=";
+                            cat_tag = Request["cpcat"];
+                        }
+
+                        if (!objView1.AbsoluteUrl)
+                        {
+                            url = Helper.RelativeURL(TabId, PortalSettings, "p=" + (NPage + 1), catOrtag + cat_tag);
+                        }
+                        else
+                        {
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + (NPage + 1), catOrtag + cat_tag);
+                        }
+                    }
+                    else if (Request["month"] != null || Request["year"] != null)
+                    {
+                        if (!objView1.AbsoluteUrl)
+                        {
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + (NPage + 1) + "&year=" + Request["year"] + "&month=" + Request["month"]);
+                        }
+                        else
+                        {
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + (NPage + 1) + "&year=" + Request["year"] + "&month=" + Request["month"]);
+                        }
+                    }
+                    else
+                    {
+                        if (!objView1.AbsoluteUrl)
+                        {
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p="+(NPage+1));
+                        }
+                        else
+                        {
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + (NPage + 1));
+                        }
+                    }
+                    linkNext.NavigateUrl = url;
+                }
+
+                // Always true here, so this NPage+1 target overrides the two blocks above.
+                if (NPage < TotPages || NPage > 1)
+                {
+                    if (Request["cptag"] != null || Request["cpcat"] != null)
+                    {
+                        if (Request["cptag"] != null)
+                        {
+                            catOrtag = "cptag=";
+                            cat_tag = Request["cptag"];
+                        }
+                        else
+                        {
+                            catOrtag = "cpcat=";
+                            cat_tag = Request["cpcat"];
+                        }
+
+                        if (!objView1.AbsoluteUrl)
+                        {
+                            url = Helper.RelativeURL(TabId, PortalSettings, "p=" + (NPage + 1), catOrtag + cat_tag);
+                        }
+                        else
+                        {
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + (NPage + 1), catOrtag + cat_tag);
+                        }
+                    }
+                    else if (Request["month"] != null || Request["year"] != null)
+                    {
+                        if (!objView1.AbsoluteUrl)
+                        {
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + (NPage + 1) + "&year=" + Request["year"] + "&month=" + Request["month"]);
+                        }
+                        else
+                        {
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + (NPage + 1) + "&year=" + Request["year"] + "&month=" + Request["month"]);
+                        }
+                    }
+                    else
+                    {
+                        if (!objView1.AbsoluteUrl)
+                        {
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + (NPage + 1));
+                        }
+                        else
+                        {
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + (NPage + 1));
+                        }
+                    }
+                    linkNext.NavigateUrl = url;
+                }
+
+                pnlNext.Controls.Add(linkNext);
+
+                // ------------------------------------------------
+
+                // -------------- Last-Link -----------------------
+
+                HyperLink linkLast = new HyperLink();
+                linkLast.ID = "linkLast";
+
+                // The last-link is hidden once the current page is within ten of the window end.
+                // Otherwise it shows "..." when the list is capped, or ">|" when all pages fit.
+                if (TotPages > 9)
+                {
+                    if (NPage + 10 >= TotPages)
+                    {
+                        linkLast.Visible = false;
+                    }
+                    else
+                    {
+                        linkLast.Text = "...";
+                    }
+                }
+                else
+                {
+                    linkLast.Text = ">|";
+                }
+
+                // With a capped window the last-link jumps to x, which is ten ahead or the real
+                // last page. Otherwise it jumps to the window end.
+                if (TotPages > 10)
+                {
+                    if (Request["cptag"] != null || Request["cpcat"] != null)
+                    {
+                        if (Request["cptag"] != null)
+                        {
+                            catOrtag = "cptag=";
+                            cat_tag = Request["cptag"];
+                        }
+                        else
+                        {
+                            catOrtag = "cpcat=";
+                            cat_tag = Request["cpcat"];
+                        }
+
+                        if (!objView1.AbsoluteUrl)
+                        {
+                            url = Helper.RelativeURL(TabId, PortalSettings, "p=" + x, catOrtag + cat_tag);
+                        }
+                        else
+                        {
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + x, catOrtag + cat_tag);
+                        }
+                    }
+                    else if (Request["month"] != null || Request["year"] != null)
+                    {
+                        if (!objView1.AbsoluteUrl)
+                        {
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + x + "&year=" + Request["year"] + "&month=" + Request["month"]);
+                        }
+                        else
+                        {
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + x + "&year=" + Request["year"] + "&month=" + Request["month"]);
+                        }
+                    }
+                    else
+                    {
+                        if (!objView1.AbsoluteUrl)
+                        {
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p="+x);
+                        }
+                        else
+                        {
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + x);
+                        }
+                    }
+                }
+                else
+                {
+                    if (Request["cptag"] != null || Request["cpcat"] != null)
+                    {
+                        if (Request["cptag"] != null)
+                        {
+                            catOrtag = "cptag=";
+                            cat_tag = Request["cptag"];
+                        }
+                        else
+                        {
+                            catOrtag = "cpcat=";
+                            cat_tag = Request["cpcat"];
+                        }
+
+                        if (!objView1.AbsoluteUrl)
+                        {
+                            url = Helper.RelativeURL(TabId, PortalSettings, "p="+TotPages, catOrtag + cat_tag);
+                        }
+                        else
+                        {
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + TotPages, catOrtag + cat_tag);
+                        }
+                    }
+                    else if (Request["month"] != null || Request["year"] != null)
+                    {
+                        if (!objView1.AbsoluteUrl)
+                        {
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p="+TotPages+"&year=" + Request["year"] + "&month=" + Request["month"]);
+                        }
+                        else
+                        {
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + TotPages + "&year=" + Request["year"] + "&month=" + Request["month"]);
+                        }
+                    }
+                    else
+                    {
+                        if (!objView1.AbsoluteUrl)
+                        {
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p="+TotPages);
+                        }
+                        else
+                        {
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + TotPages);
+                        }
+                    }
+                    
+                }
+                // Every branch above assigns url, so the value built for the next-link never
+                // reaches this link.
+                linkLast.NavigateUrl = url;
+                pnlLast.Controls.Add(linkLast);
+
+                // ------------------------------------------------
+
+
+            }
+            else
+            {
+                // With one page or fewer, nothing is built. Both the list and the numbered panel
+                // are hidden, while the arrow panels keep the visibility set at the start.
+                pnlList.Visible = false;
+                pnlPages.Visible = false;
+            }
+        }
+    }
+
+
+
+}

@@ -1,0 +1,224 @@
+#region "Using"
+
+using System;
+using System.Collections.Generic;
+using System.Collections.ObjectModel;
+using System.Linq;
+using System.Data;
+using System.Web;
+
+using DotNetNuke.Capabilities;
+using DotNetNuke.Common;
+using DotNetNuke.Common.Utilities;
+using DotNetNuke.Entities.Modules;
+using DotNetNuke.Entities.Modules.Actions;
+using DotNetNuke.Security;
+using DotNetNuke.Services.Exceptions;
+using DotNetNuke.Services.FileSystem;
+using DotNetNuke.Services.Localization;
+using DotNetNuke.UI.Modules;
+using DotNetNuke.Security.Permissions;
+using DotNetNuke.Security.Roles;
+
+using galdeno.Modules.ContentPro.Components;
+using GaldeNo.Modules.ContentPro.Components;
+
+using DiffMatchPatch;
+
+using DotNetNuke.Entities.Tabs;
+
+
+using System.Web.UI.WebControls;
+using System.Web.UI;
+
+
+#endregion
+
+namespace galdeno.Modules.ContentPro {
+    /// <summary>
+    /// The View class displays the content
+    /// </summary>
+    public partial class View : ContentProModuleBase, IActionable {
+        #region "Protected"
+        protected void ArticleWithListTogether(Views objView1, ContentData art1) {
+
+
+            //Redirect if url for article is different from current url
+
+            CheckRedirectOrCanonical(art1);
+
+            // modelAs writes into this model's Content, which is what the Razor template finally
+            // receives.
+            var modelReg = new RazorModel();
+            modelReg.Content = new Expando(false, true, null);
+            dynamic modelAs = modelReg.Content;
+
+            Collection<RazorModel> modelDataReg = new Collection<RazorModel>();
+            List<ContentData> lr;
+            var resourceFile = Folder;
+            var ctrll = new ContentController();
+            var tempp = new TemplatesController();
+            var fieldd = new FieldsController();
+            var templ1 = GetTemplate(objView1.TemplateID);
+            var templetName = templ1.TemplateName;
+            var fieldSetID = templ1.FieldSetID;
+            var templateID = templ1.FieldSetID;
+
+            int pageN = Convert.ToInt32(Request["p"]); ;
+
+            var fsetc = new FieldSetController();
+            string path = Utilities.getPath(templetName);
+            string tp = base.PortalSettings.HomeDirectory + resourceFile + path;
+            string[] vresult = new string[Convert.ToInt32(fieldd.Count(fieldSetID))];
+
+            if (objView1.AllowComments) {
+                // A comment target from the query string is used only when modid matches this
+                // module, so another module's id on the same page does not redirect this module's
+                // comments.
+                if ((Request["id"] != null) && Request["modid"] == base.ModuleId.ToString()) {
+                    this.CID.Value = Request["id"].ToString();
+                }
+                else {
+                    this.CID.Value = objView1.ContentID.ToString();
+                }
+
+                this.pnlComments.Visible = true;
+                ShowComments();
+            }
+            else {
+                this.pnlComments.Visible = false;
+            }
+
+            // get content of detail template
+            var tempet = new TemplatesController();
+            var templ = GetTemplate(objView1.TemplateDetailsID);
+            templetName = templ.TemplateName;
+            fieldSetID = templ.FieldSetID;
+            templateID = templ.FieldSetID;
+            var resta = fsetc.GetFieldSetByID(tempet.GetTemplated(Convert.ToInt32(objView1.TemplateDetailsID)).FieldSetID);
+
+            // The article renders only inside its publishing window, compared by date against
+            // today; a null start or end leaves that side open. Outside the window nothing is
+            // rendered at all, though the comments panel may already be shown above.
+            if ((art1.StartDT <= DateTime.Today || art1.StartDT == null) && (art1.EndDT >= DateTime.Today || art1.EndDT == null)) {
+                #region "ColoncoloncoDefault Detail Template"
+                path = Utilities.getPath(templetName);
+                tp = base.PortalSettings.HomeDirectory + resourceFile + path;
+                dynamic[] result = new dynamic[Convert.ToInt32(fieldd.Count(fieldSetID)) * 2];
+
+                result = getxmlrazor(Convert.ToInt32(art1.ContentID), fieldSetID, objView1);
+
+                Collection<RazorModel> modelData = new Collection<RazorModel>();
+
+                var modelReg1 = new RazorModel();
+                modelReg1.Content = new Expando(false, true, null);
+                dynamic modelAs1 = modelReg1.Content;
+
+                IEnumerable<Field> resfield = fieldd.GetFields(fieldSetID);
+                bool isexists = false;
+
+                // Every field in the detail field set gets a model member, so templates can
+                // reference any field without a missing-member error; fields with no stored value
+                // become an empty string.
+                foreach (var item in resfield) {
+                    // The result array holds pairs: even index is the field ID as text, odd index
+                    // its value. With three fields it has six slots, e.g. "12", value, "15",
+                    // value.
+                    for (int i = 0; i < result.Length; i += 2) {
+
+                        //FOR EACH FIELD CREATE A var IN THE CONTENT MODEL
+                        if (item.FieldID.ToString() == result[i] ) {
+                            // Spaces are stripped from the field name to form the member name, so
+                            // "Main Image" is read in the template as MainImage.
+                            modelAs[item.FieldName.Replace(" ", "")] = result[i + 1];
+                            isexists = true;
+                        }
+
+                    }
+                    if (!isexists) {
+                    modelAs[item.FieldName.Replace(" ", "")] = "";
+                    }
+                    // Reset for the next field; without it one match would mark all later fields
+                    // as present.
+                    isexists = false;
+                }
+
+
+                //The Categories
+                List<Categories> cateLstVar = new List<Categories>();
+                List<Categories> catLstCats = new List<Categories>();
+                GetTagsList(art1.ContentID, this.TabId, ref cateLstVar, ref catLstCats);
+
+                modelAs["TagsList"] = cateLstVar;
+                modelAs["CategoriesList"] = catLstCats;
+
+                //Other ContentRow Variables
+                modelAs["ContentID"] = art1.ContentID;
+                modelAs["Slug"] = art1.Url;
+
+                modelAs["User"] = GetUser(art1.CreatedBy);
+
+                modelAs["Title"] = art1.Title;
+                // A null date converts to DateTime.MinValue, so an open-ended article shows that
+                // minimum date rather than an empty string.
+                modelAs["StartDate"] = Convert.ToDateTime(art1.StartDT).ToShortDateString();
+                modelAs["EndDate"] = Convert.ToDateTime(art1.EndDT).ToShortDateString();
+
+                //Other Model Variables (View.View variables)
+                modelAs["AllowComments"] = objView1.AllowComments;
+                modelReg.Content.ModulePath = this.ControlPath;
+
+                // modelData is filled here but the engine below is given modelReg, whose Content
+                // holds every value set through modelAs.
+                modelData.Add(modelReg1);
+
+                // With ModuleUrl set, modid is added to the link so the target page can tell which
+                // module the id belongs to.
+                if (objView1.ModuleUrl) {
+                    if (!objView1.AbsoluteUrl) {
+                        modelAs["Url"] = Helper.RelativeURL(Convert.ToInt32(objView1.TabID), PortalSettings, art1.Url, "id=" + art1.ContentID + "&modid=" + objView1.ModuleID);
+                    }
+                    else
+                        modelAs["Url"] = DotNetNuke.Common.Globals.NavigateURL(Convert.ToInt32(objView1.TabID), false, PortalSettings, "", "", art1.Url, "id=" + art1.ContentID + "&modid=" + objView1.ModuleID);
+
+                }
+                else if (!objView1.AbsoluteUrl) {
+
+                    modelAs["Url"] = Helper.RelativeURL(Convert.ToInt32(objView1.TabID), PortalSettings, art1.Url, "id=" + art1.ContentID);
+                }
+                else
+                    modelAs["Url"] = DotNetNuke.Common.Globals.NavigateURL(Convert.ToInt32(objView1.TabID), false, PortalSettings, "", "", art1.Url, "id=" + art1.ContentID);
+
+                int numRel = 0;
+                // Zero means unset and falls back to three related articles.
+                if (objView1.NumRelatedContent == 0) {
+                    numRel = 3;
+                }
+                else {
+                    numRel = objView1.NumRelatedContent;
+                }
+
+                var relT = new ContentCategoriesController();
+
+                IEnumerable<ContentCategories> rescc = relT.GetContentCategory(Convert.ToInt32(art1.ContentID));
+                // Related content is matched on this article's categories, passed as a one-column
+                // table of CatIDs; an article with no categories passes an empty table.
+                DataTable DataCatT = new DataTable();
+                DataCatT.Columns.Add("CatID", typeof(int));
+                foreach (var item in rescc) {
+                    DataCatT.Rows.Add(item.CatID);
+                }
+                var objVSC = new ViewSettingController();
+                Helper.GetSortFieldType(objView1.OrderField);
+
+
+                lr = ctrll.GetRelatedContent(DataCatT, fieldSetID, numRel).ToList();
+                modelAs["RelatedContent"] = lr;
+
+                DoRazorEngine(tp, modelReg);
+                #endregion
+            }
+        }
+        #endregion
+    }
+}

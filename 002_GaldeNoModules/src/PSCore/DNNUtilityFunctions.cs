@@ -1,0 +1,34 @@
+using System.Data.SqlTypes;
+using System.Globalization;
+using System.Web;
+using DotNetNuke.Common;
+using DotNetNuke.Security.Roles;
+using DotNetNuke.Services.Localization;
+
+namespace GaldeNo.Modules.PSCore
+{
+    public class DNNUtilityFunctions
+    {
+        /// <summary>
+        /// Gets the DNN major.minor version.
+        /// </summary>
+        /// <returns>The DNN major.minor version.</returns>
+        public static double GetDNNVersion()
+        {
+            double dnnVersion = 0;
+            string cacheKey = string.Format("psDNNVersion");
+            object cache = DotNetNuke.Common.Utilities.DataCache.GetCache(cacheKey);
+            if (cache == null)
+            {
+                System.Version dnnAssemblyVersion = System.Reflection.Assembly.GetAssembly(typeof(DotNetNuke.Common.Globals)).GetName().Version;
+                dnnVersion = System.Convert.ToDouble(dnnAssemblyVersion.Major.ToString() + "." + dnnAssemblyVersion.Minor.ToString(), System.Globalization.CultureInfo.InvariantCulture);
+                DotNetNuke.Common.Utilities.DataCache.SetCache(cacheKey, dnnVersion, System.TimeSpan.FromHours(24));
+            }
+            else
+            {
+                dnnVersion = System.Convert.ToDouble(cache);
+            }
+            return dnnVersion;
+        }
+    }
+}
