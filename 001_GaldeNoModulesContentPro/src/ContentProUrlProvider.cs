@@ -11,7 +11,6 @@ using DotNetNuke.Services.Exceptions;
 using DotNetNuke.Entities.Portals;
 using DotNetNuke.Entities.Content;
 using DotNetNuke.Framework.Providers;
-using galdeno.Modules.ContentPro.Components.Providers;
 using DotNetNuke.Common.Lists;
 
 namespace galdeno.Modules.ContentPro

@@ -15,7 +15,7 @@ using DotNetNuke.Services.Exceptions;
 using DotNetNuke.Entities.Users;
 using DotNetNuke.Common.Utilities;
 using LogicNP.CryptoLicensing;
-using GaldeNo.Modules.ContentPro;
+using GaldeNo.Modules.psCookieCompliancy;
 
 namespace galdeno.Modules.ContentPro
 {

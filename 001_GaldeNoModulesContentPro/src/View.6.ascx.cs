@@ -154,7 +154,7 @@ namespace galdeno.Modules.ContentPro
 
                     // The canonical detail link uses the view's tab, the slug as the page name,
                     // and "id" as the query, e.g. ".../slug?id=42".
-                    urldetail = Globals.NavigateURL(Convert.ToInt32(objView1.TabID), false, PortalSettings, "", "",
+                    urldetail = DotNetNuke.Common.Globals.NavigateURL(Convert.ToInt32(objView1.TabID), false, PortalSettings, "", "",
                         objContent.Url, "id=" + objContent.ContentID);
                     ContentObject["Url"] = urldetail;
 

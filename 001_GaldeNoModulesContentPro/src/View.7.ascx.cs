@@ -9,7 +9,8 @@ using DotNetNuke.Common.Utilities;
 using DotNetNuke.Entities.Modules.Actions;
 using DotNetNuke.Services.Localization;
 using DotNetNuke.Services.Search;
-using galdeno.Modules.ContentPro.Models;
+using DotNetNuke.Entities.Modules;
+using galdeno.Modules.ContentPro.Components;
 using GaldeNo.Modules.ContentPro.Components;
 
 namespace galdeno.Modules.ContentPro

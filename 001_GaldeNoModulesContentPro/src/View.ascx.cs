@@ -17,7 +17,6 @@ using DotNetNuke.Security;
 using DotNetNuke.Framework;
 using DotNetNuke.Entities.Modules.Actions;
 using galdeno.Modules.ContentPro.Components;
-using galdeno.Modules.ContentPro.Components.FiltersInterfaces;
 using DotNetNuke.Entities.Users;
 using DotNetNuke.Framework.Providers;
 
@@ -131,7 +130,7 @@ namespace galdeno.Modules.ContentPro
 
                 
 
-                GaldeNo.Modules.ContentPro.LicenseValidation objLicense = new GaldeNo.Modules.ContentPro.LicenseValidation();
+                GaldeNo.Modules.psCookieCompliancy.LicenseValidation objLicense = new GaldeNo.Modules.psCookieCompliancy.LicenseValidation();
                 
                 if (objLicense.CheckLicense(true, ref strLicenceMessage, this))
                 {
@@ -375,7 +374,7 @@ namespace galdeno.Modules.ContentPro
                 ViewController objController = new ViewController();
                 ContentController objContent = new ContentController();
 
-                GaldeNo.Modules.ContentPro.LicenseValidation objLicense = new GaldeNo.Modules.ContentPro.LicenseValidation();
+                GaldeNo.Modules.psCookieCompliancy.LicenseValidation objLicense = new GaldeNo.Modules.psCookieCompliancy.LicenseValidation();
                 
                 if (!objLicense.CheckLicense(false, ref strLicenceMessage, this))
                 {
@@ -578,12 +577,12 @@ namespace galdeno.Modules.ContentPro
                                 {
                                     if (first)
                                     {
-                                        tempValue = objOptions.GetFieldOptionByValue(CheckList[i]).Text;
+                                        tempValue = objOptions.GetFieldOptionByValue(CheckList[i], fid).Text;
                                         first = false;
                                     }
                                     else
                                     {
-                                        tempValue = tempValue + "," + objOptions.GetFieldOptionByValue(CheckList[i]).Text;
+                                        tempValue = tempValue + "," + objOptions.GetFieldOptionByValue(CheckList[i], fid).Text;
                                     }
                                 }
                                 xmlContent[u] = tempValue;
@@ -598,7 +597,7 @@ namespace galdeno.Modules.ContentPro
                             else
                             {
                                 actValue = lstXml.InnerText;
-                                xmlContent[u] = objOptions.GetFieldOptionByValue(lstXml.InnerText).Text;
+                                xmlContent[u] = objOptions.GetFieldOptionByValue(lstXml.InnerText, fid).Text;
                             }
                         }
                         else if (FieldTypeID == 3 || FieldTypeID == 6)

@@ -12,7 +12,6 @@ using DotNetNuke.Security;
 using DotNetNuke.Services.Localization;
 using DotNetNuke.Web.Api;
 using galdeno.Modules.ContentPro.Components;
-using ReleaseMinimal;
 
 namespace galdeno.Modules.ContentPro
 {
@@ -35,7 +34,6 @@ namespace galdeno.Modules.ContentPro
 	using Microsoft.VisualBasic;
     using HtmlAgilityPack;
 	using System.Collections.ObjectModel;
-	using ReleaseMinimal;
     using ContentPro.Components;
 	using DotNetNuke.Services.FileSystem;
 	using DataProvider = DotNetNuke.Data.DataProvider;

@@ -48,9 +48,9 @@ Partial Class EditpsSiteSearch
 
             End If
 
-            ' ItemId is set to 1 on every load, including postbacks, so the Null.IsNull checks
-            ' below always take the existing-item path: load record 1, update it, delete it.
-            ItemId = 1
+            ' The module keeps one record, item 1. ItemId stays null until it is stored, so the
+            ' Null.IsNull checks below take the new-item path and the first save adds it.
+            If (New psSiteSearchController).GetpsSiteSearch(ModuleId, 1) IsNot Nothing Then ItemId = 1
 
             ' If the page is being requested the first time, determine if an 
             ' item id is specified to edit
@@ -68,6 +68,7 @@ Partial Class EditpsSiteSearch
                     ' populate all field values
                     If Not objpsSiteSearch Is Nothing Then
                         tbxURL.Text = objpsSiteSearch.URL
+                        cbxEnableSpidering.Checked = (objpsSiteSearch.EnableSpidering = 1)
 
                         ctlAudit.CreatedByUser = objpsSiteSearch.CreatedByUserName
                         ctlAudit.CreatedDate = objpsSiteSearch.CreatedDate.ToString
@@ -106,10 +107,12 @@ Partial Class EditpsSiteSearch
 
         Try
             Dim objpsSiteSearchController As New psSiteSearchController
-            Dim objpsSiteSearch As New psSiteSearchInfo
+            ' The stored record keeps the fields this screen does not show.
+            Dim objpsSiteSearch As psSiteSearchInfo = If(objpsSiteSearchController.GetpsSiteSearch(ModuleId, 1), New psSiteSearchInfo)
 
             objpsSiteSearch.ModuleId = ModuleId
-            objpsSiteSearch.ItemId = ItemId
+            objpsSiteSearch.ItemId = 1
+            objpsSiteSearch.PortalId = PortalId
 
             objpsSiteSearch.URL = tbxURL.Text
             ' Spidering is stored as the integer 1 or 0, not as a Boolean.

@@ -109,7 +109,7 @@ Public Class IncludeFunctions
 
     End Sub
 
-    Friend Shared Sub IncludeCSSFile(ByVal page As Page, ByVal id As String, ByVal href As String)
+    Public Shared Sub IncludeCSSFile(ByVal page As Page, ByVal id As String, ByVal href As String)
 
         ' If a control with this ID exists and is not an HtmlLink, CType throws
         ' InvalidCastException.

@@ -403,7 +403,7 @@ Partial Public Class Settings
         Dim key As String = String.Empty
         Dim validate As LicenseValidation = New LicenseValidation
 
-        validate.Name = Me.ModuleConfiguration.DesktopModule.ModuleName
+        validate.Name = "psSiteSearchv4"
         If validate.DeactivateLicense() Then
             ' Both boxes are cleared and the empty values written only when deactivation
             ' reports success. Otherwise the stored serial and key stay.
@@ -422,7 +422,7 @@ Partial Public Class Settings
         Dim key As String = String.Empty
         Dim validate As LicenseValidation = New LicenseValidation
 
-        validate.Name = Me.ModuleConfiguration.DesktopModule.ModuleName
+        validate.Name = "psSiteSearchv4"
         Dim license As CryptoLicenseCustom = New CryptoLicenseCustom
         ' The evaluation licence code only fills the serial box. Nothing is saved and no key
         ' is obtained until Update or validation runs.

@@ -239,7 +239,7 @@ Public Class psSiteSearchController
     ''' </summary>
     Sub ImportModule(ByVal ModuleID As Integer, ByVal Content As String, ByVal Version As String, ByVal UserId As Integer) Implements IPortable.ImportModule
 
-        Dim xmlpsSiteSearches As XmlNode = Globals.GetContent(Content, "psSiteSearches")
+        Dim xmlpsSiteSearches As XmlNode = DotNetNuke.Common.Globals.GetContent(Content, "psSiteSearches")
         Dim xmlpsSiteSearch As XmlNode
         ' Every element read below must be present. SelectSingleNode returns Nothing for a missing
         ' element, and reading InnerText on it throws.

@@ -8,7 +8,6 @@ using System.Web.UI.WebControls.WebParts;
 using System.Web.UI.HtmlControls;
 using System.Collections.Generic;
 using System.Linq;
-using galdeno.Modules.Contentpro;
 using System.Web.Http;
 using DotNetNuke.Data;
 

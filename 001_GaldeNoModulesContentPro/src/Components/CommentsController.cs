@@ -152,7 +152,7 @@ namespace galdeno.Modules.ContentPro.Components
 
                 var rep = ctx.GetRepository<ContentData>();
 
-                return rep.Get().Count;
+                return rep.Get().Count();
             }
         }
 

@@ -319,9 +319,7 @@ namespace galdeno.Modules.ContentPro.Components
             using (IDataContext ctx = DataContext.Instance())
             {
                 var rep = ctx.GetRepository<ContentData>();
-                // FieldSetID is passed as the primary key and ArtID is unused, so the lookup is by
-                // whatever number FieldSetID holds.
-                ItemRem = rep.GetById(FieldSetID);
+                ItemRem = rep.GetById(ArtID);
 
             }
             return ItemRem;
@@ -354,10 +352,12 @@ namespace galdeno.Modules.ContentPro.Components
                 else
                     FilterOrder = "desc";
 
-                // Zero means no explicit order. That path is the only one that honours the group
-                // restriction; the ordered branch above ignores GroupID.
+                // Zero means no explicit order. A custom field (OrderField > 0) or a group
+                // restriction is sorted by the stored procedures.
                 if (OrderField != 0)
                 {
+                    if (OrderField > 0 || (!IgnoreSocialGroups && GroupID != 0))
+                        return GetContentByFieldSortSP(IgnoreSocialGroups, GroupID, Helper.GetSortFieldType(OrderField), FieldSetID, OrderField, OrderFilter);
                     switch (OrderField)
                     {
                         case -1:
@@ -379,9 +379,7 @@ namespace galdeno.Modules.ContentPro.Components
                     // "Title desc".
                     lstOrder = OrderFieldName + " " + FilterOrder;
 
-                    // OrderFieldName comes only from the switch, so an OrderField outside -1 to -4
-                    // leaves it empty and the clause reads "ORDER BY  asc", which the database
-                    // rejects. A row is current when each date bound is either null or satisfied
+                    // A row is current when each date bound is either null or satisfied
                     // by GETDATE(), so an open start or end counts as unbounded.
                     return rep.Find("WHERE FieldSetID = @0 and Active = 1 AND ((StartDT<=GETDATE() AND EndDT >= GETDATE()) OR (StartDT IS NULL AND EndDT IS NULL) OR (StartDT IS NULL AND EndDT >= GETDATE()) OR (StartDT <= GETDATE() AND EndDT IS NULL)) ORDER BY " + lstOrder, FieldSetID);
                 }

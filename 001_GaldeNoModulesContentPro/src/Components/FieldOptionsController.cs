@@ -52,7 +52,7 @@ namespace galdeno.Modules.ContentPro.Components
         /// Never returns null. With no match it returns a new FieldOptions whose FieldOptionsID is
         /// 0 and whose strings are null, so callers should check FieldOptionsID instead.
         /// </summary>
-        public FieldOptions GetFieldOptionByValue(String Value)
+        public FieldOptions GetFieldOptionByValue(String Value, int FieldID)
         {
             IEnumerable<FieldOptions> fos;
             FieldOptions fo = new FieldOptions();
@@ -60,11 +60,10 @@ namespace galdeno.Modules.ContentPro.Components
             {
                 
                 var FieldOption = ctx.GetRepository<FieldOptions>();
-                fos = FieldOption.Find("WHERE Value = @0",Value); 
+                fos = FieldOption.Find("WHERE FieldID = @0 AND Value = @1", FieldID, Value); 
             }
-            // The loop keeps the last match. The query does not filter by FieldID, and it has no
-            // ORDER BY, so the database fixes no order. If the same Value appears more than once,
-            // which row is returned is not fixed.
+            // The loop keeps the last match. The query has no ORDER BY, so if the same Value
+            // appears more than once in the field, which row is returned is not fixed.
             foreach (FieldOptions f in fos)
             {
                 fo = f;

@@ -181,12 +181,12 @@ namespace galdeno.Modules.ContentPro.Components
                                     {
                                         if (check)
                                         {
-                                            Final = foController.GetFieldOptionByValue(value[j]).Text;
+                                            Final = foController.GetFieldOptionByValue(value[j], fid).Text;
                                             check = false;
                                         }
                                         else
                                         {
-                                            Final = Final + "," + foController.GetFieldOptionByValue(value[j]).Text;
+                                            Final = Final + "," + foController.GetFieldOptionByValue(value[j], fid).Text;
                                         }
                                     }
                                     row1[count] = Final;
@@ -202,7 +202,7 @@ namespace galdeno.Modules.ContentPro.Components
                                 {
                                     //fields based on field options
                                     a = el.InnerText;
-                                    row1[count] = foController.GetFieldOptionByValue(el.InnerText).Text;
+                                    row1[count] = foController.GetFieldOptionByValue(el.InnerText, fid).Text;
                                 }
                             }
                             else if ((fid2 == 3) || (fid2 == 6))

@@ -10,7 +10,7 @@ namespace GaldeNo.Modules.PSCore
     public class DNNUtilityFunctions
     {
         /// <summary>
-        /// Gets the DNN major.minor version.
+        /// Gets the DNN version as major + minor / 100 (9.4 gives 9.04, 9.10 gives 9.1), so a later version compares higher.
         /// </summary>
         /// <returns>The DNN major.minor version.</returns>
         public static double GetDNNVersion()
@@ -21,7 +21,7 @@ namespace GaldeNo.Modules.PSCore
             if (cache == null)
             {
                 System.Version dnnAssemblyVersion = System.Reflection.Assembly.GetAssembly(typeof(DotNetNuke.Common.Globals)).GetName().Version;
-                dnnVersion = System.Convert.ToDouble(dnnAssemblyVersion.Major.ToString() + "." + dnnAssemblyVersion.Minor.ToString(), System.Globalization.CultureInfo.InvariantCulture);
+                dnnVersion = dnnAssemblyVersion.Major + dnnAssemblyVersion.Minor / 100.0;
                 DotNetNuke.Common.Utilities.DataCache.SetCache(cacheKey, dnnVersion, System.TimeSpan.FromHours(24));
             }
             else

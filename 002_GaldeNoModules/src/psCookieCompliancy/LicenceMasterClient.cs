@@ -32,7 +32,7 @@ namespace GaldeNo.Modules.psCookieCompliancy
 
         protected override void OnInit(EventArgs e)
         {
-            
+            base.OnInit(e);
         }
     }
 
@@ -59,7 +59,7 @@ namespace GaldeNo.Modules.psCookieCompliancy
 
         protected override void OnInit(EventArgs e)
         {
-            
+            base.OnInit(e);
         }
     }
 
@@ -359,7 +359,7 @@ namespace GaldeNo.Modules.psCookieCompliancy
         {
             LicenceStatus LicenceStatus;
             bool boolLicenceValid = false;
-            LicenceStatus = CheckLicense("psCookieCompliancy", ref strLicenceMessage);
+            LicenceStatus = CheckLicense(portalModuleBase != null ? portalModuleBase.ModuleConfiguration.DesktopModule.ModuleName : "psCookieCompliancy", ref strLicenceMessage);
             switch (LicenceStatus)
             {
                 case LicenceStatus.Invalid:

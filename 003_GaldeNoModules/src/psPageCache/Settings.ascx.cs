@@ -30,6 +30,8 @@ namespace GaldeNo.Modules.psPageCache
                     //check for existing settings and use those on this page
                     if (Settings.Contains("Serial"))
                         txtSerial.Text = Settings["Serial"].ToString();
+                    if (Settings.Contains("Key"))
+                        txtKey.Text = Settings["Key"].ToString();
 
                     LicenseValidation licenseValidator = new LicenseValidation();
                     licenseValidator.Name = ModuleConfiguration.DesktopModule.ModuleName;

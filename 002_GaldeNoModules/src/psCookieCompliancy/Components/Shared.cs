@@ -9,10 +9,12 @@ using DotNetNuke.Entities.Modules;
 using DotNetNuke.Entities.Portals;
 using DotNetNuke.UI.Utilities;
 using DotNetNuke.Common;
+using DotNetNuke.Common.Utilities;
 using DotNetNuke.Services.Exceptions;
 using DotNetNuke.Services.Localization;
 using DotNetNuke.Framework.JavaScriptLibraries;
 using DotNetNuke.Framework;
+using GaldeNo.Modules.psSiteSearch;
 
 namespace GaldeNo.Modules.psCookieCompliancy.Components
 {
@@ -332,10 +334,9 @@ namespace GaldeNo.Modules.psCookieCompliancy.Components
             {
                 int start = templateReplaced.IndexOf("[PRIVACY]");
                 int end = templateReplaced.IndexOf("[/PRIVACY]");
-                // IndexOf returns -1 when a marker is missing and 0 when it opens the template, so
-                // the block is cut only when both markers sit past the first character. A block
-                // that starts the template is left in place with its markers visible.
-                if (start > 0 && end > 0)
+                // IndexOf returns -1 when a marker is missing, so the block is cut only when both
+                // markers are found, including a block that opens the template.
+                if (start >= 0 && end >= 0)
                 {
                     //remove from start to start+length
                     templateReplaced = templateReplaced.Remove(start, ((end + 10) - start));

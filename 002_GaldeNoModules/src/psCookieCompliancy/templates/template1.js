@@ -1,0 +1,1 @@
+function showCookieNotice(){jQuery('#[noticeContainerID]').appendTo('#psCookieSliderConTop').slideDown('slow');}

@@ -1,0 +1,1 @@
+function showCookieNotice(){jQuery('#[noticeContainerID]').slideDown('slow');}

@@ -1,0 +1,1 @@
+<%@ Control Language="C#" AutoEventWireup="true" Inherits="GaldeNo.Modules.psPageCache.Edit" %>

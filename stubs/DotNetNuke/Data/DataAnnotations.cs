@@ -1,0 +1,57 @@
+// Stand-in for DNN's data layer: the mapping attributes the modules put on their entity classes.
+// The repositories of the stand-in (Data/DataContext.cs) read TableName, PrimaryKey, Column and
+// IgnoreColumn; Cacheable and Scope are kept but change no result.
+using System;
+using System.Web.Caching;
+
+namespace DotNetNuke.ComponentModel.DataAnnotations
+{
+    [AttributeUsage(AttributeTargets.Class)]
+    public partial class TableNameAttribute : Attribute
+    {
+        public TableNameAttribute(string tableName) { TableName = tableName; }
+        public string TableName { get; set; }
+    }
+
+    [AttributeUsage(AttributeTargets.Class)]
+    public partial class PrimaryKeyAttribute : Attribute
+    {
+        public PrimaryKeyAttribute(string columnName) { ColumnName = columnName; AutoIncrement = true; }
+        public string ColumnName { get; set; }
+        public bool AutoIncrement { get; set; }
+    }
+
+    [AttributeUsage(AttributeTargets.Class)]
+    public partial class CacheableAttribute : Attribute
+    {
+        public CacheableAttribute(string cacheKey, CacheItemPriority priority, int timeOut)
+        {
+            CacheKey = cacheKey; CachePriority = priority; CacheTimeOut = timeOut;
+        }
+        public string CacheKey { get; set; }
+        public CacheItemPriority CachePriority { get; set; }
+        public int CacheTimeOut { get; set; }
+    }
+
+    [AttributeUsage(AttributeTargets.Class)]
+    public partial class ScopeAttribute : Attribute
+    {
+        public ScopeAttribute(string scope) { Scope = scope; }
+        public string Scope { get; set; }
+    }
+
+    [AttributeUsage(AttributeTargets.Property)]
+    public partial class IgnoreColumnAttribute : Attribute
+    {
+    }
+}
+
+namespace PetaPoco
+{
+    [AttributeUsage(AttributeTargets.Property)]
+    public partial class ColumnAttribute : Attribute
+    {
+        public ColumnAttribute(string name) { Name = name; }
+        public string Name { get; set; }
+    }
+}

@@ -1,0 +1,31 @@
+// Stand-in for the re-namespaced Lucene 3.0 document API that the indexer calls; it hands on to Lucene.Net 4.8.
+using L = global::Lucene.Net;
+
+namespace GaldeNo.Modules.Lucene.Net.Documents
+{
+    public class Document
+    {
+        internal readonly L.Documents.Document Inner = new L.Documents.Document();
+
+        public void Add(Field field) { Inner.Add(field.Inner); }
+    }
+
+    public class Field
+    {
+        public enum Store { YES, NO }
+        public enum Index { NO, ANALYZED, NOT_ANALYZED }
+
+        internal readonly L.Documents.Field Inner;
+
+        public Field(string name, string value, Store store, Index index)
+        {
+            var type = new L.Documents.FieldType
+            {
+                IsStored = store == Store.YES,
+                IsIndexed = index != Index.NO,
+                IsTokenized = index == Index.ANALYZED
+            };
+            Inner = new L.Documents.Field(name, value ?? "", type);
+        }
+    }
+}

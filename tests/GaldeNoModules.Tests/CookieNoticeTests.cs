@@ -1,0 +1,119 @@
+using System;
+using System.IO;
+using System.Net;
+using DotNetNuke.Host;
+using Xunit;
+
+namespace GaldeNoModules.Tests
+{
+    /// <summary>
+    /// psCookieCompliancy on the page "Cookies". The licence stand-in refuses, so the notice is drawn by a
+    /// control of the module (key NoticeTest) that calls Shared.SetMessage as the view does once licensed.
+    /// </summary>
+    public class CookieNoticeTests
+    {
+        static readonly string SiteDir = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(
+            new Uri(typeof(CookieNoticeTests).Assembly.CodeBase).LocalPath), "../../../stubs/DnnHost/site"));
+        const string NoticeControl = "<%@ Control Language=\"C#\" Inherits=\"DotNetNuke.Entities.Modules.PortalModuleBase\" %>\n" +
+            "<script runat=\"server\">protected void Page_Load(object sender, EventArgs e) { GaldeNo.Modules.psCookieCompliancy.Components.Shared.SetMessage(" +
+            "Page, Request, \"/DesktopModules/psCookieCompliancy/\", ModuleId, PortalId, TabId); }</script>\n";
+        readonly int tabId, moduleId;
+
+        public CookieNoticeTests()
+        {
+            var row = HostDb.Query("SELECT tm.TabID, m.ModuleID, m.ModuleDefID FROM TabModules tm JOIN Tabs t ON t.TabID = tm.TabID " +
+                                   "JOIN Modules m ON m.ModuleID = tm.ModuleID WHERE t.TabName = 'Cookies'")[0];
+            tabId = Convert.ToInt32(row["TabID"]);
+            moduleId = Convert.ToInt32(row["ModuleID"]);
+            string file = Path.Combine(SiteDir, "Portals/0/CookieNoticeTest.ascx");
+            if (!File.Exists(file) || File.ReadAllText(file) != NoticeControl) File.WriteAllText(file, NoticeControl);
+            if (Convert.ToInt32(HostDb.Scalar("SELECT COUNT(*) FROM ModuleControls WHERE ControlKey = 'NoticeTest'")) == 0)
+                HostDb.Execute("INSERT INTO ModuleControls (ModuleDefID, ControlKey, ControlSrc) VALUES (@0, 'NoticeTest', 'Portals/0/CookieNoticeTest.ascx')", row["ModuleDefID"]);
+            HostDb.Execute("DELETE FROM ModuleSettings WHERE ModuleID = @0", moduleId);
+        }
+
+        void Set(string name, string value)
+        {
+            HostDb.Execute("INSERT INTO ModuleSettings (ModuleID, SettingName, SettingValue) VALUES (@0, @1, @2)", moduleId, name + "-en-US", value);
+        }
+
+        string Notice(Site site = null)
+        {
+            return (site ?? new Site()).Get("/Default.aspx?tabid=" + tabId + "&mid=" + moduleId + "&ctl=NoticeTest");
+        }
+
+        [Fact]
+        public void NoticeCarriesTheModuleSettingsAndTheResourceFallbacks()
+        {
+            Set("TextMessage1", "We use cookies.");
+            Set("BannerColour", "123456");
+            Set("TextColour", "#00ff00");
+            Set("ContinueBtnText", "Fine");
+            Set("ShowPolicyBtn", "true");
+            Set("PolicyURL", "https://example.org/privacy");
+            Set("NoticeDirection", "2");
+            Set("CookieType", "2");
+            string html = Notice();
+            Assert.Contains("<div id=\"psCookieSliderConBot\" class=\"psCookieNotice\"><div id=\"psCookieSlider\"><span>We use cookies.</span>", html);
+            Assert.Contains("#psCookieSliderConBot{background:#123456;}#psCookieSlider span{color:#00ff00;}#psCookieSlider a{color:#ffcc00;}", html);
+            Assert.Contains("<a href=\"https://example.org/privacy\">Privacy policy</a>", html);
+            Assert.Contains("onclick=\"return psConfirmCookies(this, 2);\">Fine</a>", html);
+            Assert.Contains("showCookieNotice();},1000);", html);
+            Assert.Contains("/DesktopModules/psCookieCompliancy/js/psCookieCompliancyCode.js", html);
+        }
+
+        [Fact]
+        public void EachDirectionPlacesItsOwnContainer()
+        {
+            string[] shows = { "", "jQuery('#psCookieSliderConTopInner').appendTo('#psCookieSliderConTop')", "jQuery('#psCookieSliderConBot').slideDown",
+                "jQuery('#psCookieSliderConBotRight').fadeIn", "jQuery('#psCookieSliderConBotLeft').fadeIn", "jQuery('#psCookieSliderConModal').modal({escClose:false})" };
+            for (int direction = 1; direction <= 5; direction++)
+            {
+                HostDb.Execute("DELETE FROM ModuleSettings WHERE ModuleID = @0", moduleId);
+                Set("NoticeDirection", direction.ToString());
+                string html = Notice();
+                Assert.Contains(shows[direction], html);
+                Assert.Contains("<span></span> <a href=\"#\" onclick=\"return psConfirmCookies(this, 1);\">Continue</a>", html);
+                Assert.Equal(direction == 1, html.Contains("<div id=\"psCookieSliderConTop\"></div>"));
+                Assert.Equal(direction == 5, html.Contains("js/jquery.simplemodal.1.4.3.min.js"));
+            }
+        }
+
+        [Fact]
+        public void VisitorWhoConfirmedGetsNoNotice()
+        {
+            Set("TextMessage1", "We use cookies.");
+            var site = new Site();
+            site.Cookies.Add(new Cookie("psConfirmCookies", "true", "/", new Uri(Site.Root).Host));
+            string html = Notice(site);
+            Assert.Contains("<h2>", html);
+            Assert.DoesNotContain("psCookieSlider", html);
+        }
+
+        [Fact]
+        public void PortalTemplateOpeningWithThePrivacyBlockLosesIt()
+        {
+            string folder = Path.Combine(SiteDir, "Portals/0/psCookieCompliancy/templates");
+            Directory.CreateDirectory(folder);
+            File.WriteAllText(Path.Combine(folder, "template6.htm"), "[PRIVACY]<a href=\"[PRIVACYURL]\">[PRIVACYBUTTON]</a>[/PRIVACY]<div id=\"psOwnNotice\">[COOKIEMESSAGE]</div>");
+            File.WriteAllText(Path.Combine(folder, "template6.js"), "function showCookieNotice(){jQuery('#psOwnNotice').show();}");
+            Set("TemplateLocation", "portal");
+            Set("NoticeDirection", "6");
+            Set("TextMessage1", "Our own notice.");
+            string html = Notice();
+            Assert.Contains("psCookieCompliancy/templates/template.css", html);
+            Assert.Contains("jQuery('#psOwnNotice').show();", html);
+            Assert.Contains("<div id=\"psOwnNotice\">Our own notice.</div>", html);
+            Assert.DoesNotContain("PRIVACY", html);
+        }
+
+        [Fact]
+        public void PageWithTheModuleShowsTheLicenceMessage()
+        {
+            Set("TextMessage1", "We use cookies.");
+            string html = new Site().Get("/Default.aspx?tabid=" + tabId);
+            Assert.Contains("This module has not been licensed", html);
+            Assert.DoesNotContain("psCookieSlider", html);
+        }
+    }
+}
