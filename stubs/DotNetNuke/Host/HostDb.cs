@@ -1,6 +1,6 @@
 // Stand-in for DNN: the host's plain access to its MariaDB database (not a DNN type).
-// The connection string is web.config's "SiteSqlServer", or the SITE_SQL environment variable
-// outside the site (tests).
+// The connection string is the SITE_SQL environment variable where it is set, else web.config's
+// "SiteSqlServer", else the default database `dnn` on this machine.
 using System;
 using System.Collections.Generic;
 using System.Configuration;
@@ -15,9 +15,8 @@ namespace DotNetNuke.Host
             get
             {
                 var cs = ConfigurationManager.ConnectionStrings["SiteSqlServer"];
-                return cs != null ? cs.ConnectionString
-                    : Environment.GetEnvironmentVariable("SITE_SQL")
-                      ?? "Server=127.0.0.1;Port=3306;Database=dnn;User ID=dnn;Password=dnn;AllowUserVariables=true";
+                return Environment.GetEnvironmentVariable("SITE_SQL") ?? (cs != null ? cs.ConnectionString
+                    : "Server=127.0.0.1;Port=3306;Database=dnn;User ID=dnn;Password=dnn;AllowUserVariables=true");
             }
         }
 
