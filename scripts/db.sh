@@ -14,3 +14,5 @@ for f in stubs/DnnHost/host.sql 001_GaldeNoModulesContentPro/src/ContentPro.sql 
   # host.sql seeds ID 0 rows (portal 0, role Administrators 0) into AUTO_INCREMENT columns.
   mariadb --init-command="SET sql_mode = CONCAT(@@sql_mode, ',NO_AUTO_VALUE_ON_ZERO')" $DB < "$f"
 done
+# The site answers on 127.0.0.1:$PORT: that host name is the portal's alias too.
+[ "${PORT:-8080}" = 8080 ] || mariadb $DB -e "INSERT INTO PortalAlias (PortalID, HTTPAlias) VALUES (0, '127.0.0.1:$PORT'), (0, 'localhost:$PORT')"

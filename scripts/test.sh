@@ -10,7 +10,8 @@ PORT=${PORT:-8080}
 mono build/bin/DnnHost/DnnHost.exe stubs/DnnHost/site "$PORT" > build/host.log 2>&1 &
 HOST=$!
 trap 'kill -9 $HOST 2>/dev/null' EXIT
-for i in $(seq 1 60); do curl -s -o /dev/null "http://127.0.0.1:$PORT/Login.aspx" && break; sleep 1; done
+# The first page request runs the host's install step (each module's UpgradeModule).
+for i in $(seq 1 60); do curl -s -o /dev/null "http://127.0.0.1:$PORT/Default.aspx" && break; sleep 1; done
 export SITE_URL="http://127.0.0.1:$PORT"
 RUNNER=~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe
 status=0; passed=0; failed=0
