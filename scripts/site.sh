@@ -14,3 +14,6 @@ ln -sfn ../../../../001_GaldeNoModulesContentPro/src $site/DesktopModules/Conten
 ln -sfn ../../../../002_GaldeNoModules/src/psCookieCompliancy $site/DesktopModules/psCookieCompliancy
 ln -sfn ../../../../003_GaldeNoModules/src/psPageCache $site/DesktopModules/psPageCache
 ln -sfn ../../../../004_GaldeNoModulespsSiteSearch/src $site/DesktopModules/psSiteSearch
+# DNN ships jQuery with the site; the host serves Debian's.
+mkdir -p $site/Resources/Shared/Scripts/jquery
+ln -sfn /usr/share/javascript/jquery/jquery.min.js $site/Resources/Shared/Scripts/jquery/jquery.js

@@ -63,6 +63,22 @@ namespace GaldeNoModules.Tests
         }
 
         [Fact]
+        public void ContinueInTheBrowserSetsTheCookieAndTheNextPageHasNoNotice()
+        {
+            Set("NoticeDirection", "2");
+            string url = Site.Root + "/Default.aspx?tabid=" + tabId + "&mid=" + moduleId + "&ctl=NoticeTest";
+            using (var browser = new Browser())
+            {
+                browser.Open(url);
+                Assert.Equal("true", browser.Eval("document.querySelector('.psCookieNotice') !== null"));
+                browser.Eval("document.querySelector('.psCookieNotice a[onclick*=psConfirmCookies]').click()");
+                Assert.Contains("psConfirmCookies=true", browser.Eval("document.cookie"));
+                browser.Open(url);
+                Assert.Equal("false", browser.Eval("document.querySelector('.psCookieNotice') !== null"));
+            }
+        }
+
+        [Fact]
         public void EachDirectionPlacesItsOwnContainer()
         {
             string[] shows = { "", "jQuery('#psCookieSliderConTopInner').appendTo('#psCookieSliderConTop')", "jQuery('#psCookieSliderConBot').slideDown",
