@@ -64,8 +64,8 @@ namespace galdeno.Modules.ContentPro
             {
                 Hashtable cache = null;
                 // The optional leading slash is captured so the replacement keeps a slash only
-                // where the original had one.
-                Regex regex = new Regex("(?<l>/)?id/(?<id>\\d+)", RegexOptions.IgnoreCase);
+                // where the original had one; "modid/N" is no item id.
+                Regex regex = new Regex("(?<l>/)?\\bid/(?<id>\\d+)", RegexOptions.IgnoreCase);
                 Match m = regex.Match(friendlyUrlPath);
                 if (m.Success)
                 {

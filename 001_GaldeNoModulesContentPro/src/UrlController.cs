@@ -23,7 +23,7 @@ namespace galdeno.Modules.ContentPro
         internal static string CheckForMissingItemId(int itemId,string itemType,int portalId,ContentProUrlProvider provider,FriendlyUrlOptions options,ref List<string> messages)
         {
             string location = null;
-            FriendlyUrlInfo friendlyUrl = null;
+            FriendlyUrlInfo friendlyUrl = GetItems(portalId).Find(i => i.ItemId == itemId);
 
             messages.Add("Item not found Id : " + itemId.ToString() + ", Type : " + itemType + " Checking Item directly");
             if (friendlyUrl != null)
@@ -34,6 +34,16 @@ namespace galdeno.Modules.ContentPro
             }
 
             return location; 
+        }
+
+        /// <summary>The portal's ContentPro items, by their Url.</summary>
+        private static FriendlyUrlInfoCol GetItems(int portalId)
+        {
+            FriendlyUrlInfoCol items = new FriendlyUrlInfoCol();
+            foreach (ContentData c in new ContentController().GetArticles())
+                if (c.PortalID == portalId && !String.IsNullOrEmpty(c.Url))
+                    items.Add(new FriendlyUrlInfo { ItemId = c.ContentID, ItemType = "content", UrlFragment1 = c.Url });
+            return items;
         }
 
         private static string MakeItemFriendlyUrl(FriendlyUrlInfo friendlyUrl, ContentProUrlProvider provider, FriendlyUrlOptions options)
@@ -88,7 +98,7 @@ namespace galdeno.Modules.ContentPro
         {
             friendlyUrlIndex = new Hashtable();
             queryStringIndex = new Hashtable();
-            FriendlyUrlInfoCol items = null;
+            FriendlyUrlInfoCol items = GetItems(portalId);
             List<TabInfo> tabs = null;
             TabController t = new TabController(); 
             TabInfo mainPagePathTab = null;

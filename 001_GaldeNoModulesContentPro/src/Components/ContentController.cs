@@ -300,16 +300,13 @@ namespace galdeno.Modules.ContentPro.Components
             return contentData;
         }
 
-        /// <summary>
-        /// ModuleId is unused; every row is returned.
-        /// </summary>
         public IEnumerable<ContentData> GetArticlesForModule(int ModuleId)
         {
             IEnumerable<ContentData> contentData;
             using (IDataContext ctx = DataContext.Instance())
             {
                 var rep = ctx.GetRepository<ContentData>();
-                contentData = rep.Get();
+                contentData = rep.Find("WHERE ModuleID = @0", ModuleId);
             }
             return contentData;
         }

@@ -1,6 +1,7 @@
 using System.Net.Http;
 using System.Web.Http;
 using System;
+using System.Linq;
 namespace GaldeNo.Modules.ContentPro.Components
 {
     public class DragAndDropAPIController : DotNetNuke.Web.Api.DnnApiController
@@ -15,7 +16,7 @@ namespace GaldeNo.Modules.ContentPro.Components
              for (int i = 0; i < ordenJSON.Length; i++)
              {
                 galdeno.Modules.ContentPro.Components.FieldsController fc = new galdeno.Modules.ContentPro.Components.FieldsController();
-                galdeno.Modules.ContentPro.Components.Field eField = fc.GetFieldsd(Convert.ToInt16(ordenJSON[i])); 
+                galdeno.Modules.ContentPro.Components.Field eField = fc.GetFieldsd(ordenJSON[i]); 
                     eField.Sort = i;
                     fc.UpdateFields(eField);
                 }
@@ -27,8 +28,9 @@ namespace GaldeNo.Modules.ContentPro.Components
 
         [DotNetNuke.Web.Api.DnnAuthorize]
         [HttpGet]
-        public void GetTree()
+        public GaldeNo.Modules.ContentPro.Controllers.CategoriesData GetTree()
         {
+            return new GaldeNo.Modules.ContentPro.Controllers.CategoriesData { data = new galdeno.Modules.ContentPro.Components.CategoriesController().GetOnlyCategories().ToList() };
         }
 
         [DotNetNuke.Web.Api.DnnAuthorize]
@@ -41,7 +43,7 @@ namespace GaldeNo.Modules.ContentPro.Components
                     for (int i = 0; i < ordenJSON.Length; i++)
                     {
                         galdeno.Modules.ContentPro.Components.ContentController cc = new galdeno.Modules.ContentPro.Components.ContentController();
-                        galdeno.Modules.ContentPro.Components.ContentData eContent = cc.GetArticlesd(Convert.ToInt16(ordenJSON[i]));
+                        galdeno.Modules.ContentPro.Components.ContentData eContent = cc.GetArticlesd(ordenJSON[i]);
                         eContent.Sort = i;
                         cc.UpdateArticles(eContent);
                     }

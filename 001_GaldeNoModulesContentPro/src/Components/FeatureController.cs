@@ -21,6 +21,8 @@ using DotNetNuke.Services.FileSystem;
 using DotNetNuke.Services.Social.Notifications;
 using System.Text.RegularExpressions;
 using System.Web;
+using System.Globalization;
+using System.Xml;
 
 namespace galdeno.Modules.ContentPro.Components
 {
@@ -126,9 +128,6 @@ namespace galdeno.Modules.ContentPro.Components
         /// </summary>
         public override IList<SearchDocument> GetModifiedSearchDocuments(ModuleInfo modInfo, DateTime beginDateUtc)
         {
-            // The beginDateUtc passed in is replaced with the start of today in local time. Only
-            // items with LastModifiedDT before that point are taken by the filter below.
-            beginDateUtc = DateTime.Today;
             var searchDocuments = new List<SearchDocument>();
             var CpCont = new ContentController();
             var vCont = new ViewController();
@@ -162,7 +161,7 @@ namespace galdeno.Modules.ContentPro.Components
                 foreach (ContentData c in Cd)
                 {
                     DateTime ModifiedDT = c.LastModifiedDT;
-                    if (c.LastModifiedDT.ToUniversalTime() < beginDateUtc)
+                    if (c.LastModifiedDT.ToUniversalTime() >= beginDateUtc)
                     {
                         if (c.LastModifiedDT.ToUniversalTime() < DateTime.UtcNow)
                         {
@@ -254,17 +253,41 @@ namespace galdeno.Modules.ContentPro.Components
         #region "My Functions"
 
         #region "IPortable Implementation"
+        /// <summary>The item columns an export carries; an import gives the items to the importing module and user.</summary>
+        private static readonly string[] ExportFields = { "ContentXML", "Active", "StartDT", "EndDT", "FieldSetID", "Url", "Sort",
+            "Title", "MetaTitle", "MetaDescription", "MetaKeywords", "RedirectURL", "CanonicalURL" };
+
         /// <summary>
-        /// Export writes nothing, and import ignores the content it is given.
+        /// The module's items as &lt;items&gt;&lt;item&gt;&lt;Column&gt;value…; "" when it has none.
         /// </summary>
         public string ExportModule(int ModuleID)
         {
-            return "";
+            string strXML = "";
+            foreach (ContentData c in new ContentController().GetArticlesForModule(ModuleID))
+            {
+                strXML += "<item>";
+                foreach (string f in ExportFields)
+                    strXML += "<" + f + ">" + XmlUtils.XMLEncode(Convert.ToString(typeof(ContentData).GetProperty(f).GetValue(c, null), CultureInfo.InvariantCulture)) + "</" + f + ">";
+                strXML += "</item>";
+            }
+            return strXML == "" ? "" : "<items>" + strXML + "</items>";
         }
 
         public void ImportModule(int ModuleID, string Content, string Version, int UserID)
         {
-
+            ModuleInfo module = new ModuleController().GetModule(ModuleID);
+            foreach (XmlNode item in Globals.GetContent(Content, "items").SelectNodes("item"))
+            {
+                var c = new ContentData { ModuleID = ModuleID, PortalID = module.PortalID, CreatedBy = UserID, LastModifiedBy = UserID, CreatedDT = DateTime.Now, LastModifiedDT = DateTime.Now };
+                foreach (string f in ExportFields)
+                {
+                    var p = typeof(ContentData).GetProperty(f);
+                    Type type = Nullable.GetUnderlyingType(p.PropertyType);
+                    string text = item.SelectSingleNode(f).InnerText;
+                    p.SetValue(c, type != null && text == "" ? null : Convert.ChangeType(text, type ?? p.PropertyType, CultureInfo.InvariantCulture), null);
+                }
+                new ContentController().CreateArticles(c);
+            }
         }
 
         #endregion

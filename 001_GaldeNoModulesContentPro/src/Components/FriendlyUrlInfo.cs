@@ -46,7 +46,7 @@ namespace galdeno.Modules.ContentPro.Components
             switch (itemType.ToLower())
             {
                 case "content":
-                    key = "contentproid";
+                    key = "id";
                     break;
             }
             return key;

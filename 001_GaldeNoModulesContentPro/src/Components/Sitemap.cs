@@ -10,7 +10,7 @@ namespace galdeno.Modules.ContentPro.Components
     public class Sitemap : SitemapProvider
     {
         /// <summary>
-        /// Only views that have the sitemap flag set and whose module exists and is not deleted add
+        /// Only views that have the sitemap flag set and whose module exists in the portal and is not deleted add
         /// URLs. Passing true and -1 to the content queries, along with 0 for the sort type and
         /// limit, lists content without group or view limits. Any exception discards the rest of
         /// the work and returns the URLs collected so far.
@@ -33,7 +33,7 @@ namespace galdeno.Modules.ContentPro.Components
                 {
                     flagDel = false;
                     ModuleInfo modInfo = mc.GetModule(view.ModuleID);
-                    if (modInfo != null && modInfo.IsDeleted == false)
+                    if (modInfo != null && modInfo.IsDeleted == false && modInfo.PortalID == portalId)
                     { flagDel = true; }
                     if ((view.Sitemap == true) && flagDel == true)
                     {

@@ -59,6 +59,9 @@ namespace DotNetNuke.Common
             if (!string.IsNullOrEmpty(controlKey)) url += "&ctl=" + controlKey;
             foreach (string p in additionalParameters ?? new string[0])
                 if (!string.IsNullOrEmpty(p) && p.Trim('&') != "") url += "&" + p.TrimStart('&');
+            // DNN's URL rewriter, outbound: a registered URL provider may give the link its own path.
+            string friendly = string.IsNullOrEmpty(controlKey) ? DotNetNuke.HttpModules.UrlRewriteModule.FriendlyUrl(tabID, additionalParameters) : null;
+            if (friendly != null) url = ApplicationPath + friendly;
             // Absolute, as in DNN (callers take new Uri(...).PathAndQuery).
             HttpContext ctx = HttpContext.Current;
             if (ctx != null) return ctx.Request.Url.GetLeftPart(UriPartial.Authority) + url;
