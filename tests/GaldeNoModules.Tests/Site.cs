@@ -52,6 +52,7 @@ namespace GaldeNoModules.Tests
             foreach (var kv in values) form[kv.Key] = kv.Value;
             var action = Attr(Regex.Match(Html, "<form[^>]*>", RegexOptions.IgnoreCase).Value, "action") ?? Url;
             var target = new Uri(new Uri(Url), WebUtility.HtmlDecode(action));
+            client.DefaultRequestHeaders.Referrer = new Uri(Url);
             var r = client.PostAsync(target, new FormUrlEncodedContent(form)).Result;
             Url = r.RequestMessage.RequestUri.ToString();
             return Html = r.Content.ReadAsStringAsync().Result;

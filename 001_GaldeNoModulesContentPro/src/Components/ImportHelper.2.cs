@@ -37,9 +37,7 @@ namespace galdeno.Modules.ContentPro.Components
         /// <returns></returns>
         static public int ImportDNNArticles(int pid, string mod, string FSetName)
         {
-            // The module id arrives as text and goes through Convert.ToInt16, so any id above
-            // 32767 throws OverflowException before anything is written.
-            int mid = Convert.ToInt16(mod);
+            int mid = Convert.ToInt32(mod);
             ModuleController moduleController = new ModuleController();
             ModuleInfo MInfo = moduleController.GetModule(mid);
             int getFSetID = 0;
@@ -106,13 +104,12 @@ namespace galdeno.Modules.ContentPro.Components
                         }
                         else
                         {
-                            // A child category takes the ItemID of its parent row from the old
-                            // module as its ParentID.
+                            // A child category takes the new CatID of its parent row as its ParentID.
                             var getParent = import.GetDNNArticlesCatParent(getCates.ParentID);
                             cate.FieldSetID = 0;
                             cate.CatName = getCates.Title;
                             cate.CatDescription = getCates.Description;
-                            cate.ParentID = getParent.ItemID;
+                            cate.ParentID = Convert.ToInt32(hCatID[getParent.ItemID]);
                             cate.IsTag = false;
                             cate.IsPublic = true;
                             cate.CatUrl = MakeCatUrl(getCates.Title);
@@ -362,7 +359,7 @@ namespace galdeno.Modules.ContentPro.Components
                     var header = HttpContext.Current.Request.Url.Scheme + "://" + HttpContext.Current.Request.Url.Host;
                     sw = header + folderExtra + "ArticleID/" + getDNNPost.ItemID + "/" + URLTitle.ToLower();
                     var url = sw.Replace("ArticleID", "id");
-                    var outURL = url.Replace(getDNNPost.ItemID.ToString(), content.ContentID.ToString());
+                    var outURL = url.Replace("id/" + getDNNPost.ItemID + "/", "id/" + content.ContentID + "/");
                     content.Url = URLTitle.ToLower();
                     Ctr.UpdateArticles(content);
                     // Each post adds one entry mapping its old address to its new one.
@@ -376,21 +373,6 @@ namespace galdeno.Modules.ContentPro.Components
                         // Hashtable.Add throws ArgumentException if the same old ItemID is seen
                         // twice.
                         hContentID.Add(oldID, newID);
-                        //Loop the setting the ContentCategory
-                        foreach (DictionaryEntry dic in hTagID)
-                        {
-                            //Post and Category combination
-                            if (getDNNPost.ItemID == (int)dic.Value)
-                            {//set CateogryContent item                            
-                                ContentCategoriesController contentCategory = new ContentCategoriesController();
-                                ContentCategories ContCategory = new ContentCategories();
-                                { //Setting the common content itemvalues
-                                    ContCategory.CatID = (int)dic.Key;
-                                    ContCategory.ContentID = newID;
-                                    contentCategory.CreateContentCategory(ContCategory);
-                                }
-                            }
-                        }
                         {
                             //Get Post Catagory from DNN Article 
                             var getCategoryPost = import.GetDNNArticlesPostCategoryByPost(getDNNPost.ItemID);
@@ -416,7 +398,7 @@ namespace galdeno.Modules.ContentPro.Components
                             foreach (DNNArticle_TagPost getTagP in getTagPost)
                             {
                                 int fsetID = 0;
-                                foreach (DNNArticle_Tag getTag in import.GetDNNArticlesTagByID(getTagP.ItemID))
+                                foreach (DNNArticle_Tag getTag in import.GetDNNArticlesTagByID(getTagP.TagID))
                                 {
                                     //Get new CPRO Tag ID's 
                                     fsetID = Catctr.GetTagIDName(getTag.Tag).FirstOrDefault().CatID;
@@ -461,8 +443,8 @@ namespace galdeno.Modules.ContentPro.Components
                                         else
                                         {
                                             // If the parent id is not in the table, the lookup
-                                            // returns null and Convert.ToInt16 turns it into 0.
-                                            Comment.ParentID = Convert.ToInt16(hCommentID[getcomment.ParentCommentID]);
+                                            // returns null and Convert.ToInt32 turns it into 0.
+                                            Comment.ParentID = Convert.ToInt32(hCommentID[getcomment.ParentCommentID]);
                                             commentsCTR.CreateComments(Comment);
                                         }
                                     }

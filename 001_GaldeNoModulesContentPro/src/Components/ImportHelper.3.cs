@@ -17,8 +17,7 @@ namespace galdeno.Modules.ContentPro.Components
         /// </summary>
         public static int Import(string mod, int pid)
         {
-            // Maps an old category id to the new CatID. Only root categories are added here, so a
-            // child can resolve only a root parent.
+            // Maps an old category id to the new CatID.
             Hashtable cats = new Hashtable();
             // The key and value meaning differ by source. For Ventrian it maps new CatID to old
             // TagID. For SunBlog it maps the trimmed tag name to the new CatID. LiveBlog leaves it
@@ -74,7 +73,7 @@ namespace galdeno.Modules.ContentPro.Components
                             int cattest = cc.GetTagByName(tag.Name).CatID;
                             // This branch reuses an existing tag of the same name, so two source
                             // tags whose names match both map through that one CatID.
-                            tagscats.Add(cattest, tag.TagID);
+                            tagscats[cattest] = tag.TagID;
                         }
                     }
                 }
@@ -145,8 +144,7 @@ namespace galdeno.Modules.ContentPro.Components
                             c.IsPublic = true;
                             c.CatUrl = MakeCatUrl(cat.Name.Trim());
                             cc.CreateCategory(c);
-                            // Only roots are recorded. Children look their parent up in this
-                            // table.
+                            // Children look their parent up in this table.
                             cats.Add(cat.CategoryID, c.CatID);
                         }
                         else
@@ -163,6 +161,7 @@ namespace galdeno.Modules.ContentPro.Components
                             c.IsPublic = true;
                             c.CatUrl = MakeCatUrl(cat.Name.Trim());
                             cc.CreateCategory(c);
+                            cats.Add(cat.CategoryID, c.CatID);
                         }
                         }
                     }
@@ -221,13 +220,14 @@ namespace galdeno.Modules.ContentPro.Components
                                     c.FieldSetID = 0;
                                     c.CatName = cat.Name.Trim();
                                     c.CatDescription = cat.Name.Trim() + " Description";
-                                    // As with Ventrian, the parent must have been created as a
-                                    // root earlier in this loop, or the cast throws.
+                                    // As with Ventrian, the parent must have been created
+                                    // earlier in this loop, or the cast throws.
                                     c.ParentID = (int)cats[test.CategoryID];
                                     c.IsTag = false;
                                     c.IsPublic = true;
                                     c.CatUrl = MakeCatUrl(cat.Name.Trim());
                                     cc.CreateCategory(c);
+                                    cats.Add(cat.CategoryID, c.CatID);
                                 }
                             }
                             
@@ -466,13 +466,13 @@ namespace galdeno.Modules.ContentPro.Components
                             //Set LastImage of SunBlog if present.
                             if (mod == "SunBlog")
                             {
-                                // A SunBlog thumbnail is a portal path. The "/Portals/0/" prefix
+                                // A SunBlog thumbnail is a portal path. The home directory prefix
                                 // is removed to get the path GetFile expects. If no file matches,
                                 // the Image slot stays null.
                                 if (post.Thumbnail != null && post.Thumbnail != "")
                                 {
                                     FileInfo thumbnailFile = new FileInfo(post.Thumbnail);
-                                    DotNetNuke.Services.FileSystem.FileInfo lastImage = (DotNetNuke.Services.FileSystem.FileInfo)DotNetNuke.ComponentModel.ComponentBase<DotNetNuke.Services.FileSystem.IFileManager, DotNetNuke.Services.FileSystem.FileManager>.Instance.GetFile(pid, post.Thumbnail.Replace("/Portals/0/", ""));
+                                    DotNetNuke.Services.FileSystem.FileInfo lastImage = (DotNetNuke.Services.FileSystem.FileInfo)DotNetNuke.ComponentModel.ComponentBase<DotNetNuke.Services.FileSystem.IFileManager, DotNetNuke.Services.FileSystem.FileManager>.Instance.GetFile(pid, post.Thumbnail.Replace(DotNetNuke.Entities.Portals.PortalSettings.Current.HomeDirectory, ""));
                                     if (lastImage != null)
                                     {
                                         int fileID = lastImage.FileId;
@@ -556,13 +556,14 @@ namespace galdeno.Modules.ContentPro.Components
                                     if (file == null)
                                     {
                                         MemoryStream fileContent = new MemoryStream();
-                                        Stream imageStream = File.OpenRead(System.Web.HttpContext.Current.Server.MapPath("~/" + DotNetNuke.Entities.Portals.PortalSettings.Current.HomeDirectory + ventrianImage.Folder + ventrianImage.FileName));
+                                        Stream imageStream = File.OpenRead(System.Web.HttpContext.Current.Server.MapPath("~" + DotNetNuke.Entities.Portals.PortalSettings.Current.HomeDirectory + ventrianImage.Folder + ventrianImage.FileName));
                                         
                                         imageStream.CopyTo(fileContent);
+                                        imageStream.Close();
                                         fileContent.Seek(0, SeekOrigin.Begin);
                                         byte[] myByteArray = new byte[fileContent.Length];
                                         fileContent.Read(myByteArray, 0, myByteArray.Length);
-                                        DotNetNuke.ComponentModel.ComponentBase<DotNetNuke.Services.FileSystem.IFileManager, DotNetNuke.Services.FileSystem.FileManager>.Instance.AddFile(folder, ventrianImage.FileName, imageStream, false);
+                                        DotNetNuke.ComponentModel.ComponentBase<DotNetNuke.Services.FileSystem.IFileManager, DotNetNuke.Services.FileSystem.FileManager>.Instance.AddFile(folder, ventrianImage.FileName, new MemoryStream(myByteArray), false);
                                         file = DotNetNuke.ComponentModel.ComponentBase<DotNetNuke.Services.FileSystem.IFileManager, DotNetNuke.Services.FileSystem.FileManager>.Instance.GetFile(folder, ventrianImage.FileName);
                                     }
                                     if (once)
@@ -691,12 +692,15 @@ namespace galdeno.Modules.ContentPro.Components
                         
 
                         co.EndDT = null;
-                        // Content is always written to portal 0, whatever pid is.
-                        co.PortalID = 0;
+                        co.PortalID = pid;
                         co.FieldSetID = bid;
                         co.Sort = 0;
-                        co.MetaDescription = post.MetaDescription;
-                        co.MetaKeywords = post.MetaKeywords;
+                        // LiveBlog posts carry no meta description or keywords.
+                        if (mod != "LiveBlog")
+                        {
+                            co.MetaDescription = post.MetaDescription;
+                            co.MetaKeywords = post.MetaKeywords;
+                        }
 
                         //Insert Elements
                         cont.CreateArticles(co);
@@ -757,9 +761,8 @@ namespace galdeno.Modules.ContentPro.Components
                                     target = req2 + post.Slug;
                                     source = target.Replace("postid", "id");
                                     string[] dots = source.Split('/');
-                                    // Index 6 of the split path is replaced with the new content
-                                    // id, so the path must split into at least seven parts.
-                                    dots[6] = "" + co.ContentID;
+                                    // The segment after "id" is replaced with the new content id.
+                                    dots[Array.IndexOf(dots, "id") + 1] = "" + co.ContentID;
                                     source = String.Join("/", dots);
 
 
@@ -798,7 +801,7 @@ namespace galdeno.Modules.ContentPro.Components
                         posts.Add(postid, newPId);
 
                         //Tags
-                        IEnumerable<SunBlog_Tag> Tags = ic.GetSunBlogPostTagsByPost(postid);
+                        IEnumerable<SunBlog_Tag> Tags = mod == "SunBlog" ? ic.GetSunBlogPostTagsByPost(postid) : new List<SunBlog_Tag>();
                         //"Common" Categories
                         ContentCategoriesController correlationCC = new ContentCategoriesController();
                         
@@ -830,7 +833,7 @@ namespace galdeno.Modules.ContentPro.Components
                             }
                             else
                             {
-                                totalCategories = ic.GetSunBlogPostCategoryByPost(post.PostID);
+                                totalCategories = ic.GetSunBlogPostCategoryByPost(post.EntryID);
                             }
                         }
 
@@ -959,9 +962,8 @@ namespace galdeno.Modules.ContentPro.Components
                                     }
                                     else
                                     {
-                                        // Convert.ToInt16 turns a missing entry (null) into 0, and
-                                        // the result must fit in a short.
-                                        comm.ParentID = Convert.ToInt16(comments[comment.ParentID]);
+                                        // Convert.ToInt32 turns a missing entry (null) into 0.
+                                        comm.ParentID = Convert.ToInt32(comments[comment.ParentID]);
                                         comm_cm.CreateComments(comm);
                                     }
 

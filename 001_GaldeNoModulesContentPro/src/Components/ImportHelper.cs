@@ -166,13 +166,13 @@ namespace galdeno.Modules.ContentPro.Components
 
                         if (nodeItems.Name == "wp:category_parent")
                         {
-                            if (nodeItems.GetAttribute("wp:category_parent") == "")
+                            if (nodeItems.InnerText == "")
                             {
                                 c.ParentID = 0;
                             }
                             else
                             {
-                                c.ParentID = Convert.ToInt16(nodeItems.InnerText);
+                                c.ParentID = new CategoriesController().GetTagsOrCategoriesByCatUrl(nodeItems.InnerText, false).Last().CatID;
                             }
                         }
                     }
@@ -275,7 +275,7 @@ namespace galdeno.Modules.ContentPro.Components
                     if (postTypeNode[0].InnerText == "post" && statusNode[0].InnerText == "publish")
                     {
                         //get article id
-                        wpMainID = Convert.ToInt16(postIDNode[0].InnerText);
+                        wpMainID = Convert.ToInt32(postIDNode[0].InnerText);
                         flagItis = true;
                         //get the article's pubDate
                         XmlNodeList pubDateNode = item.GetElementsByTagName("pubDate");
@@ -416,7 +416,7 @@ namespace galdeno.Modules.ContentPro.Components
 
                             if (ptypeNode[0].InnerText == "attachment")
                             {
-                                if (Convert.ToInt16(pIDNode[0].InnerText) == wpMainID || Convert.ToInt16(IDNode[0].InnerText) == fImage)
+                                if (Convert.ToInt32(pIDNode[0].InnerText) == wpMainID || Convert.ToInt32(IDNode[0].InnerText) == fImage)
                                 {
                                     XmlNodeList attlinkNode = itemrepeats.GetElementsByTagName("wp:attachment_url");
                                     new HtmlAgilityPack.HtmlDocument().LoadHtml(attlinkNode[0].InnerText);
@@ -442,6 +442,8 @@ namespace galdeno.Modules.ContentPro.Components
                                                 {
                                                     destinationFolder = FolderManager.Instance.GetFolder(PortalSettings.Current.PortalId, "wpimages");
                                                 }
+                                                else
+                                                    destinationFolder = FolderManager.Instance.AddFolder(PortalSettings.Current.PortalId, "wpimages");
 
                                                 IFileInfo file = FileManager.Instance.AddFile(destinationFolder, title + ext.ToString(), stream, false, false, "");
                                                 stream.Close();
@@ -482,7 +484,7 @@ namespace galdeno.Modules.ContentPro.Components
                         ContentController conCon2 = new ContentController();
                         conCon2.CreateArticles(article);
 
-                        int pID = 0;
+                        Hashtable pID = new Hashtable();
 
                         foreach (XmlElement comment in item.GetElementsByTagName("wp:comment"))
                         {
@@ -509,12 +511,12 @@ namespace galdeno.Modules.ContentPro.Components
                                     }
                                     else
                                     {
-                                        newComment.ParentID = pID;
+                                        newComment.ParentID = Convert.ToInt32(pID[comment.ChildNodes[10].InnerText]);
                                     }
                                     newComment.Title = "RE:" + article.Title;
                                     newComment.Website = comment.ChildNodes[3].InnerText;
                                     conComm.CreateComments(newComment);
-                                    pID = newComment.CommentID;
+                                    pID[comment.ChildNodes[0].InnerText] = newComment.CommentID;
                                 }
                             }
                         }
