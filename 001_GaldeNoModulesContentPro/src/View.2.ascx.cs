@@ -45,6 +45,7 @@ namespace galdeno.Modules.ContentPro
                 int i = 1;
                 int x = 11;
                 int y = 1;
+                int allPages = TotPages;
 
 
                 pnlList.Visible = true;
@@ -172,7 +173,7 @@ namespace galdeno.Modules.ContentPro
 
                                 if (!objView1.AbsoluteUrl)
                                 {
-                                    url = Helper.RelativeURL(TabId, PortalSettings, "p=" + p, catOrtag + cat_tag);
+                                    url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + p + "&" + catOrtag + cat_tag);
                                 }
                                 else
                                 {
@@ -224,11 +225,9 @@ namespace galdeno.Modules.ContentPro
 
                 HyperLink linkFirst = new HyperLink();
                 linkFirst.ID = "linkFirst";
-                // Both tests use the window end held in TotPages after the capping above, not the
-                // real page count.
-                if (TotPages > 9 && NPage > 9)
+                if (allPages > 9 && NPage > 9)
                 {
-                    if (NPage + 10 >= TotPages)
+                    if (NPage + 10 >= allPages)
                     {
                         linkFirst.Visible = false;
                     }
@@ -244,7 +243,7 @@ namespace galdeno.Modules.ContentPro
 
                 // With a capped window, the first-link jumps ten pages back to y. Otherwise it
                 // goes to page 1 with no p parameter.
-                if (TotPages > 10)
+                if (allPages > 10)
                 {
                     if (Request["cptag"] != null || Request["cpcat"] != null)
                     {
@@ -261,7 +260,7 @@ namespace galdeno.Modules.ContentPro
 
                         if (!objView1.AbsoluteUrl)
                         {
-                            url = Helper.RelativeURL(TabId, PortalSettings, "p=" + y, catOrtag + cat_tag);
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + y + "&" + catOrtag + cat_tag);
                         }
                         else
                         {
@@ -308,11 +307,11 @@ namespace galdeno.Modules.ContentPro
 
                         if (!objView1.AbsoluteUrl)
                         {
-                            url = Helper.RelativeURL(TabId, PortalSettings, "", "");
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", catOrtag + cat_tag);
                         }
                         else
                         {
-                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "");
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", catOrtag + cat_tag);
                         }
                     }
                     else if (Request["month"] != null || Request["year"] != null)
@@ -423,7 +422,7 @@ namespace galdeno.Modules.ContentPro
 
                             if (!objView1.AbsoluteUrl)
                             {
-                                url = Helper.RelativeURL(TabId, PortalSettings, "p=" + (NPage - 1), catOrtag + cat_tag);
+                                url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + (NPage - 1) + "&" + catOrtag + cat_tag);
                             }
                             else
                             {
@@ -575,7 +574,7 @@ namespace galdeno.Modules.ContentPro
 
                             if (!objView1.AbsoluteUrl)
                             {
-                                url = Helper.RelativeURL(TabId, PortalSettings, "p=" + (NPage - 1), catOrtag + cat_tag);
+                                url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + (NPage - 1) + "&" + catOrtag + cat_tag);
                             }
                             else
                             {
@@ -639,7 +638,7 @@ namespace galdeno.Modules.ContentPro
                         {
                             // On the last page the next-link would point at the current page, so
                             // it goes nowhere new.
-                            url = Helper.RelativeURL(TabId, PortalSettings, "p=" + NPage, catOrtag + cat_tag);
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + NPage + "&" + catOrtag + cat_tag);
                         }
                         else
                         {
@@ -688,7 +687,7 @@ namespace galdeno.Modules.ContentPro
 
                         if (!objView1.AbsoluteUrl)
                         {
-                            url = Helper.RelativeURL(TabId, PortalSettings, "p=" + (NPage + 1), catOrtag + cat_tag);
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + (NPage + 1) + "&" + catOrtag + cat_tag);
                         }
                         else
                         {
@@ -738,7 +737,7 @@ namespace galdeno.Modules.ContentPro
 
                         if (!objView1.AbsoluteUrl)
                         {
-                            url = Helper.RelativeURL(TabId, PortalSettings, "p=" + (NPage + 1), catOrtag + cat_tag);
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + (NPage + 1) + "&" + catOrtag + cat_tag);
                         }
                         else
                         {
@@ -779,11 +778,11 @@ namespace galdeno.Modules.ContentPro
                 HyperLink linkLast = new HyperLink();
                 linkLast.ID = "linkLast";
 
-                // The last-link is hidden once the current page is within ten of the window end.
+                // The last-link is hidden once the current page is within ten of the last page.
                 // Otherwise it shows "..." when the list is capped, or ">|" when all pages fit.
-                if (TotPages > 9)
+                if (allPages > 9)
                 {
-                    if (NPage + 10 >= TotPages)
+                    if (NPage + 10 >= allPages)
                     {
                         linkLast.Visible = false;
                     }
@@ -799,7 +798,7 @@ namespace galdeno.Modules.ContentPro
 
                 // With a capped window the last-link jumps to x, which is ten ahead or the real
                 // last page. Otherwise it jumps to the window end.
-                if (TotPages > 10)
+                if (allPages > 10)
                 {
                     if (Request["cptag"] != null || Request["cpcat"] != null)
                     {
@@ -816,7 +815,7 @@ namespace galdeno.Modules.ContentPro
 
                         if (!objView1.AbsoluteUrl)
                         {
-                            url = Helper.RelativeURL(TabId, PortalSettings, "p=" + x, catOrtag + cat_tag);
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + x + "&" + catOrtag + cat_tag);
                         }
                         else
                         {
@@ -863,7 +862,7 @@ namespace galdeno.Modules.ContentPro
 
                         if (!objView1.AbsoluteUrl)
                         {
-                            url = Helper.RelativeURL(TabId, PortalSettings, "p="+TotPages, catOrtag + cat_tag);
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + TotPages + "&" + catOrtag + cat_tag);
                         }
                         else
                         {

@@ -95,7 +95,7 @@ namespace galdeno.Modules.ContentPro
 
             int id = 0;
 
-            if (Request["id"] != null)
+            if (Request["id"] != null && Request["modid"] == ModuleId.ToString())
             {
                 if (!int.TryParse(Request["id"], out id))
                 {
@@ -134,7 +134,7 @@ namespace galdeno.Modules.ContentPro
                     {
                         objU = objUser.UserID;
                     }
-                    img.ImageUrl = "~/profilepic.ashx?userId=" + objU + "&amp;w=75";
+                    img.ImageUrl = "~/profilepic.ashx?userId=" + objU + "&w=75";
 
                     #region Open <div>
                     if (objC.ParentID != -1)
@@ -291,7 +291,7 @@ namespace galdeno.Modules.ContentPro
 
             CommentsController c = new CommentsController();
 
-            if (!string.IsNullOrEmpty(Request["id"]))
+            if (!string.IsNullOrEmpty(Request["id"]) && Request["modid"] == ModuleId.ToString())
             {
                 objComments.ContentID = Convert.ToInt32(Request["id"]);
                 CID.Value = Request["id"];

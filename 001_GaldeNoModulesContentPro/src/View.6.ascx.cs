@@ -59,7 +59,7 @@ namespace galdeno.Modules.ContentPro
             {
                 if (objView1.AllowComments)
                 {
-                    CID.Value = objView1.ContentID.ToString();
+                    CID.Value = i.ToString();
                     pnlComments.Visible = true;
                     ShowComments();
                 }
@@ -83,9 +83,8 @@ namespace galdeno.Modules.ContentPro
                 }
                 var ctlMetadataField = new MetadataFieldsController();
                 var ctlMetadata = new MetadataController();
-                // The article is rendered only inside its date window. A null EndDT passes both
-                // tests, so an article with no end date is shown whatever its start date.
-                if ((objContent.StartDT <= DateTime.Now || objContent.EndDT == null) &&
+                // The article is rendered only inside its date window; a null date leaves that side open.
+                if ((objContent.StartDT <= DateTime.Now || objContent.StartDT == null) &&
                     (objContent.EndDT >= DateTime.Now || objContent.EndDT == null))
                 {
                     string path = Utilities.getPath(templatename);
@@ -103,6 +102,7 @@ namespace galdeno.Modules.ContentPro
                     string metavalue = "";
                     foreach (Field Field in itemArray)
                     {
+                        metavalue = "";
                         // RazorData holds flat pairs: an even index is a field ID as a string and
                         // the next index is its value, so the loop steps by two and reads ref_q +
                         // 1.

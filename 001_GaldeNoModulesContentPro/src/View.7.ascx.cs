@@ -68,7 +68,7 @@ namespace galdeno.Modules.ContentPro
                 numberItems = 0;
             }
 
-            objArticleLinks = GetListOfArticles(objView1, numberItems, numArticles, Request["cptag"], Request["cpcat"], Request["month"], Request["year"], intModuleID, Request["groupid"]);
+            objArticleLinks = GetListOfArticles(objView1, numberItems, numberItems, Request["cptag"], Request["cpcat"], Request["month"], Request["year"], intModuleID, Request["groupid"]);
             numRows = 0;
             iNumArticles = 0;
 
@@ -117,7 +117,7 @@ namespace galdeno.Modules.ContentPro
 
             // A page whose start index lies beyond the number of articles found goes to Do404; an
             // index equal to the count still gets through and the loop below then adds no items.
-            if (iPageNumber > objArticleLinks.Count())
+            if (objArticleLinks != null && iPageNumber > objArticleLinks.Count())
             {
                 Do404();
             }

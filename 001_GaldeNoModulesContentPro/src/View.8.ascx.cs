@@ -115,7 +115,7 @@ namespace galdeno.Modules.ContentPro
                 Comments SingleComment;
 
                 SingleComment = CommentsController.GetCommentsN(Convert.ToInt32(H_ID.Value));
-                SingleComment.Comment = EditCommentArea.InnerText;
+                SingleComment.Comment = CommentAreaLogged.InnerText;
                 SingleComment.LastModifiedByUser = UserController.GetCurrentUserInfo().UserID;
                 SingleComment.LastModifiedOnDate = DateTime.Now;
                 EditCommentArea.InnerText = SingleComment.Comment;
@@ -203,7 +203,7 @@ namespace galdeno.Modules.ContentPro
                     CurrentTag = CategoriesController.GetCategoryByID(ContentCategory.CatID);
                     if (CurrentTag != null)
                     {
-                        CurrentTag.TagUrl = Globals.NavigateURL(TabID, false, PortalSettings, "", "", "", new string[] { "cptag=" + CurrentTag.CatUrl });
+                        CurrentTag.TagUrl = Globals.NavigateURL(TabID, false, PortalSettings, "", "", "", new string[] { "cpcat=" + CurrentTag.CatUrl });
                         RazorCategoryList.Add(CurrentTag);
                     }
                 }

@@ -179,7 +179,9 @@ namespace galdeno.Modules.ContentPro
                     if (objView1.ModuleID == ModuleId) 
                     {
                         ContentData objOny = objContent.GetArticlesd(Convert.ToInt32(Req["id"]));
-                        if (objOny.FieldSetID == objView1.ListFieldSetID)
+                        if (objOny == null)
+                            Do404();
+                        else if (objOny.FieldSetID == objView1.ListFieldSetID)
                             ArticleWithListTogether(objView1, objOny);
                         else
                             Listing(objView1);
