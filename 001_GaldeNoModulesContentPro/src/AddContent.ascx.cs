@@ -650,12 +650,12 @@ namespace galdeno.Modules.ContentPro
                                 case 10:
                                     {
                                         CheckBoxList cbc = (CheckBoxList)control;
-                                        string[] cbcSplit = fieldData.Split('|');
+                                        string[] cbcSplit = fieldData.Split(',');
                                         foreach (ListItem li in cbc.Items)
                                         {
                                             for (int ii = 0; ii < cbcSplit.Count(); ii++)
                                             {
-                                                if (cbcSplit[ii] == li.Text)
+                                                if (cbcSplit[ii] == li.Value)
                                                 { li.Selected = true; }
                                             }
                                         }
@@ -735,6 +735,8 @@ namespace galdeno.Modules.ContentPro
         /// </summary>
         protected void BAddArt_Click(object sender, EventArgs e)
         {
+            // The "psForm" validators (title and required fields) refuse the save.
+            if (!Page.IsValid) return;
             try
             {
                 int contentId=0;
@@ -1093,7 +1095,7 @@ namespace galdeno.Modules.ContentPro
                         CatID.CatID = Convert.ToInt32(Nodes[c2]);
                         ccc.CreateContentCategory(CatID);
                     }
-                    MyGlobals.FSet = contentId;
+                    MyGlobals.FSet = d.FieldSetID;
                 }
                 else
                 {
@@ -1108,12 +1110,8 @@ namespace galdeno.Modules.ContentPro
                         csgc.CreateSocialGroup(csgd);
                     }
 
-                    // A new item's ID is not returned by CreateArticles, so it is looked up by URL
-                    // name and creation date; if several match, the last one wins.
-                    foreach (ContentData dataContent  in dc.GetArticlesByUrl(txtUrlName.Text,d.CreatedDT))
-                    {
-                        artId = dataContent.ContentID;
-                    }                    
+                    // CreateArticles wrote the new item's ID back into d.
+                    artId = d.ContentID;
                     //Adding the tags
                     foreach (ListItem li in DDtags.Items)
                     {

@@ -34,7 +34,7 @@ namespace galdeno.Modules.ContentPro
 
             string FieldID = Request["FieldID"];
             FieldOptionsController fo = new FieldOptionsController();
-            if (fo.GetFieldOptions().Count() != 0)
+            if (fo.GetFieldOptionsByField(Convert.ToInt16(FieldID)).Count() != 0)
             {
                 DGFieldOptions.DataSource = fo.GetFieldOptionsByField(Convert.ToInt16(FieldID));
                 DGFieldOptions.DataBind();

@@ -278,11 +278,12 @@ namespace galdeno.Modules.ContentPro
             }
 
             // In single-article mode DDSelectFSet picks the article's content set, not a list
-            // field set, so it is not copied into ListFieldSetID.
+            // field set, so ListFieldSetID is cleared (loadArticle reads null as single article).
             if (DDSelectFSet.SelectedValue != "" && ArticleMode.Checked == false)
             {
                 objView.ListFieldSetID = Convert.ToInt32(DDSelectFSet.SelectedValue);
             }
+            else if (ArticleMode.Checked) objView.ListFieldSetID = null;
 
             FieldSetController objFieldsetController = new FieldSetController();
             // Category/tag and archive views mark themselves by pointing ListFieldSetID at the
@@ -569,11 +570,8 @@ namespace galdeno.Modules.ContentPro
             DDSelectTemplate.DataTextField = "TemplateName";
             DDSelectTemplate.DataValueField = "TemplateID";
             ListItem objDDListDefaultValue2 = new ListItem(Localization.GetString("Please Select", LocalResourceFile), "0");
-            // Items inserted before DataBind are discarded when DataBind repopulates the list,
-            // since AppendDataBoundItems is not set on this list. So this list gets no
-            // placeholder.
-            DDSelectTemplate.Items.Insert(0, objDDListDefaultValue);
             DDSelectTemplate.DataBind();
+            DDSelectTemplate.Items.Insert(0, objDDListDefaultValue2);
 
             SelectTemplatelbl.Text = Localization.GetString("SelectTemplate", LocalResourceFile);
 
@@ -613,9 +611,8 @@ namespace galdeno.Modules.ContentPro
             DDSelectTemplate.DataValueField = "TemplateID";
             DDSelectTemplate.DataBind();
             ListItem objDDSelectTemplate = new ListItem(Localization.GetString("PleaseSelect", LocalResourceFile), "0");
-            // The placeholder is inserted after DataBind here, so it survives. It reuses the
-            // field-set list's default item.
-            DDSelectTemplate.Items.Insert(0, objDDListDefaultValue);
+            // The placeholder is inserted after DataBind here, so it survives.
+            DDSelectTemplate.Items.Insert(0, objDDSelectTemplate);
             SelectTemplatelbl.Text = Localization.GetString("SelectTempList", LocalResourceFile);
 
             NumberOfArticles.Visible = true;
@@ -779,9 +776,6 @@ namespace galdeno.Modules.ContentPro
                 }
                 DivNumRelated.Visible = DivRelated.Visible = true;
 
-                // TemplateID is assigned as the content-set list's value. If no item has that
-                // value, ASP.NET raises an exception when the list is rendered or bound.
-                DDFSetDyn.SelectedValue = objView.TemplateID.ToString();
                 // Dynamic templates are type 2 for the view's content set, the same type the
                 // dynamic handler loads.
                 DDTemplateDyn.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(objFieldSet.FieldSetID, 2);
@@ -913,7 +907,7 @@ namespace galdeno.Modules.ContentPro
                     ListItem objDDSelectTemplate = new ListItem(Localization.GetString("PleaseSelect", LocalResourceFile), "0");
                     // Inserting the default before this point would be lost, but here it follows
                     // DataBind, so the placeholder (value "0") stays in the list.
-                    DDSelectTemplate.Items.Insert(0, objDDListDefaultValue);
+                    DDSelectTemplate.Items.Insert(0, objDDSelectTemplate);
 
                     if (DDSelectTemplate.Items.FindByValue(objView.TemplateID.ToString()) != null)
                     {
@@ -1067,10 +1061,7 @@ namespace galdeno.Modules.ContentPro
                         DDSelectFSet.DataTextField = "FieldSetName";
                         DDSelectFSet.DataValueField = "FieldSetID";
                         DDSelectFSet.DataBind();
-                        // This placeholder's value equals its text, not "0".
-                        // DDSelectFSet_SelectedIndexChanged then treats it as a real choice, and
-                        // Convert.ToInt32 throws on it.
-                        DDSelectFSet.Items.Insert(0, "Please select a content set");
+                        DDSelectFSet.Items.Insert(0, new ListItem("Please select a content set", "0"));
                         if (DDSelectFSet.Items.FindByValue(objView.CategoryTagFSet.ToString()) != null)
                         {
                             DDSelectFSet.SelectedValue = objView.CategoryTagFSet.ToString();
@@ -1181,7 +1172,7 @@ namespace galdeno.Modules.ContentPro
                         DDSelectTemplate.DataValueField = "TemplateID";
                         DDSelectTemplate.DataBind();
                         ListItem objDDSelectTemplate = new ListItem(Localization.GetString("PleaseSelect", LocalResourceFile), "0");
-                        DDSelectTemplate.Items.Insert(0, objDDListDefaultValue);
+                        DDSelectTemplate.Items.Insert(0, objDDSelectTemplate);
 
                         DDSelectTemplate.ClearSelection();
                         if (DDSelectTemplate.Items.FindByValue(objView.TemplateID.ToString()) != null)
@@ -1621,9 +1612,7 @@ namespace galdeno.Modules.ContentPro
         protected void DDSelectFSet_SelectedIndexChanged(object sender, EventArgs e)
         {
 
-            // "0" is the placeholder value, so choosing it only hides the article picker. The
-            // "Please select a content set" placeholder has no such value and falls through to
-            // Convert.ToInt32.
+            // "0" is the placeholder value, so choosing it only hides the article picker.
             if(DDSelectFSet.SelectedValue != "0"){
             BFinish.Visible = true;
             BFinish.Text = Localization.GetString("BFinish", LocalResourceFile);
@@ -1754,7 +1743,7 @@ namespace galdeno.Modules.ContentPro
             DDSelectFSet.DataTextField = "FieldSetName";
             DDSelectFSet.DataValueField = "FieldSetID";
             DDSelectFSet.DataBind();
-            DDSelectFSet.Items.Insert(0, "Please select a content set");
+            DDSelectFSet.Items.Insert(0, new ListItem("Please select a content set", "0"));
             // The template picker stays hidden until a content set is chosen in
             // DDSelectFSet_SelectedIndexChanged.
             DDSelectTemplateDiv.Visible = false;
@@ -1789,13 +1778,12 @@ namespace galdeno.Modules.ContentPro
             DDSelectFSet.DataTextField = "FieldSetName";
             DDSelectFSet.DataValueField = "FieldSetID";
             DDSelectFSet.DataBind();
-            DDSelectFSet.Items.Insert(0, "Please select a content set");
+            DDSelectFSet.Items.Insert(0, new ListItem("Please select a content set", "0"));
             DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(objFieldSetContoller.GetFieldSetAdminName(3).FieldSetID, 4);
             DDSelectTemplate.DataTextField = "TemplateName";
             DDSelectTemplate.DataValueField = "TemplateID";
-            // Inserted before DataBind, so this placeholder is discarded when the list binds.
-            DDSelectTemplate.Items.Insert(0, "Please select a template");
             DDSelectTemplate.DataBind();
+            DDSelectTemplate.Items.Insert(0, new ListItem("Please select a template", "0"));
         }
         #endregion
         #region Radio Buttons

@@ -284,10 +284,10 @@ namespace galdeno.Modules.ContentPro
             galdeno.Modules.ContentPro.Components.CategoriesController cs = new galdeno.Modules.ContentPro.Components.CategoriesController();
             galdeno.Modules.ContentPro.Components.Categories c = new galdeno.Modules.ContentPro.Components.Categories();
             c.CatName = txtCategoryName.Text;
-            // "None" marks a top-level category, and ParentID -1 means it has no parent.
+            // "None" marks a top-level category, and ParentID 0 means it has no parent.
             if (DDAddCategory.SelectedValue == "None")
             {
-                c.ParentID = -1;
+                c.ParentID = 0;
             }
             else
             {
@@ -795,8 +795,7 @@ namespace galdeno.Modules.ContentPro
             galdeno.Modules.ContentPro.Components.Field field = new galdeno.Modules.ContentPro.Components.Field();
             galdeno.Modules.ContentPro.Components.FieldSet f = new galdeno.Modules.ContentPro.Components.FieldSet();
             galdeno.Modules.ContentPro.Components.FieldSet f1 = new galdeno.Modules.ContentPro.Components.FieldSet();
-            // Article, News and Event all use the name "FieldSet Default". News and Event find
-            // their set by that name, so they can also pick up an earlier set with the same name.
+            // Article, News and Event all use the name "FieldSet Default".
             f.FieldSetName = "FieldSet Default";
 
             f.FSetTypeID = 1;
@@ -841,16 +840,14 @@ namespace galdeno.Modules.ContentPro
             {
                 field.FieldName = names[i];
                 field.TypeID = Convert.ToInt16(types[i]);
-                // With several sets named "FieldSet Default", the last one returned receives the
-                // fields. With none, FieldSetID keeps its value from the previous pass, or its
-                // default on the first pass.
-                foreach (galdeno.Modules.ContentPro.Components.FieldSet f1 in fieldsetController.GetFieldSetByName(f.FieldSetName))
+                // GetFieldSetByName filters on FieldSetID, so the new set is found by the id
+                // CreateFieldSet left on f.
+                foreach (galdeno.Modules.ContentPro.Components.FieldSet f1 in fieldsetController.GetFieldSetByName(f.FieldSetID.ToString()))
                 {
                     field.FieldSetID = f1.FieldSetID;
                     H_FSet.Value = f1.FieldSetID.ToString();
                     hdnFieldSetId.Value = f1.FieldSetID.ToString();
-                    // The hidden type set here is "New".
-                    hdnType.Value = "New";
+                    hdnType.Value = "News";
                 }
                 field.Sort = 0;
                 field.Required = false;
@@ -877,7 +874,7 @@ namespace galdeno.Modules.ContentPro
             {
                 field.FieldName = names[i];
                 field.TypeID = Convert.ToInt16(types[i]);
-                foreach (galdeno.Modules.ContentPro.Components.FieldSet f1 in fieldsetController.GetFieldSetByName(f.FieldSetName))
+                foreach (galdeno.Modules.ContentPro.Components.FieldSet f1 in fieldsetController.GetFieldSetByName(f.FieldSetID.ToString()))
                 {
                     field.FieldSetID = f1.FieldSetID;
                     H_FSet.Value = f1.FieldSetID.ToString();

@@ -29,7 +29,7 @@ namespace galdeno.Modules.ContentPro
         public static string Location = PortalController.GetCurrentPortalSettings().HomeDirectoryMapPath.ToString();
         /// <summary>
         /// Relative folder name appended to the portal home directory. Page_Load and
-        /// LoadStepDesignTemplate join it to Location, so Location has to end in a separator for
+        /// getPath join it to Location, so Location has to end in a separator for
         /// the joined path to land inside the home directory.
         /// </summary>
         public const string Folder = "ContentProTemplates/";
@@ -175,10 +175,7 @@ namespace galdeno.Modules.ContentPro
             // perform the update
             objTemplatesController.DeleteTemplate(intTemplateID);
             Utilities.FirstTime(TabModuleId);
-            // The path joins the home directory with the bare name, not
-            // "ContentProTemplates\\_Name.cshtml". The file deleted here is therefore not the one
-            // CreateTemplateFile wrote. The folder check stops a name with ".." from deleting
-            // outside the home directory.
+            // The folder check stops a name with ".." from deleting outside the home directory.
             if (IsInFolder(path, Location))
             {
                 File.Delete(path);
@@ -349,9 +346,8 @@ namespace galdeno.Modules.ContentPro
             Urllbl.Text = Localization.GetString("Urllbl", LocalResourceFile);
             UrlExplain.Text = Localization.GetString("UrlExplain", LocalResourceFile);
             Helplbl.Text = Localization.GetString("Helplbl", LocalResourceFile);
-            //update location
-            Location = PortalController.GetCurrentPortalSettings().HomeDirectory.ToString();
-            string pathName = Location + Folder;
+            // The virtual folder, for MapPath; the shared Location keeps the physical path.
+            string pathName = PortalController.GetCurrentPortalSettings().HomeDirectory + Folder;
             HelpCTemplateLocationlbl.Text = pathName + "_" + objTemplate.TemplateName + ".cshtml";
             HelpCTemplatelbl.Text = objTemplate.TemplateName;
             // This must match the "_Name.cshtml" form written by CreateTemplateFile and
@@ -543,10 +539,9 @@ namespace galdeno.Modules.ContentPro
         // Get Default Created so won't lose bits
         public string getPath(string name)
         {
-            // This uses the physical home directory, with no templates folder or "_" and ".cshtml"
-            // added.
+            // The file CreateTemplateFile wrote: "_" + name + ".cshtml" in the templates folder.
             Location = PortalController.GetCurrentPortalSettings().HomeDirectoryMapPath.ToString();
-            string pathName = Location + name;
+            string pathName = Location + Folder + "_" + name + ".cshtml";
             return pathName;
         }
 
@@ -572,8 +567,7 @@ namespace galdeno.Modules.ContentPro
             // IsInFolder check below limits where the file lands.
             string cleanName = Regex.Replace(name, @"[?:\/*""<>|]", "");
             // This assigns the shared static Location field, which every request in the
-            // application domain sees. It uses the physical home directory path, while
-            // LoadStepDesignTemplate sets the same field to the virtual path.
+            // application domain sees: the physical home directory path.
             Location = PortalController.GetCurrentPortalSettings().HomeDirectoryMapPath.ToString();
             string pathName = Location + "ContentProTemplates\\" + name;            
             // This rejects names that resolve outside the templates folder before any file is

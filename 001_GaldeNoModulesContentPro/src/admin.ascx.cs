@@ -386,7 +386,8 @@ namespace galdeno.Modules.ContentPro
         // H_Content was filled by DGArticle_RowCommand from the chosen row.
         ContentData CD = CC.GetArticlesAct(Convert.ToInt32(H_Content.Value));
 
-        ContentData CD1 = new ContentData();
+        // The stored row is updated, so title, sort, metadata and links are kept.
+        ContentData CD1 = CD;
         // MyGlobals.FSet remembers the current set. ActiveC_CheckedChanged falls back to it when
         // H_ID is empty, and BCategories_Click filters by it.
         MyGlobals.FSet = CD.FieldSetID;
@@ -399,7 +400,7 @@ namespace galdeno.Modules.ContentPro
         CD1.PortalID = CD.PortalID;
         CD1.CreatedDT = CD.CreatedDT;
         CD1.CreatedBy = CD.CreatedBy;
-        CD1.LastModifiedBy = PortalController.GetCurrentPortalSettings().LastModifiedByUserID;
+        CD1.LastModifiedBy = UserInfo.UserID;
         CD1.LastModifiedDT = DateTime.Now;
         CD1.FieldSetID = CD.FieldSetID;
         CD1.Url = CD.Url;
@@ -503,10 +504,10 @@ namespace galdeno.Modules.ContentPro
     protected void DGArticle_RowCommand(object source, GridViewCommandEventArgs e)
     {
 
-        // Only row commands with an integer row index set H_Content. Edit, Delete and Update run
-        // before DGArticle_EditCommand, DGArticle_DeleteCommand and DGArticle_UpdatingCommand. Any
-        // other command leaves the previous content id in place.
-        if ((e.CommandName == "Edit") || (e.CommandName == "Delete") || (e.CommandName == "Update"))
+        // Only row commands with an integer row index set H_Content. Edit, Delete, Update and Cancel
+        // run before DGArticle_EditCommand, DGArticle_DeleteCommand, DGArticle_UpdatingCommand and
+        // DGArticle_CancelCommand. Any other command leaves the previous content id in place.
+        if ((e.CommandName == "Edit") || (e.CommandName == "Delete") || (e.CommandName == "Update") || (e.CommandName == "Cancel"))
         {
             int RowIndex = int.Parse(e.CommandArgument.ToString());
             int key = (int)DGArt.DataKeys[RowIndex].Value;
@@ -1326,7 +1327,7 @@ namespace galdeno.Modules.ContentPro
             DGArt.DataBind();
 
             ActiveC.Checked = true;
-            hdnShowInactive.Value = "true";
+            hdnShowInactive.Value = "false";
 
         }
         else
@@ -1347,7 +1348,7 @@ namespace galdeno.Modules.ContentPro
             DGArt.DataBind();
 
             ActiveC.Checked = false;
-            hdnShowInactive.Value = "false";
+            hdnShowInactive.Value = "true";
 
         }
     }
@@ -1453,7 +1454,7 @@ namespace galdeno.Modules.ContentPro
         CD.PortalID = CD1.PortalID;
         CD.CreatedDT = CD1.CreatedDT;
         CD.CreatedBy = CD1.CreatedBy;
-        CD.LastModifiedBy = PortalController.GetCurrentPortalSettings().LastModifiedByUserID;
+        CD.LastModifiedBy = UserInfo.UserID;
         CD.LastModifiedDT = DateTime.Now;
         CD.FieldSetID = Convert.ToInt32(H_ID.Value);
 
@@ -1486,18 +1487,15 @@ namespace galdeno.Modules.ContentPro
     {
         FieldSetController FSC = new FieldSetController();
 
+        DataGrid1.PageIndex = e.NewPageIndex;
         DataGrid1.DataSource = FSC.GetFieldSet();
         DataGrid1.DataBind();
     }
 
     protected void DGDesign_PageIndexChanged(object source, GridViewPageEventArgs e)
     {
-
-        FieldSetController FSC = new FieldSetController();
-
-        DataGrid1.DataSource = FSC.GetFieldSet();
-        DataGrid1.DataBind();
-
+        DGDesign.PageIndex = e.NewPageIndex;
+        LoadStepDesign();
     }
     #endregion
 
@@ -1687,6 +1685,9 @@ namespace galdeno.Modules.ContentPro
     {
 
         string result = "";
+        // One table collects the CatID of every selected category for the category filter.
+        DataTable table = new DataTable();
+        table.Columns.Add("CatID", typeof(int));
 
         foreach (ListItem item in DDCategories.Items)
         {
@@ -1694,19 +1695,16 @@ namespace galdeno.Modules.ContentPro
             {
                 // "\\n" adds a literal backslash and n, two characters, not a line break.
                 result += item.Text + " " + item.Value + "\\n";
-                // Single-row table carrying one CatID for the category filter.
-                DataTable table = new DataTable();
-                table.Columns.Add("CatID", typeof(int));
                 table.Rows.Add(item.Value);
 
                 ContentController CC = new ContentController();
 
                 // The grid is rebound for each selected category, so after the loop it shows the
-                // result for the last selected one.
+                // result for all the selected ones.
                 DGArt.DataSource = null;
                 DGArt.DataBind();
 
-                DGArt.DataSource = CC.GetContentByCategorySortSP(true, -1, table, -1, MyGlobals.FSet, 1,-1,0);
+                DGArt.DataSource = CC.GetContentByCategorySortSP(true, -1, table, -1, Convert.ToInt32(H_ID.Value), 1,-1,0);
                 DGArt.Columns[0].Visible = true;
                 DGArt.DataBind();
             }
