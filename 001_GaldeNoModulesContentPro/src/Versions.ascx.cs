@@ -197,8 +197,6 @@ namespace GaldeNo.Modules.ContentPro
             Version ActVersion = c.GetVersionsByID(versionId);
                 Version NewVersion = new Version();
 
-                ActData = MatchContentVersion(ActData, ActVersion, contentId);
-
                 NewVersion = Helper.MatchVersionContent(NewVersion, ActData);
 
             //Check that the version count is not the max version
