@@ -17,7 +17,7 @@
         <asp:TextBox ID="Commentstxt" runat="server" />
         <asp:Button ID="BSearchComment" runat="server" CausesValidation="false" OnClick="BSearchComment_Click" />
     </div>
-    <asp:GridView ID="DGModerateComment" runat="server" AutoGenerateColumns="false" DataKeyNames="CommentID"
+    <asp:GridView ID="DGModerateComment" runat="server" AutoGenerateColumns="false" DataKeyNames="CommentID" AllowPaging="true"
         OnRowCommand="DataGrid1_ItemCommand" OnRowEditing="Grid_DesignCommand" OnRowDeleting="Grid_DeleteCommand"
         OnPageIndexChanging="DataGrid1_PageIndexChanged">
         <Columns>

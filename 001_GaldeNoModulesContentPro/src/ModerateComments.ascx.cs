@@ -93,6 +93,7 @@ namespace GaldeNo.Modules.ContentPro
 
         protected void DataGrid1_ItemCommand(object source, GridViewCommandEventArgs e)
         {
+            if (e.CommandName == "Page") return;
             int index = int.Parse(e.CommandArgument.ToString());
             int comID = (int)DGModerateComment.DataKeys[index].Value;
             H_ID.Value = Convert.ToString(comID);
@@ -101,14 +102,15 @@ namespace GaldeNo.Modules.ContentPro
         protected void DataGrid1_PageIndexChanged(object source, GridViewPageEventArgs e)
         {
             CommentsController cc = new CommentsController();
-            DGModerateComment.DataSource = cc.GetAllCommentsOrderedByDateNotDeleted();
+            DGModerateComment.PageIndex = e.NewPageIndex;
+            DGModerateComment.DataSource = cc.GetFilterComments(Convert.ToInt32(H_FSet.Value), DDTitleComments.SelectedIndex, Commentstxt.Text);
             DGModerateComment.DataBind();
         }
 
         protected void CheckBox1_CheckedChanged(object sender, EventArgs e)
         {
             CheckBox cb = (CheckBox)sender;
-            int comID = Convert.ToInt16(cb.Text);
+            int comID = Convert.ToInt32(cb.Text);
             CommentsController cc = new CommentsController();
             Comments c = cc.GetCommentsN(comID);
             if (cb.Checked)
@@ -157,9 +159,9 @@ namespace GaldeNo.Modules.ContentPro
             try
             {
                 CommentsController cc = new CommentsController();
-                DGModerateComment.DataSource = "";
+                DGModerateComment.DataSource = null;
                 DGModerateComment.DataBind();
-                int FSet = Convert.ToInt16(H_FSet.Value);
+                int FSet = Convert.ToInt32(H_FSet.Value);
                 DGModerateComment.DataSource = cc.GetFilterComments(FSet, DDTitleComments.SelectedIndex, Commentstxt.Text.ToString());
                 DGModerateComment.DataBind();
                 FieldSetController fc = new FieldSetController();
@@ -181,7 +183,7 @@ namespace GaldeNo.Modules.ContentPro
         {
             H_FSet.Value = DDFieldSetComments.SelectedValue;
             CommentsController cc = new CommentsController();
-            int FSet = Convert.ToInt16(H_FSet.Value);
+            int FSet = Convert.ToInt32(H_FSet.Value);
             DGModerateComment.DataSource = cc.GetFilterComments(FSet, DDTitleComments.SelectedIndex, Commentstxt.Text.ToString());
             DGModerateComment.DataBind();
         }
