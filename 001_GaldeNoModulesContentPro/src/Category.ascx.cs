@@ -481,12 +481,7 @@ namespace galdeno.Modules.ContentPro
             ContentCategoriesController ctrl = new ContentCategoriesController();
             CategoriesController c = new CategoriesController();
             Categories cat = new Categories();
-            // The record to delete is found by the name in the text box, not by hndCatID; with
-            // duplicate names only the first match is removed, and no match makes cat null.
-            if (DDTagCat.SelectedValue == "Categories")
-                cat = c.GetCategoriesIDName(txtAdd.Text).FirstOrDefault();
-            else
-                cat = c.GetCategoriestagIDName(txtAdd.Text).FirstOrDefault();
+            cat = c.GetCategoriesN(Convert.ToInt32(hndCatID.Value));
 
             // Content links are removed before the category itself so no link points at a deleted
             // row.
@@ -584,6 +579,7 @@ namespace galdeno.Modules.ContentPro
 
         private void ClearFormValues()
         {
+            hndCatID.Value = "0";
             txtAdd.Text = "";
             CatUrltxt.Text = "";
             txtCatDescription.Text = "";
