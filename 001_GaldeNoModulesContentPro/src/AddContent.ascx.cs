@@ -735,8 +735,6 @@ namespace galdeno.Modules.ContentPro
         /// </summary>
         protected void BAddArt_Click(object sender, EventArgs e)
         {
-            // The "psForm" validators (title and required fields) refuse the save.
-            if (!Page.IsValid) return;
             try
             {
                 int contentId=0;

@@ -134,12 +134,21 @@ namespace GaldeNoModules.Tests
         }
 
         [Fact]
-        public void EmptyRequiredFieldIsRefused()
+        public void EmptyRequiredFieldIsRefusedByItsValidatorInTheBrowser()
         {
             var set = NewSet(2);
-            Open("AddContent", "&FieldSetID=" + set.FieldSetID);
-            Post("ctr1_AddContent$BAddArt", "", "ctr1_AddContent$Titletxt", "No model");
-            Assert.Contains("This field is required.", site.Html);
+            using (var browser = new Browser())
+            {
+                browser.Open(Site.Root + "/Login.aspx");
+                browser.Eval("document.getElementById('txtUsername').value = 'admin'; document.getElementById('txtPassword').value = 'admin123'; " +
+                             "document.getElementById('cmdLogin').click()");
+                System.Threading.Thread.Sleep(1500);
+                browser.Open(Site.Root + "/Default.aspx?tabid=1&mid=1&ctl=AddContent&FieldSetID=" + set.FieldSetID);
+                browser.Eval("document.getElementById('ctr1_AddContent_Titletxt').value = 'No model'; document.getElementById('ctr1_AddContent_BAddArt').click()");
+                System.Threading.Thread.Sleep(1500);
+                Assert.Equal("true", browser.Eval("Array.prototype.some.call(document.querySelectorAll('span'), function (s) { " +
+                    "return s.textContent == 'This field is required.' && getComputedStyle(s).display != 'none' && getComputedStyle(s).visibility != 'hidden'; })"));
+            }
             Assert.Equal(0L, Db("SELECT COUNT(*) FROM ContentPro_Content WHERE FieldSetID = @0", set.FieldSetID));
         }
 
