@@ -24,11 +24,12 @@ Public Class DuplicateRules
     End Function
 
     ''' <summary>
-    ''' This does not create a missing file. It returns Nothing when the file is missing or cannot
-    ''' be parsed.
+    ''' A missing file is first filled with the default duplicate rules. It returns Nothing when the
+    ''' file cannot be parsed.
     ''' </summary>
     Public Function LoadXmlDoc() As XmlDocument
 
+        If System.IO.File.Exists(strXMLPath) = False Then CreateRegExXMLFile(strXMLPath)
         'load xmlDoc
         Dim objXMLDoc As New XmlDocument
         Try
@@ -58,7 +59,7 @@ Public Class DuplicateRules
         Dim arrValues As New System.Collections.ArrayList
 
         'get all entries
-        Dim root As XmlNode = oXmlDocument.SelectSingleNode("//duplicatePatterns")
+        Dim root As XmlNode = oXmlDocument.SelectSingleNode("//dupPatterns")
         If root IsNot Nothing Then
             For Each child As XmlNode In root.ChildNodes
                 If child IsNot Nothing Then

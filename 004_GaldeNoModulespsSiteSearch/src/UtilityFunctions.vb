@@ -19,10 +19,9 @@ Public Class UtilityFunctions
         Dim objPortalSettingsController As New PortalController
         Dim objportalSettings As PortalInfo = objPortalSettingsController.GetPortal(PortalId)
         Dim folderInfo As FolderInfo
-        folderInfo = FolderManager.Instance.GetFolder(PortalId, CStr(FolderPath))
-        ' The result is the portal's home directory map path with the number appended as text,
-        ' e.g. 12 gives HomeDirectoryMapPath & "12".
-        Return objportalSettings.HomeDirectoryMapPath & CStr(FolderPath)
+        folderInfo = FolderManager.Instance.GetFolder(FolderPath)
+        ' FolderPath holds the folder's ID; the result is the folder's path under the portal's home directory.
+        Return objportalSettings.HomeDirectoryMapPath & folderInfo.FolderPath
     End Function
 
     Public Shared Sub LogToDNNEventLog(ByVal strEntryTitle As String, ByVal strEntryValue As String)

@@ -172,7 +172,7 @@ Public Class psSiteIndex
                     If ((objUser.Membership.LockedOut = False) And objUser.Membership.Approved = True) Then
                         strDNNUser(intRow) = objUser.Username
                         'check if user is administrator... if so, we can't impersonate.  all files and folders are allowed access if you're an "Administrators" role member.
-                        If (PortalSecurity.IsInRoles("Administrators")) Then
+                        If objUser.Roles.Contains("Administrators") Then
                             strDNNUser(intRow) = ""
                         End If
                     End If
@@ -185,7 +185,8 @@ Public Class psSiteIndex
                     UpdateLogFile("Crawl() exception caught. " & strSiteURL(intRow) & ":" & ex.ToString)
                 End Try
 
-                _directory.Dispose()
+                If _directory IsNot Nothing Then _directory.Dispose()
+                _directory = Nothing
 
                 If intLinesProcessed > 0 Then
 

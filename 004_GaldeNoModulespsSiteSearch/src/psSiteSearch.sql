@@ -124,3 +124,7 @@ CREATE PROCEDURE DeletepsSiteSearchIndexFolder(IN p_SiteFKID INT, IN p_FolderID 
   DELETE FROM psSiteSearchIndexFolders WHERE IndexFolderSiteFKID = p_SiteFKID AND IndexFolderID = p_FolderID;
 CREATE PROCEDURE GetpsSiteSearchIndexFolderBySiteIDFolderID(IN p_SiteFKID INT, IN p_FolderID INT)
   SELECT * FROM psSiteSearchIndexFolders WHERE IndexFolderSiteFKID = p_SiteFKID AND IndexFolderID = p_FolderID ORDER BY IndexFolderPKID;
+
+-- The indexer task, as the module's install registers it with the host's scheduler (daily).
+INSERT INTO Schedule (TypeFullName, FriendlyName, Enabled, TimeLapseMinutes) VALUES
+  ('GaldeNo.Modules.psSiteSearch.psSiteIndex, GaldeNo.Modules.psSiteSearch', 'psSiteSearch Indexer', 1, 1440);

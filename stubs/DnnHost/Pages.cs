@@ -30,6 +30,9 @@ namespace DnnHost
             Context.Items["PortalSettings"] = settings;
             if (settings.ActiveTab != null) Title = settings.ActiveTab.Title;
             InstallModules();
+            Control search = LoadControl("~/DesktopModules/psSiteSearch/SearchObject.ascx");
+            search.ID = "SEARCH";
+            dnnSEARCH.Controls.Add(search);
 
             loginLink.Text = Request.IsAuthenticated ? "Logout " + User.Identity.Name : "Login";
             loginLink.NavigateUrl = Request.IsAuthenticated ? "~/Login.aspx?logoff=1" : "~/Login.aspx?ReturnUrl=" + HttpUtility.UrlEncode(Request.RawUrl);

@@ -101,3 +101,19 @@ INSERT INTO ModuleControls (ModuleDefID, ControlKey, ControlSrc, ControlTitle) V
   (@cacheDef, 'Edit', 'DesktopModules/psPageCache/Edit.ascx', 'Edit'),
   (@cacheDef, 'Settings', 'DesktopModules/psPageCache/Settings.ascx', 'Settings');
 INSERT INTO Tabs (PortalID, TabName, Title, TabPath, TabOrder, IsVisible) VALUES (0, 'Admin', 'Admin', '//Admin', 3, 1);
+
+-- psSiteSearch: its results view on the page "Search Results" (the search box's default results page);
+-- the edit screen is opened by the keys Edit and EditItem (the key it returns to after a save).
+INSERT INTO DesktopModules (ModuleName, FolderName, FriendlyName, BusinessControllerClass) VALUES
+  ('psSiteSearch', 'psSiteSearch', 'psSiteSearch', 'GaldeNo.Modules.psSiteSearch.psSiteSearchController, GaldeNo.Modules.psSiteSearch');
+INSERT INTO ModuleDefinitions (DesktopModuleID, FriendlyName) VALUES (LAST_INSERT_ID(), 'psSiteSearch');
+SET @searchDef = LAST_INSERT_ID();
+INSERT INTO ModuleControls (ModuleDefID, ControlKey, ControlSrc, ControlTitle) VALUES
+  (@searchDef, '', 'DesktopModules/psSiteSearch/ViewpsSiteSearch.ascx', ''),
+  (@searchDef, 'Edit', 'DesktopModules/psSiteSearch/EditpsSiteSearch.ascx', 'Edit'),
+  (@searchDef, 'EditItem', 'DesktopModules/psSiteSearch/EditpsSiteSearch.ascx', 'Edit'),
+  (@searchDef, 'Settings', 'DesktopModules/psSiteSearch/Settings.ascx', 'Settings');
+INSERT INTO Tabs (PortalID, TabName, Title, TabPath, TabOrder) VALUES (0, 'Search Results', 'Search Results', '//SearchResults', 4);
+SET @searchTab = LAST_INSERT_ID();
+INSERT INTO Modules (PortalID, ModuleDefID) VALUES (0, @searchDef);
+INSERT INTO TabModules (TabID, ModuleID, ModuleTitle) VALUES (@searchTab, LAST_INSERT_ID(), 'Search Results');

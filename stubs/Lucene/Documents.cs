@@ -5,9 +5,15 @@ namespace GaldeNo.Modules.Lucene.Net.Documents
 {
     public class Document
     {
-        internal readonly L.Documents.Document Inner = new L.Documents.Document();
+        internal readonly L.Documents.Document Inner;
+
+        public Document() : this(new L.Documents.Document()) { }
+        internal Document(L.Documents.Document inner) { Inner = inner; }
 
         public void Add(Field field) { Inner.Add(field.Inner); }
+
+        /// <summary>The stored value of the field, or null.</summary>
+        public string Get(string name) { return Inner.Get(name); }
     }
 
     public class Field

@@ -6,9 +6,25 @@ using L = global::Lucene.Net;
 
 namespace GaldeNo.Modules.Lucene.Net.Index
 {
-    public class IndexReader
+    public class IndexReader : System.IDisposable
     {
         internal L.Index.IndexReader Inner;
+
+        /// <summary>Opens the index in the directory (4.8 readers are always read-only).</summary>
+        public static IndexReader Open(Directory d, bool readOnly) { return new IndexReader { Inner = L.Index.DirectoryReader.Open(d.Inner) }; }
+
+        public void Dispose() { Inner.Dispose(); }
+    }
+
+    /// <summary>Several indexes read as one.</summary>
+    public class MultiReader : IndexReader
+    {
+        public MultiReader(IndexReader[] subReaders)
+        {
+            var inner = new L.Index.IndexReader[subReaders.Length];
+            for (int i = 0; i < inner.Length; i++) inner[i] = subReaders[i].Inner;
+            Inner = new L.Index.MultiReader(inner);
+        }
     }
 
     public class IndexWriter : System.IDisposable

@@ -78,14 +78,17 @@ Namespace Indexer
                 Dim pageUri As New Uri(item(0))
                 Dim body As String
                 Dim contentType As String
+                Dim redirectTo As String = Nothing
                 Try
                     Dim request As HttpWebRequest = CType(WebRequest.Create(pageUri), HttpWebRequest)
                     request.CookieContainer = cookies
                     request.UserAgent = "psSiteSearch"
+                    ' A redirect is followed as a link below, so it too must stay on the site.
+                    request.AllowAutoRedirect = False
                     If intWinAuth = 1 Then request.Credentials = New NetworkCredential(strUsername, strPassword, strDomain)
                     Using response As HttpWebResponse = CType(request.GetResponse(), HttpWebResponse)
                         contentType = If(response.ContentType, "")
-                        pageUri = response.ResponseUri
+                        If CInt(response.StatusCode) >= 300 AndAlso CInt(response.StatusCode) < 400 Then redirectTo = response.Headers("Location")
                         Using reader As New StreamReader(response.GetResponseStream())
                             body = reader.ReadToEnd()
                         End Using
@@ -101,7 +104,10 @@ Namespace Indexer
                     If intDebug = 1 Then WriteLog(strLogPath, "Bad link " & item(0) & " (" & link.StatusCode & ") on " & item(1))
                     Continue While
                 End Try
-                If Not String.Equals(pageUri.Authority, baseUri.Authority, StringComparison.OrdinalIgnoreCase) Then Continue While
+                If redirectTo IsNot Nothing Then
+                    Follow(pageUri, redirectTo, item(1), item(2), baseUri, strDefaultDoc, seen, pending)
+                    Continue While
+                End If
 
                 Dim url As String = pageUri.AbsoluteUri
                 Dim title As String = Path.GetFileName(pageUri.AbsolutePath)
@@ -111,14 +117,7 @@ Namespace Indexer
                     Dim doc As New HtmlDocument
                     doc.LoadHtml(body)
                     For Each a As HtmlNode In If(doc.DocumentNode.SelectNodes("//a[@href]"), Enumerable.Empty(Of HtmlNode)())
-                        Dim target As Uri = Nothing
-                        If Not Uri.TryCreate(pageUri, HtmlEntity.DeEntitize(a.GetAttributeValue("href", "")), target) Then Continue For
-                        If target.Scheme <> Uri.UriSchemeHttp AndAlso target.Scheme <> Uri.UriSchemeHttps Then Continue For
-                        If Not String.Equals(target.Authority, baseUri.Authority, StringComparison.OrdinalIgnoreCase) Then Continue For
-                        If IsFiltered(target.AbsoluteUri) Then Continue For
-                        If seen.Add(PageKey(target, strDefaultDoc)) Then
-                            pending.Enqueue(New String() {target.GetLeftPart(UriPartial.Query), url, CleanText(a.InnerText)})
-                        End If
+                        Follow(pageUri, HtmlEntity.DeEntitize(a.GetAttributeValue("href", "")), url, CleanText(a.InnerText), baseUri, strDefaultDoc, seen, pending)
                     Next
                     Dim canonical As HtmlNode = doc.DocumentNode.SelectSingleNode("//link[@rel='canonical'][@href]")
                     If canonical IsNot Nothing AndAlso CanonicalLinkRegEx <> "" AndAlso Regex.IsMatch(canonical.GetAttributeValue("href", ""), CanonicalLinkRegEx) Then
@@ -171,6 +170,19 @@ Namespace Indexer
             End If
             Return If(ruleKey <> "", ruleKey, key)
         End Function
+
+        ''' <summary>
+        ''' Queues the link (relative to the page) when it is an HTTP(S) address on the site's own host,
+        ''' no link filter matches it and no page with the same key was queued before.
+        ''' </summary>
+        Private Sub Follow(ByVal pageUri As Uri, ByVal href As String, ByVal parentUrl As String, ByVal linkText As String, ByVal baseUri As Uri, ByVal strDefaultDoc As String, ByVal seen As HashSet(Of String), ByVal pending As Queue(Of String()))
+            Dim target As Uri = Nothing
+            If Not Uri.TryCreate(pageUri, href, target) Then Return
+            If target.Scheme <> Uri.UriSchemeHttp AndAlso target.Scheme <> Uri.UriSchemeHttps Then Return
+            If Not String.Equals(target.Authority, baseUri.Authority, StringComparison.OrdinalIgnoreCase) Then Return
+            If IsFiltered(target.AbsoluteUri) Then Return
+            If seen.Add(PageKey(target, strDefaultDoc)) Then pending.Enqueue(New String() {target.GetLeftPart(UriPartial.Query), parentUrl, linkText})
+        End Sub
 
         Private Function IsFiltered(ByVal url As String) As Boolean
             For Each filter As Object In LinkFilters

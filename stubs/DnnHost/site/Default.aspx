@@ -1,4 +1,5 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="DnnHost.DefaultPage" %>
+<%@ Register TagPrefix="host" Namespace="DnnHost" Assembly="DnnHost" %>
 <%-- Stand-in for the DNN host's page (code: ../Pages.cs): the modules on a tab, or one module's control by key. --%>
 <!DOCTYPE html>
 <html>
@@ -8,9 +9,9 @@
 <body>
     <form id="Form" runat="server">
         <div id="dnnHeader">
-            <a href="Default.aspx">Home</a> |
+            <host:TabMenu runat="server" />
             <asp:HyperLink ID="loginLink" runat="server" />
-            <%-- The skin object SearchObject (psSiteSearch) goes here (another issue). --%>
+            <%-- The skin object SearchObject (psSiteSearch), loaded by ../Pages.cs. --%>
             <asp:PlaceHolder ID="dnnSEARCH" runat="server" />
         </div>
         <asp:PlaceHolder ID="ContentPane" runat="server" />
