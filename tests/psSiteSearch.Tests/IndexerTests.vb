@@ -1,0 +1,121 @@
+Imports System.IO
+Imports System.Text.RegularExpressions
+Imports DotNetNuke.Host
+Imports GaldeNo.Modules.psSiteSearch
+
+''' <summary>
+''' Crawls the host once, as the host's scheduler runs the indexer task: pages that hold the words (tabs; the two
+''' published ContentPro items are not reachable, their view being behind ContentPro's licence gate), a link to a
+''' missing page, a text file in the chosen DNN folder, and a broken site record ahead of the host's own.
+''' </summary>
+Public Class IndexerRun
+    Public ReadOnly SiteId, NewsTab As Integer
+    Public ReadOnly Notes As String
+    Public ReadOnly m As (TabId As Integer, ModuleId As Integer, TabModuleId As Integer) = Site.ResultsModule()
+    Public Shared ReadOnly ModuleDir As String = Path.Combine(Site.SiteDir, "DesktopModules", "psSiteSearch")
+
+    Public Sub New()
+        NewsTab = Tab("News", "Walrus gazette", "")
+        Tab("Events", "Pelican almanac", "")
+        Tab("Old page", "Old page", "/OldPage.aspx")
+        For Each item As String In {"Quokka chronicle", "Narwhal digest"}
+            HostDb.Execute("INSERT INTO ContentPro_Content (ContentXML, Active, PortalID, CreatedDT, LastModifiedDT, FieldSetID, Url, ModuleID, Title) " &
+                           "VALUES ('<item/>', 1, 0, NOW(6), NOW(6), 1, @0, 1, @0)", item)
+        Next
+        Directory.CreateDirectory(Path.Combine(Site.SiteDir, "Portals/0/Images"))
+        File.WriteAllText(Path.Combine(Site.SiteDir, "Portals/0/Images/okapi-notes.txt"), "Field notes on the okapi.")
+        Dim images As Integer = CInt(HostDb.Scalar("SELECT FolderID FROM Folders WHERE PortalID = 0 AND FolderPath = 'Images/'"))
+        If HostDb.Scalar("SELECT FileID FROM Files WHERE FolderID = @0 AND FileName = 'okapi-notes.txt'", images) Is Nothing Then
+            HostDb.Execute("INSERT INTO Files (PortalID, FolderID, FileName, Extension, ContentType) VALUES (0, @0, 'okapi-notes.txt', 'txt', 'text/plain')", images)
+        End If
+
+        Dim ctl As New psSiteSearchController()
+        HostDb.Execute("UPDATE psSiteSearch SET EnableSpidering = 0")
+        HostDb.Execute("DELETE FROM psSiteSearch WHERE ModuleID = @0 AND ItemID IN (2, 3)", m.ModuleId)
+        HostDb.Execute("INSERT INTO psSiteSearch (ModuleID, ItemID, URL, EnableSpidering) VALUES (@0, 3, '', 1)", m.ModuleId)
+        ctl.AddpsSiteSearch(New psSiteSearchInfo With {.ModuleId = m.ModuleId, .ItemId = 2, .URL = Site.Root & "/Default.aspx", .EnableSpidering = 1,
+                            .Debug = 1, .DNNUser = "admin", .DefaultDoc = "Default.aspx", .DirIndexPortalAlias = New Uri(Site.Root).Authority})
+        SiteId = ctl.GetpsSiteSearch(m.ModuleId, 2).SitePKID
+        ctl.AddpsSiteSearchIndexFolder(New IndexFoldersInfo With {.IndexFolderSiteFKID = SiteId, .IndexFolderID = images, .IndexFolderPath = "Images/", .IndexFolderPortalId = 0})
+
+        Dim schedule As Object = HostDb.Scalar("SELECT ScheduleID FROM Schedule WHERE TypeFullName = 'GaldeNo.Modules.psSiteSearch.psSiteIndex, GaldeNo.Modules.psSiteSearch'")
+        Notes = New Site().SignIn("admin", "admin123").Get("/RunSchedule.aspx?id=" & schedule.ToString)
+
+        ' A test-only control of the module runs the results view's own ShowResults behind its licence gate.
+        File.WriteAllText(Path.Combine(Site.SiteDir, "Portals/0/SearchResultsTest.ascx"),
+            "<%@ Control Language=""C#"" Inherits=""DotNetNuke.Entities.Modules.PortalModuleBase"" %>" & vbLf &
+            "<script runat=""server"">protected void Page_Load(object sender, EventArgs e) { var view = (GaldeNo.Modules.psSiteSearch.ViewpsSiteSearch)" &
+            "LoadControl(""~/DesktopModules/psSiteSearch/ViewpsSiteSearch.ascx""); view.ModuleConfiguration = ModuleConfiguration; Controls.Add(view); view.ShowResults(); }</script>" & vbLf)
+        If CInt(HostDb.Scalar("SELECT COUNT(*) FROM ModuleControls WHERE ControlKey = 'SearchTest'")) = 0 Then
+            HostDb.Execute("INSERT INTO ModuleControls (ModuleDefID, ControlKey, ControlSrc) SELECT ModuleDefID, 'SearchTest', 'Portals/0/SearchResultsTest.ascx' FROM Modules WHERE ModuleID = @0", m.ModuleId)
+        End If
+    End Sub
+
+    Private Shared Function Tab(ByVal name As String, ByVal title As String, ByVal url As String) As Integer
+        Dim id As Object = HostDb.Scalar("SELECT TabID FROM Tabs WHERE TabName = @0", name)
+        If id IsNot Nothing Then Return CInt(id)
+        Return CInt(HostDb.Execute("INSERT INTO Tabs (PortalID, TabName, Title, TabPath, TabOrder, Url) VALUES (0, @0, @1, @2, 9, @3)", name, title, "//" & name.Replace(" ", ""), url))
+    End Function
+
+    ''' <summary>The results of the search through the test-only control, with the given settings of the results module.</summary>
+    Public Function Search(ByVal words As String, Optional ByVal perPage As String = "10", Optional ByVal record As String = "False") As String
+        Site.SetSetting(m.TabModuleId, "SiteURLID", SiteId.ToString)
+        Site.SetSetting(m.TabModuleId, "ResultsPerPage", perPage)
+        Site.SetSetting(m.TabModuleId, "RecordQueries", record)
+        Site.SetSetting(m.TabModuleId, "QueryOperator", "OR")
+        Return New Site().Get("/Default.aspx?tabid=" & m.TabId & "&mid=" & m.ModuleId & "&ctl=SearchTest&search=" & Uri.EscapeDataString(words))
+    End Function
+End Class
+
+Public Class IndexerTests
+    Implements IClassFixture(Of IndexerRun)
+
+    Private ReadOnly run As IndexerRun
+
+    Public Sub New(ByVal run As IndexerRun)
+        Me.run = run
+    End Sub
+
+    <Fact>
+    Public Sub SchedulerRunFillsTheIndexWithTheHostPagesWhereTheResultsViewReadsIt()
+        Assert.StartsWith("Succeeded", run.Notes)
+        Assert.Contains("Adding " & Site.Root & "/Default.aspx?tabid=" & run.NewsTab & "<br />", run.Notes)
+        Assert.DoesNotContain("DNN impersonation user", run.Notes)
+        Assert.Contains("Total pages indexed", File.ReadAllText(Path.Combine(IndexerRun.ModuleDir, "log.txt")))
+        Assert.True(File.Exists(Path.Combine(IndexerRun.ModuleDir, "psSpiderRegExDups.xml")))
+        Dim copied As String = Path.Combine(IndexerRun.ModuleDir, "indexes", ViewpsSiteSearch.SiteFolder(Site.Root & "/Default.aspx") & ".search")
+        Assert.NotEmpty(Directory.GetFiles(copied))
+    End Sub
+
+    <Fact>
+    Public Sub LinkToAMissingPageIsRecordedAsABadLink()
+        Dim bad = New psSiteSearchController().GetpsSiteSearchBadLinks(run.SiteId).Single(Function(b) b.LinkURL = Site.Root & "/OldPage.aspx")
+        Assert.Equal("404", bad.StatusCode)
+        Assert.StartsWith(Site.Root & "/Default.aspx", bad.ParentURL)
+    End Sub
+
+    <Fact>
+    Public Sub SearchListsThePageHoldingTheWordFirstOnlyBehindTheLicenceGate()
+        Dim html As String = run.Search("walrus")
+        Assert.Matches("<ol class=""psSearchResults""><li><a href=""" & Site.Root & "/Default.aspx\?tabid=" & run.NewsTab & """>Walrus gazette</a>", html)
+        Assert.Contains(Site.Root & "/Portals/0/Images/okapi-notes.txt"">okapi-notes.txt</a>", run.Search("okapi"))
+        Dim page As String = New Site().Get("/Default.aspx?tabid=" & run.m.TabId & "&search=walrus")
+        Assert.Contains("not been licensed", page)
+        Assert.DoesNotContain("Walrus gazette</a>", page)
+    End Sub
+
+    <Fact>
+    Public Sub SearchForAWordNoPageHoldsListsNothing()
+        ' The ContentPro items hold it, but their view shows nothing while its licence is refused.
+        Assert.Contains("<div class=""psSiteSearch""><p class=""psSearchNone"">", run.Search("quokka"))
+    End Sub
+
+    <Fact>
+    Public Sub ResultsArePagedAndTheQueryRecorded()
+        Dim html As String = run.Search("login", "2", "True")
+        Assert.Equal(2, Regex.Matches(html, "<li><a ").Count)
+        Assert.Contains("search=login&amp;page=2"">2</a>", html)
+        Dim logged = New psSiteSearchController().GetpsSiteUserQueriesBySiteID(run.SiteId, "QueryCount", 10)
+        Assert.Contains(logged, Function(q) q.QueryText = "login" AndAlso q.QueryCount >= 1)
+    End Sub
+End Class
