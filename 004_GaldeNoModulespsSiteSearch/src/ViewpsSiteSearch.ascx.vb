@@ -23,6 +23,9 @@ Partial Public Class ViewpsSiteSearch
 
     Protected WithEvents litResults As Literal
 
+    ''' <summary>With EnableFacetedSearch: each site searched, with the number of hits in it.</summary>
+    Public ReadOnly Facets As New List(Of String)
+
     ''' <summary>One hit: the fields the Spider stores for a page or file.</summary>
     Public Class SearchHit
         Public Property URL As String
@@ -57,7 +60,9 @@ Partial Public Class ViewpsSiteSearch
         If total = 0 Then
             html.Append("<p class=""psSearchNone"">" & Localization.GetString("NoResults", LocalResourceFile) & "</p>")
         Else
-            html.AppendFormat("<p class=""psSearchCount"">{0} {1}</p><ol class=""psSearchResults"">", total, Localization.GetString("Results", LocalResourceFile))
+            html.AppendFormat("<p class=""psSearchCount"">{0} {1}</p>", total, Localization.GetString("Results", LocalResourceFile))
+            If Facets.Count > 0 Then html.Append("<ul class=""psSearchFacets""><li>" & String.Join("</li><li>", Facets.Select(Function(f) HttpUtility.HtmlEncode(f))) & "</li></ul>")
+            html.Append("<ol class=""psSearchResults"">")
             Dim urlLength As Integer = CInt(Val(Setting("URLLength", "0")))
             For Each hit As SearchHit In hits
                 html.Append("<li><a href=""" & HttpUtility.HtmlAttributeEncode(hit.URL) & """>" & HttpUtility.HtmlEncode(hit.Title) & "</a>")
@@ -88,6 +93,7 @@ Partial Public Class ViewpsSiteSearch
         total = 0
         Dim directories As New List(Of Store.Directory)
         Dim readers As New List(Of IndexReader)
+        Dim sites As New List(Of psSiteSearchInfo)
         For Each id As String In Split(Setting("SiteURLID", ""), ",")
             Dim site As psSiteSearchInfo = If(IsNumeric(id), New psSiteSearchController().GetpsSiteSearchByID(CInt(id)), Nothing)
             If site Is Nothing Then Continue For
@@ -95,6 +101,7 @@ Partial Public Class ViewpsSiteSearch
             If Not folder.Exists OrElse folder.GetFiles().Length = 0 Then Continue For
             directories.Add(FSDirectory.Open(folder))
             readers.Add(IndexReader.Open(directories(directories.Count - 1), True))
+            sites.Add(site)
         Next
         If query = "" OrElse readers.Count = 0 Then Return hits
 
@@ -117,6 +124,13 @@ Partial Public Class ViewpsSiteSearch
                 Dim searcher As New IndexSearcher(reader)
                 Dim top As TopDocs = searcher.Search(parsed, Nothing, CInt(Val(Setting("MaxResults", "100"))))
                 total = top.ScoreDocs.Length
+                If CBool(Setting("EnableFacetedSearch", "False")) Then
+                    Dim matches As New QueryWrapperFilter(parsed)
+                    For Each site As psSiteSearchInfo In sites
+                        Dim facet As New FacetValueCache(site.URL, New CachingWrapperFilter(New QueryWrapperFilter(New TermQuery(New Term("siteid", site.SitePKID.ToString)))))
+                        Facets.Add(facet.FacetValue & " (" & facet.GetFacetCount(reader, matches) & ")")
+                    Next
+                End If
                 Dim perPage As Integer = ResultsPerPage()
                 For i As Integer = (pageNo - 1) * perPage To Math.Min(pageNo * perPage, total) - 1
                     Dim doc = searcher.Doc(top.ScoreDocs(i).Doc)

@@ -16,6 +16,13 @@ namespace GaldeNo.Modules.Lucene.Net.Index
         public void Dispose() { Inner.Dispose(); }
     }
 
+    public class Term
+    {
+        internal readonly L.Index.Term Inner;
+
+        public Term(string fld, string text) { Inner = new L.Index.Term(fld, text); }
+    }
+
     /// <summary>Several indexes read as one.</summary>
     public class MultiReader : IndexReader
     {

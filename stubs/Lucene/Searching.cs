@@ -15,6 +15,17 @@ namespace GaldeNo.Modules.Lucene.Net.Search
         public override string ToString() { return Inner.ToString(); }
     }
 
+    public class TermQuery : Query
+    {
+        public TermQuery(Term t) { Inner = new L.Search.TermQuery(t.Inner); }
+    }
+
+    /// <summary>The documents a query matches, as a filter.</summary>
+    public class QueryWrapperFilter : Filter
+    {
+        public QueryWrapperFilter(Query query) { Inner = new L.Search.QueryWrapperFilter(query.Inner); }
+    }
+
     public class ScoreDoc
     {
         public int Doc { get; internal set; }

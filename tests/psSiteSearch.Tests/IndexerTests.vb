@@ -111,6 +111,14 @@ Public Class IndexerTests
     End Sub
 
     <Fact>
+    Public Sub FacetedSearchCountsTheHitsOfEachSite()
+        Site.SetSetting(run.m.TabModuleId, "EnableFacetedSearch", "True")
+        Dim html As String = run.Search("walrus")
+        Site.SetSetting(run.m.TabModuleId, "EnableFacetedSearch", "False")
+        Assert.Contains("<ul class=""psSearchFacets""><li>" & Site.Root & "/Default.aspx (1)</li></ul>", html)
+    End Sub
+
+    <Fact>
     Public Sub ResultsArePagedAndTheQueryRecorded()
         Dim html As String = run.Search("login", "2", "True")
         Assert.Equal(2, Regex.Matches(html, "<li><a ").Count)

@@ -12,7 +12,7 @@ Namespace Indexer
     ''' <summary>
     ''' Crawls one site for the indexer. Pages are fetched over HTTP(S) from the start URL, following
     ''' links on the same host; each page, and each file of the DNN folders to index, becomes one
-    ''' document with the fields url, title, description and contents. Links that fail go to BadLinks.
+    ''' document with the fields siteid, url, title, description and contents. Links that fail go to BadLinks.
     ''' </summary>
     Public Class Spider
 
@@ -195,8 +195,9 @@ Namespace Indexer
             Return Regex.Replace(HtmlEntity.DeEntitize(text), "\s+", " ").Trim()
         End Function
 
-        Private Shared Sub AddDocument(ByVal writer As IndexWriter, ByVal url As String, ByVal title As String, ByVal description As String, ByVal contents As String)
+        Private Sub AddDocument(ByVal writer As IndexWriter, ByVal url As String, ByVal title As String, ByVal description As String, ByVal contents As String)
             Dim doc As New Document
+            doc.Add(New Field("siteid", SiteID.ToString, Field.Store.YES, Field.Index.NOT_ANALYZED))
             doc.Add(New Field("url", url, Field.Store.YES, Field.Index.NOT_ANALYZED))
             doc.Add(New Field("title", title, Field.Store.YES, Field.Index.ANALYZED))
             doc.Add(New Field("description", description, Field.Store.YES, Field.Index.ANALYZED))
