@@ -263,7 +263,7 @@ namespace galdeno.Modules.ContentPro
                     lblCommentsJoin.Visible = false;
 
                 }
-                else if (objView.AllowCommentsLogin == 2 && HttpContext.Current.User.Identity.IsAuthenticated)//If you must be logged to write a comment.
+                else if (HttpContext.Current.User.Identity.IsAuthenticated)//A signed-in user writes in the signed-in form, which the save reads.
                 {
                     pnlNewCommentLogged.Visible = true;
                 }

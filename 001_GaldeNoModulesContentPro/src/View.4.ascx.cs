@@ -72,14 +72,12 @@ namespace galdeno.Modules.ContentPro {
             string[] vresult = new string[Convert.ToInt32(fieldd.Count(fieldSetID))];
 
             if (objView1.AllowComments) {
-                // A comment target from the query string is used only when modid matches this
-                // module, so another module's id on the same page does not redirect this module's
-                // comments.
+                // The comments are those of the article shown, also when the link carries no modid.
                 if ((Request["id"] != null) && Request["modid"] == base.ModuleId.ToString()) {
                     this.CID.Value = Request["id"].ToString();
                 }
                 else {
-                    this.CID.Value = objView1.ContentID.ToString();
+                    this.CID.Value = art1.ContentID.ToString();
                 }
 
                 this.pnlComments.Visible = true;

@@ -115,9 +115,9 @@ namespace galdeno.Modules.ContentPro
                 BasePage.Description += " - Page " + intModuleID;
             }
 
-            // A page whose start index lies beyond the number of articles found goes to Do404; an
-            // index equal to the count still gets through and the loop below then adds no items.
-            if (objArticleLinks != null && iPageNumber > objArticleLinks.Count())
+            // A page whose start index lies at or beyond the number of articles found goes to Do404;
+            // the first page of an empty list is shown empty.
+            if (objArticleLinks != null && iPageNumber > 0 && iPageNumber >= objArticleLinks.Count())
             {
                 Do404();
             }

@@ -11,9 +11,10 @@ using Xunit;
 namespace GaldeNoModules.Tests
 {
     /// <summary>
-    /// A ContentPro module of its own on a page "Articles", with a field set, items, a category, a tag and the four
-    /// templates. The licence stand-in refuses, so the pages are drawn by a test control (key ViewTest): View.ascx
-    /// itself, whose OnLoad calls the View's own dispatch (ViewInitialization) after the gated Page_Load.
+    /// A ContentPro module of its own on a page "ArticlesXXXXXX", with a field set, items, a category, a tag and the four
+    /// templates. The licence stand-in refuses, so the pages are drawn by a test control (the module's view on its
+    /// page, and key ViewTest): View.ascx itself, whose OnLoad calls the View's own dispatch (ViewInitialization)
+    /// after the gated Page_Load.
     /// </summary>
     public class ContentProViewSite
     {
@@ -23,6 +24,7 @@ namespace GaldeNoModules.Tests
             "protected override void OnInit(EventArgs e) { AppRelativeVirtualPath = \"~/DesktopModules/ContentPro/View.ascx\"; base.OnInit(e); }\n" +
             "protected override void OnLoad(EventArgs e) { base.OnLoad(e); ViewInitialization(); }\n</script>\n";
         public readonly int TabId, ModuleId;
+        public readonly string TabName = "Articles" + Guid.NewGuid().ToString("N").Substring(0, 6);
         public readonly FieldSet Set = new FieldSet { FieldSetName = "View " + Guid.NewGuid().ToString("N"), FSetTypeID = 1 };
         public readonly Categories Cat, Tag;
         public readonly ContentData Alpha, Bravo, Later;
@@ -32,12 +34,16 @@ namespace GaldeNoModules.Tests
         {
             string control = Path.Combine(SiteDir, "Portals/0/ContentProViewTest.ascx");
             File.WriteAllText(control, File.ReadAllText(Path.Combine(SiteDir, "DesktopModules/ContentPro/View.ascx")) + Dispatch);
-            if (Convert.ToInt32(HostDb.Scalar("SELECT COUNT(*) FROM ModuleControls WHERE ControlKey = 'ViewTest'")) == 0)
-                HostDb.Execute("INSERT INTO ModuleControls (ModuleDefID, ControlKey, ControlSrc) VALUES (1, 'ViewTest', 'Portals/0/ContentProViewTest.ascx')");
-            HostDb.Execute("INSERT INTO Tabs (PortalID, TabName, Title, TabPath, TabOrder) VALUES (0, 'Articles', 'Articles', '//Articles', 9)");
-            TabId = Convert.ToInt32(HostDb.Scalar("SELECT MAX(TabID) FROM Tabs"));
-            HostDb.Execute("INSERT INTO Modules (PortalID, ModuleDefID) VALUES (0, 1)");
-            ModuleId = Convert.ToInt32(HostDb.Scalar("SELECT MAX(ModuleID) FROM Modules"));
+            // A test definition of ContentPro whose view ('' key, shown on the page) is the test control; its key View is View.ascx.
+            object def = HostDb.Scalar("SELECT ModuleDefID FROM ModuleDefinitions WHERE FriendlyName = 'ContentPro ViewTest'");
+            if (def == null)
+            {
+                def = HostDb.Execute("INSERT INTO ModuleDefinitions (DesktopModuleID, FriendlyName) VALUES (1, 'ContentPro ViewTest')");
+                HostDb.Execute("INSERT INTO ModuleControls (ModuleDefID, ControlKey, ControlSrc) VALUES (@0, '', @1), (@0, 'ViewTest', @1), " +
+                               "(@0, 'View', 'DesktopModules/ContentPro/View.ascx')", def, "Portals/0/ContentProViewTest.ascx");
+            }
+            TabId = (int)HostDb.Execute("INSERT INTO Tabs (PortalID, TabName, Title, TabPath, TabOrder) VALUES (0, @0, 'Articles', @1, 9)", TabName, "//" + TabName);
+            ModuleId = (int)HostDb.Execute("INSERT INTO Modules (PortalID, ModuleDefID) VALUES (0, @0)", def);
             HostDb.Execute("INSERT INTO TabModules (TabID, ModuleID, ModuleTitle) VALUES (@0, @1, 'Articles')", TabId, ModuleId);
             HostDb.Execute("INSERT INTO TabModuleSettings (TabModuleID, SettingName, SettingValue) SELECT TabModuleID, 'Key', 'True' FROM TabModules WHERE ModuleID = @0", ModuleId);
             foreach (var name in new[] { "og:description", "og:image:alt" })
@@ -65,7 +71,7 @@ namespace GaldeNoModules.Tests
             new ContentController().UpdateArticles(Later);
 
             List = AddTemplate("List", 1, "DefaultList.txt", "");
-            Detail = AddTemplate("Detail", 2, "Default.txt", "@foreach (var r in Model.Content.RelatedContent) { <p class=\"cpRelated\">@r.Title</p> }");
+            Detail = AddTemplate("Detail", 2, "Default.txt", "<p>@Model.Content.Body</p>\n@foreach (var r in Model.Content.RelatedContent) { <p class=\"cpRelated\">@r.Title</p> }");
             CatTag = AddTemplate("CatTag", 3, "DefaultCatTag.txt", "");
             Archive = AddTemplate("Archive", 4, "DefaultArchive.txt", "");
             var view = new Views { ViewName = Set.FieldSetName, ModuleID = ModuleId, TabID = TabId.ToString(), ListFieldSetID = Set.FieldSetID,
@@ -96,7 +102,7 @@ namespace GaldeNoModules.Tests
         ContentData AddItem(string title, DateTime created, Field[] fields, params Categories[] cats)
         {
             var d = new ContentData { Title = title, Active = 1, FieldSetID = Set.FieldSetID, PortalID = 0, ModuleID = ModuleId, CreatedBy = 1,
-                Url = title.ToLower(), CreatedDT = created, LastModifiedDT = created, StartDT = created,
+                Url = title.ToLower() + "-" + Set.FieldSetID, CreatedDT = created, LastModifiedDT = created, StartDT = created,
                 ContentXML = Helper.createxml(Set.FieldSetID, fields, new[] { title + " body", title + " summary" }) };
             new ContentController().CreateArticles(d);
             foreach (var c in cats) new ContentCategoriesController().CreateContentCategory(new ContentCategories { ContentID = d.ContentID, CatID = c.CatID });
@@ -169,6 +175,15 @@ namespace GaldeNoModules.Tests
         }
 
         [Fact]
+        public void ListPageLinksItemsByFriendlyUrlsThatOpenTheItem()
+        {
+            s.Show(AsList, "");
+            string link = "/" + s.TabName + "/" + s.Alpha.Url;
+            Assert.Contains("<a href=\"" + link + "\">Alpha</a>", new Site().Get("/Default.aspx?tabid=" + s.TabId));
+            Assert.Contains("<h1>Alpha</h1>", new Site().Get(link));
+        }
+
+        [Fact]
         public void TagCategoryAndMonthFilterTheList()
         {
             string html = s.Show(AsList, "&cptag=" + s.Tag.CatUrl + "&p=2");
@@ -187,10 +202,11 @@ namespace GaldeNoModules.Tests
         }
 
         [Fact]
-        public void UnknownIdOnTheListAnswersNotFound()
+        public void UnknownIdOrThePagePastTheEndOfTheListAnswersNotFound()
         {
             s.Show(AsList, "");
             Assert.Equal(HttpStatusCode.NotFound, new HttpClient().GetAsync(Site.Root + s.Url("&id=999999")).Result.StatusCode);
+            Assert.Equal(HttpStatusCode.NotFound, new HttpClient().GetAsync(Site.Root + s.Url("&p=13")).Result.StatusCode);
         }
 
         [Fact]
@@ -261,23 +277,21 @@ namespace GaldeNoModules.Tests
         }
 
         [Fact]
-        public void AdministratorEditThroughTheVisitorFormKeepsTheText()
+        public void SignedInUserWhereAnyoneMayCommentWritesInTheSignedInForm()
         {
             var site = new Site().SignIn("admin", "admin123");
-            s.Show(v => AsArticle(v, 1), "&id=" + s.Alpha.ContentID);
-            var c = new Comments { ContentID = s.Alpha.ContentID, Comment = "Typo in here", Author = "Bob", ParentID = -1, Approved = true, CreatedOnDate = DateTime.Now, LastModifiedOnDate = DateTime.Now };
-            new CommentsController().CreateComments(c);
-            site.Get(s.Url("&id=" + s.Alpha.ContentID));
-            Post(site, c.CommentID + "Edit");
-            Post(site, "BAddComment", "CommentAreaLogged", "No typo in here");
-            Assert.Equal("No typo in here", new CommentsController().GetCommentsN(c.CommentID).Comment);
+            string html = s.Show(v => AsArticle(v, 1), "&id=" + s.Alpha.ContentID, site);
+            Assert.Contains(ctr + "CommentAreaLogged", html);
+            Assert.DoesNotContain(ctr + "Nicknametxt", html);
+            Post(site, "BAddCommentLogged", "CommentAreaLogged", "Anyone may, says the administrator");
+            Assert.Equal("Administrator", HostDb.Scalar("SELECT Author FROM ContentPro_Comments WHERE Comment = 'Anyone may, says the administrator'"));
         }
 
         [Fact]
         public void PageWithoutTheGateShowsTheLicenceMessage()
         {
             s.Show(AsList, "");
-            string html = new Site().Get("/Default.aspx?tabid=" + s.TabId);
+            string html = new Site().Get(s.Url("").Replace("ViewTest", "View"));
             Assert.Contains("This module has not been licensed", html);
             Assert.DoesNotContain("Alpha", html);
         }
