@@ -1,27 +1,33 @@
 Imports System.IO
 Imports System.Text.RegularExpressions
 Imports DotNetNuke.Host
+Imports galdeno.Modules.ContentPro.Components
 Imports GaldeNo.Modules.psSiteSearch
 
 ''' <summary>
-''' Crawls the host once, as the host's scheduler runs the indexer task: pages that hold the words (tabs; the two
-''' published ContentPro items are not reachable, their view being behind ContentPro's licence gate), a link to a
-''' missing page, a text file in the chosen DNN folder, and a broken site record ahead of the host's own.
+''' Crawls the host once, as the host's scheduler runs the indexer task: pages that hold the words (tabs, and the
+''' published items of a ContentPro page whose view, a test control, is behind ContentPro's licence gate), a link to
+''' a missing page, a text file in the chosen DNN folder, and a broken site record ahead of the host's own.
 ''' </summary>
 Public Class IndexerRun
     Public ReadOnly SiteId, NewsTab As Integer
     Public ReadOnly Notes As String
     Public ReadOnly m As (TabId As Integer, ModuleId As Integer, TabModuleId As Integer) = Site.ResultsModule()
     Public Shared ReadOnly ModuleDir As String = Path.Combine(Site.SiteDir, "DesktopModules", "psSiteSearch")
+    Public ReadOnly Articles As New GaldeNoModules.Tests.ContentProViewSite()
 
     Public Sub New()
         NewsTab = Tab("News", "Walrus gazette", "")
         Tab("Events", "Pelican almanac", "")
         Tab("Old page", "Old page", "/OldPage.aspx")
-        For Each item As String In {"Quokka chronicle", "Narwhal digest"}
-            HostDb.Execute("INSERT INTO ContentPro_Content (ContentXML, Active, PortalID, CreatedDT, LastModifiedDT, FieldSetID, Url, ModuleID, Title) " &
-                           "VALUES ('<item/>', 1, 0, NOW(6), NOW(6), 1, @0, 1, @0)", item)
-        Next
+        ' The list links every item (links with tabid= are one page to the crawler); item Alpha's body gets a word
+        ' of its own (not held by pages of earlier runs); item Bravo opens instead of redirecting.
+        Articles.Show(Sub(v) v.NumArticles = 20, "")
+        Articles.Alpha.ContentXML = Articles.Alpha.ContentXML.Replace("Alpha body", "Quokka" & Articles.Set.FieldSetID & " chronicle")
+        Articles.Bravo.RedirectURL = ""
+        Dim content As New ContentController()
+        content.UpdateArticles(Articles.Alpha)
+        content.UpdateArticles(Articles.Bravo)
         Directory.CreateDirectory(Path.Combine(Site.SiteDir, "Portals/0/Images"))
         File.WriteAllText(Path.Combine(Site.SiteDir, "Portals/0/Images/okapi-notes.txt"), "Field notes on the okapi.")
         Dim images As Integer = CInt(HostDb.Scalar("SELECT FolderID FROM Folders WHERE PortalID = 0 AND FolderPath = 'Images/'"))
@@ -105,9 +111,15 @@ Public Class IndexerTests
     End Sub
 
     <Fact>
+    Public Sub CrawlReachesTheContentProItemsAndAWordOfOneListsItsPageFirst()
+        Dim page As String = Site.Root & "/" & run.Articles.TabName & "/"
+        Assert.Contains("Adding " & page & run.Articles.Bravo.Url & "<br />", run.Notes)
+        Assert.Contains("<ol class=""psSearchResults""><li><a href=""" & page & run.Articles.Alpha.Url & """>", run.Search("quokka" & run.Articles.Set.FieldSetID))
+    End Sub
+
+    <Fact>
     Public Sub SearchForAWordNoPageHoldsListsNothing()
-        ' The ContentPro items hold it, but their view shows nothing while its licence is refused.
-        Assert.Contains("<div class=""psSiteSearch""><p class=""psSearchNone"">", run.Search("quokka"))
+        Assert.Contains("<div class=""psSiteSearch""><p class=""psSearchNone"">", run.Search("aardvark"))
     End Sub
 
     <Fact>
