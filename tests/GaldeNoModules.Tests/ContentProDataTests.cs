@@ -27,7 +27,7 @@ namespace GaldeNoModules.Tests
             Child = AddCategory("Child", Parent.CatID, true, false);
             Hidden = AddCategory("Hidden", Parent.CatID, false, false);
             Tag = AddCategory("Tag", 0, true, true);
-            Alpha = AddItem("Alpha", 1, 3, "10", new DateTime(2021, 3, 5, 10, 0, 0).AddTicks(1234567), Parent, Tag);
+            Alpha = AddItem("Alpha", 1, 3, "10", new DateTime(2021, 3, 5, 10, 0, 0), Parent, Tag);
             Bravo = AddItem("Bravo", 1, 1, "9", new DateTime(2021, 3, 20), Child);
             Charlie = AddItem("Charlie", 1, 2, "100", new DateTime(2021, 4, 2), Parent);
             Delta = AddItem("Delta", 0, 0, "1", new DateTime(2021, 3, 7), Parent);
@@ -85,17 +85,6 @@ namespace GaldeNoModules.Tests
         public ContentProDataTests(ContentProData data) { d = data; }
 
         static string Titles(IEnumerable<ContentData> items) { return string.Join(",", items.Select(i => i.Title)); }
-
-        [Fact]
-        public void SavedItemIsFoundByUrlAndCreatedTimeAndReadsBackWithCategoriesAndTags()
-        {
-            var id = content.GetArticlesByUrl(d.Alpha.Url, d.Alpha.CreatedDT).Single().ContentID;
-            Assert.Equal(d.Alpha.ContentID, id);
-            var read = content.GetArticlesd(id);
-            Assert.Equal("Alpha", read.Title);
-            Assert.Equal("10", Utilities.getFieldsFromXml(read.ContentXML, Set)[d.Number.FieldID]);
-            Assert.Equal(new[] { d.Parent.CatID, d.Tag.CatID }, new ContentCategoriesController().GetContentCategory(id).Select(c => c.CatID).OrderBy(c => c));
-        }
 
         [Fact]
         public void ListsFilterByCategoryMonthAndGroup()

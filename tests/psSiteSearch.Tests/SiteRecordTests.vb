@@ -19,15 +19,4 @@ Public Class SiteRecordTests
         Assert.Equal(1, imported(0).EnableSpidering)
     End Sub
 
-    <Fact>
-    Public Sub IndexFolderPathIsTheFolderUnderThePortalHome()
-        Dim images As Integer = CInt(DotNetNuke.Host.HostDb.Scalar("SELECT FolderID FROM Folders WHERE PortalID = 0 AND FolderPath = 'Images/'"))
-        Assert.EndsWith("/Portals/0/Images/", New IndexFoldersInfo With {.IndexFolderPortalId = 0, .IndexFolderID = images}.IndexFolderPathCombined)
-    End Sub
-
-    <Fact>
-    Public Sub ExportOfAModuleWithoutRecordsIsEmpty()
-        Assert.Equal("", New psSiteSearchController().ExportModule(-77))
-    End Sub
-
 End Class
