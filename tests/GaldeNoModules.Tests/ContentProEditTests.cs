@@ -14,8 +14,7 @@ namespace GaldeNoModules.Tests
     {
         readonly Site site = new Site().SignIn("admin", "admin123");
         readonly string tag = Guid.NewGuid().ToString("N").Substring(0, 8);
-        static readonly string Templates = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory,
-            "../../../stubs/DnnHost/site/Portals/0/ContentProTemplates/"));
+        static readonly string Templates = Site.SiteDir + "/Portals/0/ContentProTemplates/";
 
         string Open(string ctl, string query = "") { return site.Get("/Default.aspx?tabid=1&mid=1&ctl=" + ctl + query); }
 

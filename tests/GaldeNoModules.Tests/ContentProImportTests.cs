@@ -15,7 +15,7 @@ namespace GaldeNoModules.Tests
     /// and a tag each.</summary>
     public class ContentProImportTests
     {
-        static readonly string Home = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(new Uri(typeof(Site).Assembly.CodeBase).LocalPath), "../../../stubs/DnnHost/site/Portals/0/"));
+        static readonly string Home = Site.SiteDir + "/Portals/0/";
         readonly string u = Guid.NewGuid().ToString("N").Substring(0, 6);
         static readonly DateTime Day = new DateTime(2020, 5, 1);
 

@@ -18,8 +18,6 @@ namespace GaldeNoModules.Tests
     /// </summary>
     public class ContentProViewSite
     {
-        static readonly string SiteDir = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(
-            new Uri(typeof(ContentProViewSite).Assembly.CodeBase).LocalPath), "../../../stubs/DnnHost/site"));
         const string Dispatch = "<script runat=\"server\">\n" +
             "protected override void OnInit(EventArgs e) { AppRelativeVirtualPath = \"~/DesktopModules/ContentPro/View.ascx\"; base.OnInit(e); }\n" +
             "protected override void OnLoad(EventArgs e) { base.OnLoad(e); ViewInitialization(); }\n</script>\n";
@@ -32,8 +30,8 @@ namespace GaldeNoModules.Tests
 
         public ContentProViewSite()
         {
-            string control = Path.Combine(SiteDir, "Portals/0/ContentProViewTest.ascx");
-            File.WriteAllText(control, File.ReadAllText(Path.Combine(SiteDir, "DesktopModules/ContentPro/View.ascx")) + Dispatch);
+            string control = Path.Combine(Site.SiteDir, "Portals/0/ContentProViewTest.ascx");
+            File.WriteAllText(control, File.ReadAllText(Path.Combine(Site.SiteDir, "DesktopModules/ContentPro/View.ascx")) + Dispatch);
             // A test definition of ContentPro whose view ('' key, shown on the page) is the test control; its key View is View.ascx.
             object def = HostDb.Scalar("SELECT ModuleDefID FROM ModuleDefinitions WHERE FriendlyName = 'ContentPro ViewTest'");
             if (def == null)
@@ -112,10 +110,10 @@ namespace GaldeNoModules.Tests
         Templates AddTemplate(string name, int type, string defaultFile, string extra)
         {
             var t = new Templates { TemplateName = name + Set.FieldSetID, FieldSetID = Set.FieldSetID, TemplateTypeID = type, CreatedDT = DateTime.Now, LastModifiedDT = DateTime.Now,
-                TemplateContent = File.ReadAllText(Path.Combine(SiteDir, "DesktopModules/ContentPro/DefaultTemplates", defaultFile)) + extra };
+                TemplateContent = File.ReadAllText(Path.Combine(Site.SiteDir, "DesktopModules/ContentPro/DefaultTemplates", defaultFile)) + extra };
             new TemplatesController().CreateTemplate(t);
-            Directory.CreateDirectory(Path.Combine(SiteDir, "Portals/0/ContentProTemplates"));
-            File.WriteAllText(Path.Combine(SiteDir, "Portals/0/ContentProTemplates/_" + t.TemplateName + ".cshtml"), t.TemplateContent);
+            Directory.CreateDirectory(Path.Combine(Site.SiteDir, "Portals/0/ContentProTemplates"));
+            File.WriteAllText(Path.Combine(Site.SiteDir, "Portals/0/ContentProTemplates/_" + t.TemplateName + ".cshtml"), t.TemplateContent);
             return t;
         }
 

@@ -12,8 +12,6 @@ namespace GaldeNoModules.Tests
     /// </summary>
     public class CookieNoticeTests
     {
-        static readonly string SiteDir = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(
-            new Uri(typeof(CookieNoticeTests).Assembly.CodeBase).LocalPath), "../../../stubs/DnnHost/site"));
         const string NoticeControl = "<%@ Control Language=\"C#\" Inherits=\"DotNetNuke.Entities.Modules.PortalModuleBase\" %>\n" +
             "<script runat=\"server\">protected void Page_Load(object sender, EventArgs e) { GaldeNo.Modules.psCookieCompliancy.Components.Shared.SetMessage(" +
             "Page, Request, \"/DesktopModules/psCookieCompliancy/\", ModuleId, PortalId, TabId); }</script>\n";
@@ -25,7 +23,7 @@ namespace GaldeNoModules.Tests
                                    "JOIN Modules m ON m.ModuleID = tm.ModuleID WHERE t.TabName = 'Cookies'")[0];
             tabId = Convert.ToInt32(row["TabID"]);
             moduleId = Convert.ToInt32(row["ModuleID"]);
-            string file = Path.Combine(SiteDir, "Portals/0/CookieNoticeTest.ascx");
+            string file = Path.Combine(Site.SiteDir, "Portals/0/CookieNoticeTest.ascx");
             if (!File.Exists(file) || File.ReadAllText(file) != NoticeControl) File.WriteAllText(file, NoticeControl);
             if (Convert.ToInt32(HostDb.Scalar("SELECT COUNT(*) FROM ModuleControls WHERE ControlKey = 'NoticeTest'")) == 0)
                 HostDb.Execute("INSERT INTO ModuleControls (ModuleDefID, ControlKey, ControlSrc) VALUES (@0, 'NoticeTest', 'Portals/0/CookieNoticeTest.ascx')", row["ModuleDefID"]);
@@ -109,7 +107,7 @@ namespace GaldeNoModules.Tests
         [Fact]
         public void PortalTemplateOpeningWithThePrivacyBlockLosesIt()
         {
-            string folder = Path.Combine(SiteDir, "Portals/0/psCookieCompliancy/templates");
+            string folder = Path.Combine(Site.SiteDir, "Portals/0/psCookieCompliancy/templates");
             Directory.CreateDirectory(folder);
             File.WriteAllText(Path.Combine(folder, "template6.htm"), "[PRIVACY]<a href=\"[PRIVACYURL]\">[PRIVACYBUTTON]</a>[/PRIVACY]<div id=\"psOwnNotice\">[COOKIEMESSAGE]</div>");
             File.WriteAllText(Path.Combine(folder, "template6.js"), "function showCookieNotice(){jQuery('#psOwnNotice').show();}");

@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.IO;
 using System.Net;
 using System.Net.Http;
 using System.Text.RegularExpressions;
@@ -10,6 +11,9 @@ namespace GaldeNoModules.Tests
     public class Site
     {
         public static readonly string Root = Environment.GetEnvironmentVariable("SITE_URL") ?? "http://127.0.0.1:8080";
+        /// <summary>The host's site folder (stubs/DnnHost/site), seen from build/bin/&lt;tests&gt;.</summary>
+        public static readonly string SiteDir = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(
+            new Uri(typeof(Site).Assembly.CodeBase).LocalPath), "../../../stubs/DnnHost/site"));
         readonly HttpClient client;
         public readonly CookieContainer Cookies = new CookieContainer();
         public string Html = "";
@@ -35,7 +39,7 @@ namespace GaldeNoModules.Tests
             return this;
         }
 
-        /// <summary>Posts the page's form back with its hidden fields and inputs, plus the given values.</summary>
+        /// <summary>Posts the page's form back: its hidden fields and inputs, plus the given values (null drops one).</summary>
         public string Post(Dictionary<string, string> values, string eventTarget = null)
         {
             var form = new Dictionary<string, string>();
@@ -49,7 +53,8 @@ namespace GaldeNoModules.Tests
                 form[name] = WebUtility.HtmlDecode(Attr(m.Value, "value") ?? (type == "checkbox" ? "on" : ""));
             }
             if (eventTarget != null) form["__EVENTTARGET"] = eventTarget;
-            foreach (var kv in values) form[kv.Key] = kv.Value;
+            foreach (var kv in values)
+                if (kv.Value == null) form.Remove(kv.Key); else form[kv.Key] = kv.Value;
             var action = Attr(Regex.Match(Html, "<form[^>]*>", RegexOptions.IgnoreCase).Value, "action") ?? Url;
             var target = new Uri(new Uri(Url), WebUtility.HtmlDecode(action));
             client.DefaultRequestHeaders.Referrer = new Uri(Url);
