@@ -389,7 +389,7 @@ namespace galdeno.Modules.ContentPro
         // The stored row is updated, so title, sort, metadata and links are kept.
         ContentData CD1 = CD;
         // MyGlobals.FSet remembers the current set. ActiveC_CheckedChanged falls back to it when
-        // H_ID is empty, and BCategories_Click filters by it.
+        // H_ID is empty.
         MyGlobals.FSet = CD.FieldSetID;
 
         CD1.ContentID = Convert.ToInt32(H_Content.Value);
