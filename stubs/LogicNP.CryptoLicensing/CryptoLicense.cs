@@ -19,16 +19,17 @@ namespace LogicNP.CryptoLicensing
 
     public partial class CryptoLicense : IDisposable
     {
-        public CryptoLicense() { Status = LicenseStatus.NotLicensed; }
-        public CryptoLicense(string validationKey) : this() { }
+        public CryptoLicense() { }
+        public CryptoLicense(string validationKey) { }
 
         public string LicenseServiceURL { get; set; }
         public string LicenseServiceSettingsFilePath { get; set; }
         public LicenseStorageMode StorageMode { get; set; }
         public string FileStoragePath { get; set; }
 
-        public LicenseStatus Status { get; private set; }
-        public string LicenseCode { get; private set; }
+        // Whatever is stored, loaded or given, nothing validates: the status stays "not licensed".
+        public LicenseStatus Status { get { return LicenseStatus.NotLicensed; } }
+        public string LicenseCode { get { return null; } }
         public string UserData { get { return ""; } }
         public DateTime LeaseExpires { get { return DateTime.MinValue; } }
         public DateTime DateExpires { get { return DateTime.MinValue; } }
@@ -40,11 +41,10 @@ namespace LogicNP.CryptoLicensing
         protected virtual void SaveEvaluationInfo(byte[] info) { }
         protected virtual byte[] LoadEvaluationInfo() { return null; }
 
-        // Whatever is stored, nothing validates: the status stays "not licensed".
-        public bool Load() { Status = LicenseStatus.NotLicensed; return false; }
-        public void UpdateLicense(string data) { Status = LicenseStatus.NotLicensed; }
+        public bool Load() { return false; }
+        public void UpdateLicense(string data) { }
         public void RenewLease() { }
-        public void ResetStatus() { Status = LicenseStatus.NotLicensed; }
+        public void ResetStatus() { }
         public bool IsEvaluationLicense() { return false; }
 
         public Exception GetStatusException(LicenseStatus status)
@@ -52,12 +52,7 @@ namespace LogicNP.CryptoLicensing
             return status == LicenseStatus.OK ? null : new Exception("No valid licence (" + status + ").");
         }
 
-        public SerialValidationResult GetLicenseFromSerial(string serial)
-        {
-            LicenseCode = null;
-            Status = LicenseStatus.NotLicensed;
-            return SerialValidationResult.Failed;
-        }
+        public SerialValidationResult GetLicenseFromSerial(string serial) { return SerialValidationResult.Failed; }
 
         public bool GetLicenseFromProfile(string profileName, string userData) { return false; }
 
