@@ -1,6 +1,5 @@
 // Stand-in for the DNN host's sitemap page (site/Sitemap.aspx): the URLs of each sitemap provider the
 // site's web.config registers (<dotnetnuke><sitemap>), for the requested portal, as a sitemaps.org url set.
-using System;
 using System.Security;
 using System.Web.UI;
 using DotNetNuke.Entities.Portals;

@@ -1,6 +1,6 @@
 // Stand-in for DNN's data layer: the mapping attributes the modules put on their entity classes.
 // The repositories of the stand-in (Data/DataContext.cs) read TableName, PrimaryKey, Column and
-// IgnoreColumn; Cacheable and Scope are kept but change no result.
+// IgnoreColumn; Cacheable and Scope change no result and keep nothing.
 using System;
 using System.Web.Caching;
 
@@ -24,20 +24,13 @@ namespace DotNetNuke.ComponentModel.DataAnnotations
     [AttributeUsage(AttributeTargets.Class)]
     public partial class CacheableAttribute : Attribute
     {
-        public CacheableAttribute(string cacheKey, CacheItemPriority priority, int timeOut)
-        {
-            CacheKey = cacheKey; CachePriority = priority; CacheTimeOut = timeOut;
-        }
-        public string CacheKey { get; set; }
-        public CacheItemPriority CachePriority { get; set; }
-        public int CacheTimeOut { get; set; }
+        public CacheableAttribute(string cacheKey, CacheItemPriority priority, int timeOut) { }
     }
 
     [AttributeUsage(AttributeTargets.Class)]
     public partial class ScopeAttribute : Attribute
     {
-        public ScopeAttribute(string scope) { Scope = scope; }
-        public string Scope { get; set; }
+        public ScopeAttribute(string scope) { }
     }
 
     [AttributeUsage(AttributeTargets.Property)]

@@ -44,16 +44,13 @@ namespace DotNetNuke.Data
         void Delete(string sqlCondition, params object[] args);
     }
 
-    public abstract partial class DataProvider
+    /// <summary>MariaDB needs no owner or prefix before an object's name.</summary>
+    public partial class DataProvider
     {
-        static readonly DataProvider instance = new MariaDbDataProvider();
+        static readonly DataProvider instance = new DataProvider();
         public static DataProvider Instance() { return instance; }
-        public virtual string DatabaseOwner { get { return ""; } }
-        public virtual string ObjectQualifier { get { return ""; } }
-    }
-
-    public partial class MariaDbDataProvider : DataProvider
-    {
+        public string DatabaseOwner { get { return ""; } }
+        public string ObjectQualifier { get { return ""; } }
     }
 }
 

@@ -72,12 +72,6 @@ namespace DotNetNuke.Framework.JavaScriptLibraries
     }
 }
 
-namespace DotNetNuke.Framework.Providers
-{
-    /// <summary>Only imported by the modules; nothing in it is used.</summary>
-    public partial class StandInNamespace { }
-}
-
 namespace DotNetNuke.ComponentModel
 {
     public abstract partial class ComponentBase<TContract, TType> where TType : class, TContract, new()

@@ -9,22 +9,10 @@ using DotNetNuke.Entities.Tabs;
 using DotNetNuke.Entities.Users;
 using DotNetNuke.Framework;
 using DotNetNuke.Host;
-using DotNetNuke.Security.Roles;
 
 namespace DotNetNuke.Security
 {
     public enum SecurityAccessLevel { View, Edit, Host }
-
-    public partial class PortalSecurity
-    {
-        /// <summary>Whether the current user is in one of the ';'-separated roles (a super user is in all).</summary>
-        public static bool IsInRoles(string roles)
-        {
-            UserInfo user = UserController.GetCurrentUserInfo();
-            if (user.IsSuperUser) return true;
-            return (roles ?? "").Split(';').Any(role => user.Roles.Contains(role));
-        }
-    }
 }
 
 namespace DotNetNuke.Security.Permissions

@@ -1,7 +1,6 @@
 // Stand-in for DNN: DotNetNuke.Services.FileSystem, only what the modules call. Folders and files are
 // rows of the host tables Folders and Files; the files themselves lie under the portal's home
 // directory (FolderPath "" is the home directory, "Images/" a folder below it).
-using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;

@@ -11,9 +11,7 @@ using System.Web.Caching;
 using System.Web.Hosting;
 using System.Web.UI;
 using System.Xml;
-using DotNetNuke.Common;
 using DotNetNuke.ComponentModel;
-using DotNetNuke.Entities.Modules;
 using DotNetNuke.Entities.Portals;
 using DotNetNuke.Entities.Users;
 using DotNetNuke.Framework;
@@ -104,11 +102,6 @@ namespace DotNetNuke.Services.Exceptions
         {
             LogException(exc);
             if (ctrl != null) Skin.AddModuleMessage(ctrl, "Error: " + HttpUtility.HtmlEncode(exc.Message), ModuleMessage.ModuleMessageType.RedError);
-        }
-
-        public static void ProcessModuleLoadException(PortalModuleBase ctrl, Exception exc)
-        {
-            ProcessModuleLoadException((Control)ctrl, exc);
         }
     }
 }

@@ -4,7 +4,6 @@ using System;
 using System.Web;
 using System.Web.UI;
 using System.Web.UI.WebControls;
-using DotNetNuke.Entities.Modules;
 using DotNetNuke.Entities.Portals;
 using DotNetNuke.Modules.HTMLEditorProvider;
 using DotNetNuke.UI.Skins.Controls;
@@ -25,11 +24,6 @@ namespace DotNetNuke.UI.Skins
             {
                 control.Parent.Controls.AddAt(control.Parent.Controls.IndexOf(control), msg);
             }
-        }
-
-        public static void AddModuleMessage(PortalModuleBase control, string message, ModuleMessage.ModuleMessageType moduleMessageType)
-        {
-            AddModuleMessage((Control)control, message, moduleMessageType);
         }
     }
 
