@@ -18,19 +18,15 @@ namespace GaldeNo.Modules.Lucene.Net.Documents
 
     public class Field
     {
-        public enum Store { YES, NO }
-        public enum Index { NO, ANALYZED, NOT_ANALYZED }
+        // The indexer stores and indexes every field it adds.
+        public enum Store { YES }
+        public enum Index { ANALYZED, NOT_ANALYZED }
 
         internal readonly L.Documents.Field Inner;
 
         public Field(string name, string value, Store store, Index index)
         {
-            var type = new L.Documents.FieldType
-            {
-                IsStored = store == Store.YES,
-                IsIndexed = index != Index.NO,
-                IsTokenized = index == Index.ANALYZED
-            };
+            var type = new L.Documents.FieldType { IsStored = true, IsIndexed = true, IsTokenized = index == Index.ANALYZED };
             Inner = new L.Documents.Field(name, value ?? "", type);
         }
     }

@@ -11,8 +11,6 @@ namespace GaldeNo.Modules.Lucene.Net.Search
     public class Query
     {
         internal L.Search.Query Inner;
-
-        public override string ToString() { return Inner.ToString(); }
     }
 
     public class TermQuery : Query
@@ -29,16 +27,14 @@ namespace GaldeNo.Modules.Lucene.Net.Search
     public class ScoreDoc
     {
         public int Doc { get; internal set; }
-        public float Score { get; internal set; }
     }
 
     public class TopDocs
     {
-        public int TotalHits { get; internal set; }
         public ScoreDoc[] ScoreDocs { get; internal set; }
     }
 
-    public class IndexSearcher : System.IDisposable
+    public class IndexSearcher
     {
         private readonly L.Search.IndexSearcher inner;
 
@@ -49,14 +45,11 @@ namespace GaldeNo.Modules.Lucene.Net.Search
         {
             var top = inner.Search(query.Inner, filter == null ? null : filter.Inner, System.Math.Max(n, 1));
             var docs = new ScoreDoc[top.ScoreDocs.Length];
-            for (int i = 0; i < docs.Length; i++) docs[i] = new ScoreDoc { Doc = top.ScoreDocs[i].Doc, Score = top.ScoreDocs[i].Score };
-            return new TopDocs { TotalHits = top.TotalHits, ScoreDocs = docs };
+            for (int i = 0; i < docs.Length; i++) docs[i] = new ScoreDoc { Doc = top.ScoreDocs[i].Doc };
+            return new TopDocs { ScoreDocs = docs };
         }
 
         public Document Doc(int i) { return new Document(inner.Doc(i)); }
-
-        /// <summary>The searcher does not own the reader it was given; nothing to release.</summary>
-        public void Dispose() { }
     }
 }
 
