@@ -91,7 +91,6 @@ namespace DnnHost
         public override string GetFilePath() { return ctx.Request.Url.LocalPath; }
         public override string GetFilePathTranslated() { return MapPath(GetFilePath()); }
         public override string GetPathInfo() { return ""; }
-        public override string GetQueryString() { return ctx.Request.Url.Query.TrimStart('?'); }
         public override string GetRemoteAddress() { return ctx.Request.RemoteEndPoint.Address.ToString(); }
         public override int GetRemotePort() { return ctx.Request.RemoteEndPoint.Port; }
         public override string GetLocalAddress() { return ctx.Request.LocalEndPoint.Address.ToString(); }
@@ -117,7 +116,6 @@ namespace DnnHost
         public override int GetPreloadedEntityBodyLength() { return body.Length; }
         public override int GetTotalEntityBodyLength() { return body.Length; }
         public override bool IsEntireEntityBodyIsPreloaded() { return true; }
-        public override int ReadEntityBody(byte[] buffer, int size) { return 0; }
 
         public override void SendStatus(int statusCode, string statusDescription)
         {
@@ -160,11 +158,6 @@ namespace DnnHost
                 int n = fs.Read(buf, 0, buf.Length);
                 output.Write(buf, 0, n);
             }
-        }
-
-        public override void SendResponseFromFile(IntPtr handle, long offset, long length)
-        {
-            throw new NotSupportedException();
         }
 
         public override void FlushResponse(bool finalFlush) { }

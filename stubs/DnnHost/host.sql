@@ -21,7 +21,7 @@ CREATE TABLE DesktopModules (DesktopModuleID INT AUTO_INCREMENT PRIMARY KEY, Mod
   FolderName VARCHAR(128) NOT NULL, FriendlyName VARCHAR(128) NOT NULL, BusinessControllerClass VARCHAR(200) NOT NULL DEFAULT '',
   Version VARCHAR(20) NOT NULL DEFAULT '');
 CREATE TABLE ModuleDefinitions (ModuleDefID INT AUTO_INCREMENT PRIMARY KEY, DesktopModuleID INT NOT NULL, FriendlyName VARCHAR(128) NOT NULL);
--- ControlKey '' is the module's view; ControlType 'SkinObject' marks a skin object.
+-- ControlKey '' is the module's view.
 CREATE TABLE ModuleControls (ModuleControlID INT AUTO_INCREMENT PRIMARY KEY, ModuleDefID INT NULL, ControlKey VARCHAR(50) NOT NULL DEFAULT '',
   ControlSrc VARCHAR(256) NOT NULL, ControlTitle VARCHAR(50) NOT NULL DEFAULT '');
 CREATE TABLE Modules (ModuleID INT AUTO_INCREMENT PRIMARY KEY, PortalID INT NOT NULL, ModuleDefID INT NOT NULL,
