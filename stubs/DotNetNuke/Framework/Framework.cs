@@ -1,8 +1,11 @@
 // Stand-in for DNN: DotNetNuke.Framework (service locator, the page class, script registration,
 // reflection) and DotNetNuke.ComponentModel.ComponentBase, only what the modules call.
 using System;
+using System.Collections.Generic;
 using System.Linq;
+using System.Reflection;
 using System.Web;
+using System.Web.Compilation;
 using System.Web.UI;
 using System.Web.UI.HtmlControls;
 using DotNetNuke.Web.Client.ClientResourceManagement;
@@ -56,6 +59,13 @@ namespace DotNetNuke.Framework
                 : AppDomain.CurrentDomain.GetAssemblies().Select(a => a.GetType(typeName)).FirstOrDefault(t => t != null);
             if (type == null) throw new TypeLoadException("No provider class " + typeName + " for '" + objectProviderType + "'.");
             return Activator.CreateInstance(type);
+        }
+
+        /// <summary>The types of the site's assemblies (those of an assembly that fails to load in part are skipped).</summary>
+        internal static IEnumerable<Type> SiteTypes()
+        {
+            return BuildManager.GetReferencedAssemblies().Cast<Assembly>()
+                .SelectMany(a => { try { return a.GetTypes(); } catch (ReflectionTypeLoadException ex) { return ex.Types.Where(t => t != null).ToArray(); } });
         }
     }
 }

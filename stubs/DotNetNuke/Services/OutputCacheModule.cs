@@ -5,9 +5,7 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using System.Reflection;
 using System.Web;
-using System.Web.Compilation;
 using DotNetNuke.Host;
 
 namespace DotNetNuke.Services.OutputCache
@@ -78,8 +76,7 @@ namespace DotNetNuke.Services.OutputCache
                 OutputCachingProvider provider;
                 if (!providers.TryGetValue(name, out provider))
                 {
-                    Type type = BuildManager.GetReferencedAssemblies().Cast<Assembly>()
-                        .SelectMany(a => { try { return a.GetTypes(); } catch (ReflectionTypeLoadException ex) { return ex.Types.Where(t => t != null).ToArray(); } })
+                    Type type = DotNetNuke.Framework.Reflection.SiteTypes()
                         .FirstOrDefault(t => t.Name == name && typeof(OutputCachingProvider).IsAssignableFrom(t) && !t.IsAbstract);
                     providers[name] = provider = type == null ? null : (OutputCachingProvider)Activator.CreateInstance(type);
                 }

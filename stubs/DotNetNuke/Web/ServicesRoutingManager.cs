@@ -3,10 +3,7 @@
 // ~/DesktopModules/<moduleFolderName>/API/<url>.
 using System;
 using System.Collections.Generic;
-using System.Linq;
-using System.Reflection;
 using System.Web;
-using System.Web.Compilation;
 using System.Web.Http;
 using System.Web.Routing;
 
@@ -22,8 +19,7 @@ namespace DotNetNuke.Web.Api
             {
                 if (registered) return;
                 registered = true;
-                foreach (Type t in BuildManager.GetReferencedAssemblies().Cast<Assembly>()
-                         .SelectMany(a => { try { return a.GetTypes(); } catch (ReflectionTypeLoadException ex) { return ex.Types.Where(x => x != null).ToArray(); } }))
+                foreach (Type t in DotNetNuke.Framework.Reflection.SiteTypes())
                     if (typeof(IServiceRouteMapper).IsAssignableFrom(t) && t.IsClass && !t.IsAbstract)
                         ((IServiceRouteMapper)Activator.CreateInstance(t)).RegisterRoutes(this);
             }
