@@ -37,7 +37,7 @@ namespace DotNetNuke.Entities.Host
 {
     public partial class Host
     {
-        /// <summary>The stand-in host serves Default.aspx?tabid= addresses only.</summary>
+        /// <summary>Pages are Default.aspx?tabid= addresses (only the URL providers' item paths are rewritten).</summary>
         public static bool UseFriendlyUrls { get { return false; } }
     }
 }

@@ -6,7 +6,7 @@ using DotNetNuke.Services.Localization;
 
 namespace DotNetNuke.UI.UserControls
 {
-    public partial class LabelControl
+    public partial class LabelControl : UserControl
     {
         protected override void Render(HtmlTextWriter writer)
         {

@@ -79,9 +79,6 @@ namespace DotNetNuke.UI.Modules
 
 namespace DotNetNuke.UI.UserControls
 {
-    /// <summary>A field label (the .ascx holds its markup).</summary>
-    public partial class LabelControl : UserControl { }
-
     /// <summary>A link box: the URL typed into a text box.</summary>
     public partial class UrlControl : UserControl
     {
