@@ -2,7 +2,6 @@
 using System;
 using System.Collections.Generic;
 using System.Collections.Specialized;
-using System.Linq;
 using System.Text;
 using System.Text.RegularExpressions;
 using System.Web.Hosting;
@@ -38,7 +37,7 @@ namespace DotNetNuke.Entities.Host
 {
     public partial class Host
     {
-        /// <summary>The stand-in host serves Default.aspx?tabid= addresses only.</summary>
+        /// <summary>Pages are Default.aspx?tabid= addresses (only the URL providers' item paths are rewritten).</summary>
         public static bool UseFriendlyUrls { get { return false; } }
     }
 }

@@ -1,8 +1,11 @@
 // Stand-in for DNN: DotNetNuke.Framework (service locator, the page class, script registration,
 // reflection) and DotNetNuke.ComponentModel.ComponentBase, only what the modules call.
 using System;
+using System.Collections.Generic;
 using System.Linq;
+using System.Reflection;
 using System.Web;
+using System.Web.Compilation;
 using System.Web.UI;
 using System.Web.UI.HtmlControls;
 using DotNetNuke.Web.Client.ClientResourceManagement;
@@ -57,6 +60,13 @@ namespace DotNetNuke.Framework
             if (type == null) throw new TypeLoadException("No provider class " + typeName + " for '" + objectProviderType + "'.");
             return Activator.CreateInstance(type);
         }
+
+        /// <summary>The types of the site's assemblies (those of an assembly that fails to load in part are skipped).</summary>
+        internal static IEnumerable<Type> SiteTypes()
+        {
+            return BuildManager.GetReferencedAssemblies().Cast<Assembly>()
+                .SelectMany(a => { try { return a.GetTypes(); } catch (ReflectionTypeLoadException ex) { return ex.Types.Where(t => t != null).ToArray(); } });
+        }
     }
 }
 
@@ -70,12 +80,6 @@ namespace DotNetNuke.Framework.JavaScriptLibraries
             if (string.Equals(jsname, "jQuery", StringComparison.OrdinalIgnoreCase)) DotNetNuke.Framework.jQuery.RequestRegistration();
         }
     }
-}
-
-namespace DotNetNuke.Framework.Providers
-{
-    /// <summary>Only imported by the modules; nothing in it is used.</summary>
-    public partial class StandInNamespace { }
 }
 
 namespace DotNetNuke.ComponentModel

@@ -4,7 +4,6 @@ using System;
 using System.Web;
 using System.Web.UI;
 using System.Web.UI.WebControls;
-using DotNetNuke.Entities.Modules;
 using DotNetNuke.Entities.Portals;
 using DotNetNuke.Modules.HTMLEditorProvider;
 using DotNetNuke.UI.Skins.Controls;
@@ -25,11 +24,6 @@ namespace DotNetNuke.UI.Skins
             {
                 control.Parent.Controls.AddAt(control.Parent.Controls.IndexOf(control), msg);
             }
-        }
-
-        public static void AddModuleMessage(PortalModuleBase control, string message, ModuleMessage.ModuleMessageType moduleMessageType)
-        {
-            AddModuleMessage((Control)control, message, moduleMessageType);
         }
     }
 
@@ -85,9 +79,6 @@ namespace DotNetNuke.UI.Modules
 
 namespace DotNetNuke.UI.UserControls
 {
-    /// <summary>A field label (the .ascx holds its markup).</summary>
-    public partial class LabelControl : UserControl { }
-
     /// <summary>A link box: the URL typed into a text box.</summary>
     public partial class UrlControl : UserControl
     {
