@@ -1,4 +1,4 @@
-<%@ Control Language="C#" AutoEventWireup="false" Inherits="GaldeNo.Modules.psSiteSearch.Settings" %>
+<%@ Control Language="VB" AutoEventWireup="false" Inherits="GaldeNo.Modules.psSiteSearch.Settings" %>
 <%@ Register TagPrefix="dnn" TagName="Label" Src="~/controls/LabelControl.ascx" %>
 <%@ Register TagPrefix="dnn" TagName="Url" Src="~/controls/URLControl.ascx" %>
 <div class="dnnForm">

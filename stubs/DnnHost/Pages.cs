@@ -46,12 +46,18 @@ namespace DnnHost
                     AddModule(Convert.ToInt32(r["ModuleID"]), tabId, "");
         }
 
+        /// <summary>No indentation: Mono's writer indents inside a text area, which would add to its value on each round trip.</summary>
+        protected override HtmlTextWriter CreateHtmlTextWriter(System.IO.TextWriter tw)
+        {
+            return new HtmlTextWriter(tw, "");
+        }
+
         /// <summary>Loads the module's control for the key into the content pane; a control that fails to load shows its error.</summary>
         void AddModule(int moduleId, int tabId, string key)
         {
             ModuleInfo module = new ModuleController().GetModule(moduleId, tabId, true);
             if (module == null) return;
-            var control = HostDb.Query("SELECT ControlSrc, ControlTitle FROM ModuleControls WHERE ModuleDefID = @0 AND ControlKey = @1",
+            var control = HostDb.Query("SELECT ControlSrc, ControlTitle, ControlType FROM ModuleControls WHERE ModuleDefID = @0 AND ControlKey = @1",
                                        module.ModuleDefID, key).FirstOrDefault();
             var box = new Panel { CssClass = "DnnModule" };
             ContentPane.Controls.Add(box);
@@ -60,6 +66,14 @@ namespace DnnHost
             if (control == null)
             {
                 box.Controls.Add(new LiteralControl("<p class=\"error\">No control '" + HttpUtility.HtmlEncode(key) + "' for this module.</p>"));
+                return;
+            }
+            // DNN opens a screen that needs edit rights (ControlType 1) only to those who may edit the module.
+            if (Convert.ToInt32(control["ControlType"]) > 0 &&
+                !DotNetNuke.Security.Permissions.ModulePermissionController.HasModuleAccess(DotNetNuke.Security.SecurityAccessLevel.Edit, "", module))
+            {
+                if (!Request.IsAuthenticated) Response.Redirect(FormsAuthentication.LoginUrl + "?ReturnUrl=" + HttpUtility.UrlEncode(Request.RawUrl));
+                box.Controls.Add(new LiteralControl("<p class=\"error\">Access denied.</p>"));
                 return;
             }
             string src = Convert.ToString(control["ControlSrc"]);

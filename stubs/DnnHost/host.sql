@@ -21,9 +21,9 @@ CREATE TABLE DesktopModules (DesktopModuleID INT AUTO_INCREMENT PRIMARY KEY, Mod
   FolderName VARCHAR(128) NOT NULL, FriendlyName VARCHAR(128) NOT NULL, BusinessControllerClass VARCHAR(200) NOT NULL DEFAULT '',
   Version VARCHAR(20) NOT NULL DEFAULT '');
 CREATE TABLE ModuleDefinitions (ModuleDefID INT AUTO_INCREMENT PRIMARY KEY, DesktopModuleID INT NOT NULL, FriendlyName VARCHAR(128) NOT NULL);
--- ControlKey '' is the module's view.
+-- ControlKey '' is the module's view; ControlType 1 (edit) opens only for those who may edit the module, 0 for all.
 CREATE TABLE ModuleControls (ModuleControlID INT AUTO_INCREMENT PRIMARY KEY, ModuleDefID INT NULL, ControlKey VARCHAR(50) NOT NULL DEFAULT '',
-  ControlSrc VARCHAR(256) NOT NULL, ControlTitle VARCHAR(50) NOT NULL DEFAULT '');
+  ControlSrc VARCHAR(256) NOT NULL, ControlTitle VARCHAR(50) NOT NULL DEFAULT '', ControlType INT NOT NULL DEFAULT 0);
 CREATE TABLE Modules (ModuleID INT AUTO_INCREMENT PRIMARY KEY, PortalID INT NOT NULL, ModuleDefID INT NOT NULL,
   AllTabs TINYINT(1) NOT NULL DEFAULT 0, IsDeleted TINYINT(1) NOT NULL DEFAULT 0, CreatedOnDate DATETIME NOT NULL DEFAULT NOW());
 CREATE TABLE TabModules (TabModuleID INT AUTO_INCREMENT PRIMARY KEY, TabID INT NOT NULL, ModuleID INT NOT NULL,
@@ -117,3 +117,6 @@ INSERT INTO Tabs (PortalID, TabName, Title, TabPath, TabOrder) VALUES (0, 'Searc
 SET @searchTab = LAST_INSERT_ID();
 INSERT INTO Modules (PortalID, ModuleDefID) VALUES (0, @searchDef);
 INSERT INTO TabModules (TabID, ModuleID, ModuleTitle) VALUES (@searchTab, LAST_INSERT_ID(), 'Search Results');
+
+-- A module's screens opened by a key need edit rights on the module (DNN's control type Edit).
+UPDATE ModuleControls SET ControlType = 1 WHERE ControlKey <> '';

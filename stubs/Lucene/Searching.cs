@@ -63,11 +63,6 @@ namespace GaldeNo.Modules.Lucene.Net.QueryParsers
 
         protected QueryParser() { }
 
-        public QueryParser(Version matchVersion, string field, Analyzer a)
-        {
-            Inner = new L.QueryParsers.Classic.QueryParser(VersionMap.Of(matchVersion), field, a.Inner);
-        }
-
         public Operator DefaultOperator
         {
             get { return Inner.DefaultOperator == L.QueryParsers.Classic.Operator.AND ? Operator.AND : Operator.OR; }

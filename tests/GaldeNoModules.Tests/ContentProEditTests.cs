@@ -133,6 +133,26 @@ namespace GaldeNoModules.Tests
         }
 
         [Fact]
+        public void EditScreenOpensOnlyForThoseWhoMayEditTheModule()
+        {
+            var visitor = new Site();
+            visitor.Get("/Default.aspx?tabid=1&mid=1&ctl=ImportData");
+            Assert.Contains("/Login.aspx?ReturnUrl=", visitor.Url);
+            Assert.Contains("Access denied.", new Site().SignIn("user", "user123").Get("/Default.aspx?tabid=1&mid=1&ctl=ImportData"));
+        }
+
+        [Fact]
+        public void ItemOfASetWithARequiredImageIsAdded()
+        {
+            var set = NewSet(3);
+            int image = new FieldsController().GetFields(set.FieldSetID).Single().FieldID;
+            Open("AddContent", "&FieldSetID=" + set.FieldSetID);
+            Post("ctr1_AddContent$BAddArt", "", "ctr1_AddContent$Titletxt", "Pictured", "ctr1_AddContent$txtUrlName", "pictured-" + tag,
+                "ctr1_AddContent$txtF" + image + "$FileID", "1");
+            Assert.Equal(1L, Db("SELECT COUNT(*) FROM ContentPro_Content WHERE FieldSetID = @0", set.FieldSetID));
+        }
+
+        [Fact]
         public void EmptyRequiredFieldIsRefusedByItsValidatorInTheBrowser()
         {
             var set = NewSet(2);

@@ -232,6 +232,7 @@ namespace GaldeNoModules.Tests
             Assert.NotNull(Node(html, "Hotter " + key));
             Assert.NotNull(Node(html, "Cold " + key));
             Assert.True(Stored("Cold " + key).IsTag);
+            Assert.Equal("", Stored("Hotter " + key).CatDescription);
         }
 
         [Fact]

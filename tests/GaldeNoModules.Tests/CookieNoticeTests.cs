@@ -1,6 +1,7 @@
 using System;
 using System.IO;
 using System.Net;
+using System.Threading;
 using DotNetNuke.Host;
 using Xunit;
 
@@ -61,18 +62,26 @@ namespace GaldeNoModules.Tests
         }
 
         [Fact]
-        public void ContinueInTheBrowserSetsTheCookieAndTheNextPageHasNoNotice()
+        public void NoticeAppearsInTheBrowserAndContinueSetsTheCookieAndHidesIt()
         {
-            Set("NoticeDirection", "2");
             string url = Site.Root + "/Default.aspx?tabid=" + tabId + "&mid=" + moduleId + "&ctl=NoticeTest";
-            using (var browser = new Browser())
+            // Direction 2 slides the notice in at the foot of the page; 5 shows it as a modal over the page.
+            foreach (var direction in new[] { "2", "5" })
             {
-                browser.Open(url);
-                Assert.Equal("true", browser.Eval("document.querySelector('.psCookieNotice') !== null"));
-                browser.Eval("document.querySelector('.psCookieNotice a[onclick*=psConfirmCookies]').click()");
-                Assert.Contains("psConfirmCookies=true", browser.Eval("document.cookie"));
-                browser.Open(url);
-                Assert.Equal("false", browser.Eval("document.querySelector('.psCookieNotice') !== null"));
+                HostDb.Execute("DELETE FROM ModuleSettings WHERE ModuleID = @0", moduleId);
+                Set("NoticeDirection", direction);
+                using (var browser = new Browser())
+                {
+                    browser.Open(url);
+                    for (int i = 0; i < 20 && browser.Eval("jQuery('.psCookieNotice').is(':visible')") != "true"; i++) Thread.Sleep(250);
+                    Assert.Equal("true", browser.Eval("jQuery('.psCookieNotice').is(':visible')"));
+                    Assert.Equal(direction == "5" ? "1" : "0", browser.Eval("jQuery('.simplemodal-overlay:visible').length"));
+                    browser.Eval("jQuery('.psCookieNotice a[onclick*=psConfirmCookies]')[0].click()");
+                    Assert.Equal("0", browser.Eval("jQuery('.psCookieNotice:visible, .simplemodal-overlay').length"));
+                    Assert.Contains("psConfirmCookies=true", browser.Eval("document.cookie"));
+                    browser.Open(url);
+                    Assert.Equal("false", browser.Eval("document.querySelector('.psCookieNotice') !== null"));
+                }
             }
         }
 

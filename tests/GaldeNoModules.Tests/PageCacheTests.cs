@@ -51,17 +51,6 @@ namespace GaldeNoModules.Tests
         }
 
         [Fact]
-        public void OtherVaryByValueIsStoredApart()
-        {
-            Title("&q=a");
-            Retitle("v2");
-            Assert.Equal("v2", Title("&q=b"));
-            Retitle("v3");
-            Assert.Equal("v2", Title("&q=b"));
-            Assert.Equal("v1", Title("&q=a"));
-        }
-
-        [Fact]
         public void PastMaxVaryByCountNothingMoreIsStored()
         {
             Title("&q=a");

@@ -20,6 +20,8 @@ Public Class IndexerRun
         NewsTab = Tab("News", "Walrus gazette", "")
         Tab("Events", "Pelican almanac", "")
         Tab("Old page", "Old page", "/OldPage.aspx")
+        File.WriteAllText(Path.Combine(Site.SiteDir, "Portals/0/garden.html"), "<html><body><h1>Garden Index</h1><p>Welcome to the garden</p></body></html>")
+        Tab("Garden", "Garden", "/Portals/0/garden.html")
         ' The list links every item (links with tabid= are one page to the crawler); item Alpha's body gets a word
         ' of its own (not held by pages of earlier runs); item Bravo opens instead of redirecting.
         Articles.Show(Sub(v) v.NumArticles = 20, "")
@@ -115,6 +117,13 @@ Public Class IndexerTests
         Dim page As String = Site.Root & "/" & run.Articles.TabName & "/"
         Assert.Contains("Adding " & page & run.Articles.Bravo.Url & "<br />", run.Notes)
         Assert.Contains("<ol class=""psSearchResults""><li><a href=""" & page & run.Articles.Alpha.Url & """>", run.Search("quokka" & run.Articles.Set.FieldSetID))
+    End Sub
+
+    <Fact>
+    Public Sub EveryWordOfAPageIsFoundAndItsSnippetReadsAsThePage()
+        For Each word As String In {"index", "welcome"}
+            Assert.Contains("/Portals/0/garden.html"">garden.html</a><div class=""psSearchText"">Garden Index Welcome to the garden</div>", run.Search(word))
+        Next
     End Sub
 
     <Fact>

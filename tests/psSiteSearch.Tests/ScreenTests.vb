@@ -26,7 +26,11 @@ Public Class ScreenTests
         admin.Get("/Default.aspx?tabid=" & m.TabId & "&mid=" & m.ModuleId & "&ctl=Edit")
         Assert.DoesNotContain(p & "cmdDelete", admin.Html)
 
+        Dim aborts As String = "SELECT COUNT(*) FROM EventLog WHERE LogProperties LIKE '%ThreadAbortException%'"
+        Dim abortsBefore As Object = HostDb.Scalar(aborts)
         admin.Post(New Dictionary(Of String, String) From {{p & "tbxURL", "http://127.0.0.1:9/a/"}, {p & "cbxEnableSpidering", "on"}}, p & "cmdUpdate")
+        ' The save ends in a redirect, which is no error to log.
+        Assert.Equal(abortsBefore, HostDb.Scalar(aborts))
         Dim added As psSiteSearchInfo = ctl.GetpsSiteSearch(m.ModuleId, 1)
         Assert.Equal(1, added.EnableSpidering)
         Assert.Contains("value=""http://127.0.0.1:9/a/""", admin.Html)

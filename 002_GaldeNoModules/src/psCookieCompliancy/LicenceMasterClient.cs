@@ -32,7 +32,7 @@ namespace GaldeNo.Modules.psCookieCompliancy
 
         protected override void OnInit(EventArgs e)
         {
-            base.OnInit(e);
+            
         }
     }
 

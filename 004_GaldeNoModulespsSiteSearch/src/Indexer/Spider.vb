@@ -131,7 +131,7 @@ Namespace Indexer
                         skipped.Remove()
                     Next
                     Dim bodyNode As HtmlNode = If(doc.DocumentNode.SelectSingleNode("//body"), doc.DocumentNode)
-                    contents = CleanText(bodyNode.InnerText)
+                    contents = CleanText(String.Join(" ", bodyNode.DescendantsAndSelf().Where(Function(n) n.NodeType = HtmlNodeType.Text).Select(Function(n) n.InnerText)))
                 Else
                     If UseLinkTitle = 1 AndAlso item(2) <> "" Then title = item(2)
                     If contentType.StartsWith("text/", StringComparison.OrdinalIgnoreCase) Then contents = body

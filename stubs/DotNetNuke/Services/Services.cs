@@ -97,9 +97,10 @@ namespace DotNetNuke.Services.Exceptions
             new EventLogController().AddLog(log);
         }
 
-        /// <summary>Logs the exception and shows its message at the top of the control.</summary>
+        /// <summary>Logs the exception and shows its message at the top of the control; a thread abort (a redirect) passes.</summary>
         public static void ProcessModuleLoadException(Control ctrl, Exception exc)
         {
+            if (exc is System.Threading.ThreadAbortException) return;
             LogException(exc);
             if (ctrl != null) Skin.AddModuleMessage(ctrl, "Error: " + HttpUtility.HtmlEncode(exc.Message), ModuleMessage.ModuleMessageType.RedError);
         }

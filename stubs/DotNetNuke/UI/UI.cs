@@ -85,6 +85,8 @@ namespace DotNetNuke.UI.UserControls
         private readonly TextBox url = new TextBox { ID = "txtUrl" };
 
         public string Url { get { return url.Text; } set { url.Text = value; } }
+        /// <summary>In DNN a required link offers no "none" choice; the stand-in's text box has none to drop.</summary>
+        public bool Required { get; set; }
         public bool ShowFiles { get; set; }
         public bool ShowImages { get; set; }
         public bool ShowLog { get; set; }

@@ -102,6 +102,9 @@ namespace DotNetNuke.Web.UI.WebControls
 
         public string FileFilter { get; set; }
 
+        /// <summary>In DNN a required picker offers no "none" choice; the stand-in's text box has none to drop.</summary>
+        public bool Required { get; set; }
+
         public int FileID
         {
             get { int id; return int.TryParse(fileId.Text, out id) ? id : -1; }
