@@ -678,16 +678,16 @@ namespace galdeno.Modules.ContentPro
                         }
                     }
 
-                    // Picker and URL controls take their own Required flag; every other required
-                    // input gets a validator in the "psForm" group, which the save button is
-                    // expected to validate.
+                    // Picker and URL controls take their own Required flag; a check box or
+                    // check-box list takes no validator; every other required input gets a
+                    // validator in the "psForm" group, which the save button is expected to validate.
                     if (f.Required == true)
                     {
                         if (field.TypeID == 3 || field.TypeID == 6 || field.TypeID == 7)
                         {
                             ((dynamic)control).Required = true;
                         }
-                        else
+                        else if (field.TypeID != 0 && field.TypeID != 10)
                         {
                             RequiredFieldValidator rfv1 = new RequiredFieldValidator();
 

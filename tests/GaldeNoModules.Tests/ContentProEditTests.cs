@@ -42,7 +42,7 @@ namespace GaldeNoModules.Tests
             var set = new FieldSet { FieldSetName = "Set " + tag, FSetTypeID = 1, Version = 5 };
             new FieldSetController().CreateFieldSet(set);
             for (int i = 0; i < types.Length; i++)
-                new FieldsController().CreateField(new Field { FieldName = "F" + i, TypeID = types[i], FieldSetID = set.FieldSetID, Sort = i, Required = i == 0 });
+                new FieldsController().CreateField(new Field { FieldName = "F" + i, TypeID = types[i], FieldSetID = set.FieldSetID, Sort = i, Required = true });
             return set;
         }
 
@@ -93,7 +93,7 @@ namespace GaldeNoModules.Tests
         [Fact]
         public void ItemsAreAddedWithTagsAndCategoriesEditedWithAVersionAndDeactivated()
         {
-            var set = NewSet(2, 10);
+            var set = NewSet(2, 10, 0);
             var ids = new FieldsController().GetFields(set.FieldSetID).Select(f => f.FieldID).ToList();
             int list = ids[1];
             foreach (var v in new[] { "ac", "gps", "roof" }) new FieldOptionsController().CreateFieldOptions(new FieldOptions { FieldID = list, Text = v.ToUpper(), Value = v });
