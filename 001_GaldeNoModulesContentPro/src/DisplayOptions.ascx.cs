@@ -1671,6 +1671,7 @@ namespace galdeno.Modules.ContentPro
                     DDSelectTemplate.DataBind();
                     DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(Convert.ToInt32(DDSelectFSet.SelectedValue), 3);
                     DDSelectTemplate.DataBind();
+                    DDSelectTemplate.Items.Insert(0, objDDListDefaultValue);
                     // This throws if DDCatTagFSet does not contain the chosen value. It returns
                     // early so nothing after this runs for category/tag views.
                     DDCatTagFSet.SelectedValue = DDSelectFSet.SelectedValue;

@@ -132,21 +132,29 @@ namespace GaldeNoModules.Tests
             Assert.Equal(1, Convert.ToInt32(Db("SELECT Active FROM ContentPro_Content WHERE ContentID = @0", first.ContentID)));
         }
 
+        /// <summary>AddContent's empty required field, and DisplayOptions' category/tag view of a set with no such template.</summary>
         [Fact]
-        public void EmptyRequiredFieldIsRefusedByItsValidatorInTheBrowser()
+        public void EmptyRequiredChoiceIsRefusedByItsValidatorInTheBrowser()
         {
             var set = NewSet(2);
             using (var browser = new Browser())
             {
+                Func<string, string, string> click = (script, message) =>
+                {
+                    browser.Eval(script);
+                    System.Threading.Thread.Sleep(1500);
+                    return browser.Eval("Array.prototype.some.call(document.querySelectorAll('span'), function (s) { return s.textContent == '" + message +
+                        "' && getComputedStyle(s).display != 'none' && getComputedStyle(s).visibility != 'hidden'; })");
+                };
                 browser.Open(Site.Root + "/Login.aspx");
-                browser.Eval("document.getElementById('txtUsername').value = 'admin'; document.getElementById('txtPassword').value = 'admin123'; " +
-                             "document.getElementById('cmdLogin').click()");
-                System.Threading.Thread.Sleep(1500);
+                click("document.getElementById('txtUsername').value = 'admin'; document.getElementById('txtPassword').value = 'admin123'; " +
+                      "document.getElementById('cmdLogin').click()", "");
                 browser.Open(Site.Root + "/Default.aspx?tabid=1&mid=1&ctl=AddContent&FieldSetID=" + set.FieldSetID);
-                browser.Eval("document.getElementById('ctr1_AddContent_Titletxt').value = 'No model'; document.getElementById('ctr1_AddContent_BAddArt').click()");
-                System.Threading.Thread.Sleep(1500);
-                Assert.Equal("true", browser.Eval("Array.prototype.some.call(document.querySelectorAll('span'), function (s) { " +
-                    "return s.textContent == 'This field is required.' && getComputedStyle(s).display != 'none' && getComputedStyle(s).visibility != 'hidden'; })"));
+                Assert.Equal("true", click("document.getElementById('ctr1_AddContent_Titletxt').value = 'No model'; document.getElementById('ctr1_AddContent_BAddArt').click()", "This field is required."));
+                browser.Open(Site.Root + "/Default.aspx?tabid=1&mid=1&ctl=DisplayOptions");
+                click("document.getElementById('ctr1_DisplayOptions_CCategoryTag').click()", "");
+                click("var l = document.getElementById('ctr1_DisplayOptions_DDSelectFSet'); l.value = '" + set.FieldSetID + "'; l.onchange()", "");
+                Assert.Equal("true", click("document.getElementById('ctr1_DisplayOptions_BFinish').click()", "Please select a template."));
             }
             Assert.Equal(0L, Db("SELECT COUNT(*) FROM ContentPro_Content WHERE FieldSetID = @0", set.FieldSetID));
         }
