@@ -168,14 +168,15 @@ CREATE PROCEDURE ContentPro_GetArchive(pFSet INT)
   GROUP BY YEAR(CreatedDT), MONTH(CreatedDT)
   ORDER BY YEAR(CreatedDT) DESC, MONTH(CreatedDT) DESC//
 
--- Every comment of an item, deleted ones included, each thread (a top-level comment) followed by
--- its replies, oldest first.
+-- The approved comments of an item, deleted ones included, each thread (a top-level comment)
+-- followed by its replies, oldest first.
 CREATE PROCEDURE ContentPro_GetCommentsForContent(pContentID INT)
   WITH RECURSIVE thread AS (
     SELECT m.*, CAST(LPAD(m.CommentID, 10, '0') AS CHAR(1000)) AS Path FROM ContentPro_Comments m
-    WHERE m.ContentID = pContentID AND m.ParentID = -1
+    WHERE m.ContentID = pContentID AND m.ParentID = -1 AND m.Approved = 1
     UNION ALL
-    SELECT m.*, CONCAT(t.Path, '/', LPAD(m.CommentID, 10, '0')) FROM ContentPro_Comments m JOIN thread t ON m.ParentID = t.CommentID)
+    SELECT m.*, CONCAT(t.Path, '/', LPAD(m.CommentID, 10, '0')) FROM ContentPro_Comments m JOIN thread t ON m.ParentID = t.CommentID
+    WHERE m.Approved = 1)
   SELECT * FROM thread ORDER BY Path//
 
 -- Comments (not deleted) on items of set pFieldSetID whose field chosen by pFilter contains pText:

@@ -255,6 +255,14 @@ namespace GaldeNoModules.Tests
             Assert.Contains("Nice one, says Ann", html);
             Assert.Contains(">Ann</span>", html);
             Assert.Equal(1, Convert.ToInt32(HostDb.Scalar("SELECT COUNT(*) FROM ContentPro_Comments WHERE Comment = 'Nice one, says Ann' AND ParentID = -1 AND ContentID = @0", s.Alpha.ContentID)));
+            var comments = new CommentsController();
+            var ann = comments.GetCommentsN(Convert.ToInt32(HostDb.Scalar("SELECT CommentID FROM ContentPro_Comments WHERE Comment = 'Nice one, says Ann' AND ContentID = @0", s.Alpha.ContentID)));
+            ann.Approved = false;
+            comments.UpdateComments(ann);
+            Assert.DoesNotContain("Nice one, says Ann", site.Get(s.Url("&id=" + s.Alpha.ContentID)));
+            ann.Approved = true;
+            comments.UpdateComments(ann);
+            Assert.Contains("Nice one, says Ann", site.Get(s.Url("&id=" + s.Alpha.ContentID)));
         }
 
         [Fact]
