@@ -88,7 +88,10 @@ namespace GaldeNoModules.Tests
         public void Ventrian_import_copies_posts_categories_tags_comments_and_image_content()
         {
             File.WriteAllBytes(Home + "v" + u + ".png", new byte[] { 1, 2, 3 });
-            Source(new Ventrian_Category { CategoryID = 3, Name = "Cars" + u });
+            var news = new Categories { CatName = "News" + u, CatUrl = "news" + u, IsPublic = true };
+            new CategoriesController().CreateCategory(news);
+            Source(new Ventrian_Category { CategoryID = 3, Name = "Cars" + u }, new Ventrian_Category { CategoryID = 5, Name = "News" + u },
+                new Ventrian_Category { CategoryID = 6, Name = "Local" + u, ParentID = 5 });
             Source(new Ventrian_Tag { TagID = 4, Name = "red" + u, NameLowered = "red" + u });
             Source(new Ventrian_Post { ArticleID = 1, Title = "One" + u, IsApproved = true }, new Ventrian_Post { ArticleID = 2, Title = "Two" + u });
             Source(new Ventrian_Page { PageID = 1, ArticleID = 1, PageText = "Body" }, new Ventrian_Page { PageID = 2, ArticleID = 2, PageText = "Body" });
@@ -100,6 +103,7 @@ namespace GaldeNoModules.Tests
 
             var (page, items) = Import("Ventrian");
             Holds(page, items, new[] { "Cars" + u }, new[] { "Cars" + u, "red" + u });
+            Assert.Equal(news.CatID, new CategoriesController().GetCategoryByName("Local" + u).ParentID);
             Assert.Single(Comments(items[1]));
             Assert.Contains("TypeID=\"3\">" + Files.Instance.GetFile(0, "v" + u + ".png").FileId + "<", items[0].ContentXML);
             Assert.Equal(new byte[] { 1, 2, 3 }, File.ReadAllBytes(Home + "v" + u + ".png"));
@@ -116,6 +120,7 @@ namespace GaldeNoModules.Tests
             var (page, items) = Import("LiveBlog");
             Holds(page, items, new[] { "Tech" + u }, new[] { "Web" + u });
             Assert.Equal(Cats(items[0])[0].CatID, Cats(items[1])[0].ParentID);
+            Assert.Contains(">Tech" + u + "</a>", new Site().SignIn("admin", "admin123").Get("/Default.aspx?tabid=1&mid=1&ctl=Category"));
         }
 
         [Fact]

@@ -130,8 +130,8 @@ namespace galdeno.Modules.ContentPro.Components
                         CategoriesController cc = new CategoriesController();
 
                         Categories c = new Categories();
-                        // A category whose trimmed name already exists is skipped entirely, so it
-                        // gets no entry in cats.
+                        // A category whose trimmed name already exists is not made again; cats
+                        // maps it to the existing one.
                         if(cc.GetCategoryByName(cat.Name.Trim()) == null){
                         //For parent
                         if (cat.ParentID == 0 || cat.ParentID == -1)
@@ -150,8 +150,8 @@ namespace galdeno.Modules.ContentPro.Components
                         else
                         {
                             // The parent must already be in cats, which means it has to come
-                            // earlier in categories and must have been created in this run.
-                            // Otherwise the int cast of a missing entry throws.
+                            // earlier in categories. Otherwise the int cast of a missing entry
+                            // throws.
                             Ventrian_Category test = ic.GetVentrianCatParent(cat.ParentID);
                             c.FieldSetID = 0;
                             c.CatName = cat.Name.Trim();
@@ -164,6 +164,7 @@ namespace galdeno.Modules.ContentPro.Components
                             cats.Add(cat.CategoryID, c.CatID);
                         }
                         }
+                        else cats.Add(cat.CategoryID, cc.GetCategoryByName(cat.Name.Trim()).CatID);
                     }
                 }//If SunBlog or LiveBlog. LiveBlog have access to the get parent method.
                 else
@@ -205,9 +206,7 @@ namespace galdeno.Modules.ContentPro.Components
                                     c.FieldSetID = 0;
                                     c.CatName = cat.Name.Trim();
                                     c.CatDescription = cat.Name.Trim() + "Description";
-                                    // ParentID is copied as it is, so a LiveBlog root keeps 0 or
-                                    // -1 rather than being normalised to 0.
-                                    c.ParentID = cat.ParentID;
+                                    c.ParentID = 0;
                                     c.IsTag = false;
                                     c.IsPublic = true;
                                     c.CatUrl = MakeCatUrl(cat.Name.Trim());
@@ -220,8 +219,8 @@ namespace galdeno.Modules.ContentPro.Components
                                     c.FieldSetID = 0;
                                     c.CatName = cat.Name.Trim();
                                     c.CatDescription = cat.Name.Trim() + " Description";
-                                    // As with Ventrian, the parent must have been created
-                                    // earlier in this loop, or the cast throws.
+                                    // As with Ventrian, the parent must come earlier in this
+                                    // loop, or the cast throws.
                                     c.ParentID = (int)cats[test.CategoryID];
                                     c.IsTag = false;
                                     c.IsPublic = true;
@@ -230,6 +229,7 @@ namespace galdeno.Modules.ContentPro.Components
                                     cats.Add(cat.CategoryID, c.CatID);
                                 }
                             }
+                            else cats.Add(cat.CategoryID, cc.GetCategoryByName(cat.Name.Trim()).CatID);
                             
                         }
                     }
