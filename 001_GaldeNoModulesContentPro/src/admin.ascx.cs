@@ -687,6 +687,7 @@ namespace galdeno.Modules.ContentPro
 
     protected void DGArticle_CancelCommand(object source, GridViewCancelEditEventArgs e)
     {
+        LoadEditArticleFields();
         pnlStepAddArtN.Visible = true;
         pnlStepShowArticle.Visible = false;
     }

@@ -121,13 +121,15 @@ namespace GaldeNoModules.Tests
 
             Open("Admin", "&saved=" + set.FieldSetID);
             Post("ctr1_admin$DGArt", "Cancel$" + Row("DGArt", "First edited"));
-            Post("ctr1_admin$BRMakeAct");
+            Assert.Contains("name=\"ctr1_admin$Act\" checked", site.Html);
+            Post("ctr1_admin$BRMakeAct", "", "ctr1_admin$Act", null);
             Assert.DoesNotContain(">First edited<", site.Html);
             Assert.Equal("0 First edited first-item-" + tag, Db("SELECT CONCAT_WS(' ', Active, Title, Url) FROM ContentPro_Content WHERE ContentID = @0", first.ContentID));
             Post("ctr1_admin$ActiveC", "", "ctr1_admin$ActiveC", "on");
             Post("ctr1_admin$SortC", "", "ctr1_admin$SortC", "on");
             Assert.Contains(">First edited<", site.Html);
             Post("ctr1_admin$DGArt", "Cancel$" + Row("DGArt", "First edited"));
+            Assert.DoesNotContain("name=\"ctr1_admin$Act\" checked", site.Html);
             Post("ctr1_admin$BRMakeAct", "", "ctr1_admin$Act", "on");
             Assert.Equal(1, Convert.ToInt32(Db("SELECT Active FROM ContentPro_Content WHERE ContentID = @0", first.ContentID)));
         }
