@@ -16,7 +16,7 @@ namespace GaldeNo.Modules.ContentPro.Components
              for (int i = 0; i < ordenJSON.Length; i++)
              {
                 galdeno.Modules.ContentPro.Components.FieldsController fc = new galdeno.Modules.ContentPro.Components.FieldsController();
-                galdeno.Modules.ContentPro.Components.Field eField = fc.GetFieldsd(ordenJSON[i]); 
+                galdeno.Modules.ContentPro.Components.Field eField = fc.GetFieldsd(Convert.ToInt16(ordenJSON[i])); 
                     eField.Sort = i;
                     fc.UpdateFields(eField);
                 }
@@ -43,7 +43,7 @@ namespace GaldeNo.Modules.ContentPro.Components
                     for (int i = 0; i < ordenJSON.Length; i++)
                     {
                         galdeno.Modules.ContentPro.Components.ContentController cc = new galdeno.Modules.ContentPro.Components.ContentController();
-                        galdeno.Modules.ContentPro.Components.ContentData eContent = cc.GetArticlesd(ordenJSON[i]);
+                        galdeno.Modules.ContentPro.Components.ContentData eContent = cc.GetArticlesd(Convert.ToInt16(ordenJSON[i]));
                         eContent.Sort = i;
                         cc.UpdateArticles(eContent);
                     }
