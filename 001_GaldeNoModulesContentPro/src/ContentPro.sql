@@ -6,16 +6,15 @@
 
 CREATE TABLE ContentPro_Content (ContentID INT AUTO_INCREMENT PRIMARY KEY, ContentXML LONGTEXT NULL,
   Active INT NOT NULL DEFAULT 1, StartDT DATETIME NULL, EndDT DATETIME NULL, PortalID INT NOT NULL DEFAULT 0,
-  -- Sub-second precision: a new item is found again by Url and the CreatedDT it was saved with.
-  CreatedDT DATETIME(6) NOT NULL, CreatedBy INT NOT NULL DEFAULT -1, LastModifiedBy INT NOT NULL DEFAULT -1,
-  LastModifiedDT DATETIME(6) NOT NULL, FieldSetID INT NOT NULL, Url VARCHAR(255) NULL, ModuleID INT NOT NULL DEFAULT -1,
+  CreatedDT DATETIME NOT NULL, CreatedBy INT NOT NULL DEFAULT -1, LastModifiedBy INT NOT NULL DEFAULT -1,
+  LastModifiedDT DATETIME NOT NULL, FieldSetID INT NOT NULL, Url VARCHAR(255) NULL, ModuleID INT NOT NULL DEFAULT -1,
   Sort INT NOT NULL DEFAULT 0, Title VARCHAR(255) NULL, MetaTitle VARCHAR(255) NULL, MetaDescription TEXT NULL,
   MetaKeywords TEXT NULL, RedirectURL VARCHAR(500) NULL, CanonicalURL VARCHAR(500) NULL,
   KEY (FieldSetID), KEY (Url));
 CREATE TABLE ContentPro_Versions (VersionID INT AUTO_INCREMENT PRIMARY KEY, ContentID INT NOT NULL, ContentXML LONGTEXT NULL,
   Active INT NOT NULL DEFAULT 1, StartDT DATETIME NULL, EndDT DATETIME NULL, PortalID INT NOT NULL DEFAULT 0,
-  CreatedDT DATETIME(6) NOT NULL, CreatedBy INT NOT NULL DEFAULT -1, LastModifiedBy INT NOT NULL DEFAULT -1,
-  LastModifiedDT DATETIME(6) NOT NULL, FieldSetID INT NOT NULL, Url VARCHAR(255) NULL, ModuleID INT NOT NULL DEFAULT -1,
+  CreatedDT DATETIME NOT NULL, CreatedBy INT NOT NULL DEFAULT -1, LastModifiedBy INT NOT NULL DEFAULT -1,
+  LastModifiedDT DATETIME NOT NULL, FieldSetID INT NOT NULL, Url VARCHAR(255) NULL, ModuleID INT NOT NULL DEFAULT -1,
   Sort INT NOT NULL DEFAULT 0, Title VARCHAR(255) NULL, MetaTitle VARCHAR(255) NULL, MetaDescription TEXT NULL,
   MetaKeywords TEXT NULL, VersionNum INT NOT NULL DEFAULT 0, KEY (ContentID));
 -- ParentID 0 marks a top-level category; tags (IsTag 1) share the table.
@@ -168,14 +167,15 @@ CREATE PROCEDURE ContentPro_GetArchive(pFSet INT)
   GROUP BY YEAR(CreatedDT), MONTH(CreatedDT)
   ORDER BY YEAR(CreatedDT) DESC, MONTH(CreatedDT) DESC//
 
--- Every comment of an item, deleted ones included, each thread (a top-level comment) followed by
--- its replies, oldest first.
+-- The approved comments of an item, deleted ones included, each thread (a top-level comment)
+-- followed by its replies, oldest first.
 CREATE PROCEDURE ContentPro_GetCommentsForContent(pContentID INT)
   WITH RECURSIVE thread AS (
     SELECT m.*, CAST(LPAD(m.CommentID, 10, '0') AS CHAR(1000)) AS Path FROM ContentPro_Comments m
-    WHERE m.ContentID = pContentID AND m.ParentID = -1
+    WHERE m.ContentID = pContentID AND m.ParentID = -1 AND m.Approved = 1
     UNION ALL
-    SELECT m.*, CONCAT(t.Path, '/', LPAD(m.CommentID, 10, '0')) FROM ContentPro_Comments m JOIN thread t ON m.ParentID = t.CommentID)
+    SELECT m.*, CONCAT(t.Path, '/', LPAD(m.CommentID, 10, '0')) FROM ContentPro_Comments m JOIN thread t ON m.ParentID = t.CommentID
+    WHERE m.Approved = 1)
   SELECT * FROM thread ORDER BY Path//
 
 -- Comments (not deleted) on items of set pFieldSetID whose field chosen by pFilter contains pText:

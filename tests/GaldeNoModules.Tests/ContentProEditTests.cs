@@ -42,7 +42,7 @@ namespace GaldeNoModules.Tests
             var set = new FieldSet { FieldSetName = "Set " + tag, FSetTypeID = 1, Version = 5 };
             new FieldSetController().CreateFieldSet(set);
             for (int i = 0; i < types.Length; i++)
-                new FieldsController().CreateField(new Field { FieldName = "F" + i, TypeID = types[i], FieldSetID = set.FieldSetID, Sort = i, Required = i == 0 });
+                new FieldsController().CreateField(new Field { FieldName = "F" + i, TypeID = types[i], FieldSetID = set.FieldSetID, Sort = i, Required = true });
             return set;
         }
 
@@ -93,7 +93,7 @@ namespace GaldeNoModules.Tests
         [Fact]
         public void ItemsAreAddedWithTagsAndCategoriesEditedWithAVersionAndDeactivated()
         {
-            var set = NewSet(2, 10);
+            var set = NewSet(2, 10, 0);
             var ids = new FieldsController().GetFields(set.FieldSetID).Select(f => f.FieldID).ToList();
             int list = ids[1];
             foreach (var v in new[] { "ac", "gps", "roof" }) new FieldOptionsController().CreateFieldOptions(new FieldOptions { FieldID = list, Text = v.ToUpper(), Value = v });
@@ -121,13 +121,15 @@ namespace GaldeNoModules.Tests
 
             Open("Admin", "&saved=" + set.FieldSetID);
             Post("ctr1_admin$DGArt", "Cancel$" + Row("DGArt", "First edited"));
-            Post("ctr1_admin$BRMakeAct");
+            Assert.Contains("name=\"ctr1_admin$Act\" checked", site.Html);
+            Post("ctr1_admin$BRMakeAct", "", "ctr1_admin$Act", null);
             Assert.DoesNotContain(">First edited<", site.Html);
             Assert.Equal("0 First edited first-item-" + tag, Db("SELECT CONCAT_WS(' ', Active, Title, Url) FROM ContentPro_Content WHERE ContentID = @0", first.ContentID));
             Post("ctr1_admin$ActiveC", "", "ctr1_admin$ActiveC", "on");
             Post("ctr1_admin$SortC", "", "ctr1_admin$SortC", "on");
             Assert.Contains(">First edited<", site.Html);
             Post("ctr1_admin$DGArt", "Cancel$" + Row("DGArt", "First edited"));
+            Assert.DoesNotContain("name=\"ctr1_admin$Act\" checked", site.Html);
             Post("ctr1_admin$BRMakeAct", "", "ctr1_admin$Act", "on");
             Assert.Equal(1, Convert.ToInt32(Db("SELECT Active FROM ContentPro_Content WHERE ContentID = @0", first.ContentID)));
         }
@@ -152,21 +154,29 @@ namespace GaldeNoModules.Tests
             Assert.Equal(1L, Db("SELECT COUNT(*) FROM ContentPro_Content WHERE FieldSetID = @0", set.FieldSetID));
         }
 
+        /// <summary>AddContent's empty required field, and DisplayOptions' category/tag view of a set with no such template.</summary>
         [Fact]
-        public void EmptyRequiredFieldIsRefusedByItsValidatorInTheBrowser()
+        public void EmptyRequiredChoiceIsRefusedByItsValidatorInTheBrowser()
         {
             var set = NewSet(2);
             using (var browser = new Browser())
             {
+                Func<string, string, string> click = (script, message) =>
+                {
+                    browser.Eval(script);
+                    System.Threading.Thread.Sleep(1500);
+                    return browser.Eval("Array.prototype.some.call(document.querySelectorAll('span'), function (s) { return s.textContent == '" + message +
+                        "' && getComputedStyle(s).display != 'none' && getComputedStyle(s).visibility != 'hidden'; })");
+                };
                 browser.Open(Site.Root + "/Login.aspx");
-                browser.Eval("document.getElementById('txtUsername').value = 'admin'; document.getElementById('txtPassword').value = 'admin123'; " +
-                             "document.getElementById('cmdLogin').click()");
-                System.Threading.Thread.Sleep(1500);
+                click("document.getElementById('txtUsername').value = 'admin'; document.getElementById('txtPassword').value = 'admin123'; " +
+                      "document.getElementById('cmdLogin').click()", "");
                 browser.Open(Site.Root + "/Default.aspx?tabid=1&mid=1&ctl=AddContent&FieldSetID=" + set.FieldSetID);
-                browser.Eval("document.getElementById('ctr1_AddContent_Titletxt').value = 'No model'; document.getElementById('ctr1_AddContent_BAddArt').click()");
-                System.Threading.Thread.Sleep(1500);
-                Assert.Equal("true", browser.Eval("Array.prototype.some.call(document.querySelectorAll('span'), function (s) { " +
-                    "return s.textContent == 'This field is required.' && getComputedStyle(s).display != 'none' && getComputedStyle(s).visibility != 'hidden'; })"));
+                Assert.Equal("true", click("document.getElementById('ctr1_AddContent_Titletxt').value = 'No model'; document.getElementById('ctr1_AddContent_BAddArt').click()", "This field is required."));
+                browser.Open(Site.Root + "/Default.aspx?tabid=1&mid=1&ctl=DisplayOptions");
+                click("document.getElementById('ctr1_DisplayOptions_CCategoryTag').click()", "");
+                click("var l = document.getElementById('ctr1_DisplayOptions_DDSelectFSet'); l.value = '" + set.FieldSetID + "'; l.onchange()", "");
+                Assert.Equal("true", click("document.getElementById('ctr1_DisplayOptions_BFinish').click()", "Please select a template."));
             }
             Assert.Equal(0L, Db("SELECT COUNT(*) FROM ContentPro_Content WHERE FieldSetID = @0", set.FieldSetID));
         }
