@@ -16,7 +16,6 @@ ln -sfn ../../../../003_GaldeNoModules/src/psPageCache $site/DesktopModules/psPa
 ln -sfn ../../../../004_GaldeNoModulespsSiteSearch/src $site/DesktopModules/psSiteSearch
 # DNN ships jQuery with the site; the host serves Debian's (a copy: Mono serves a linked file as its link).
 mkdir -p $site/Resources/Shared/Scripts/jquery
-rm -f $site/Resources/Shared/Scripts/jquery/jquery.js
-cp /usr/share/javascript/jquery/jquery.min.js $site/Resources/Shared/Scripts/jquery/jquery.js
+cp --remove-destination /usr/share/javascript/jquery/jquery.min.js $site/Resources/Shared/Scripts/jquery/jquery.js
 # psCookieCompliancy ships the SimpleModal plugin in its js/ folder; the stand-in goes there.
 cp stubs/SimpleModal/jquery.simplemodal.1.4.3.min.js 002_GaldeNoModules/src/psCookieCompliancy/js/

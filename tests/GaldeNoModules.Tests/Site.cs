@@ -53,9 +53,8 @@ namespace GaldeNoModules.Tests
                 form[name] = WebUtility.HtmlDecode(Attr(m.Value, "value") ?? (type == "checkbox" ? "on" : ""));
             }
             // A browser drops the line break that opens a text area's content.
-            foreach (Match m in Regex.Matches(Html, "(<textarea[^>]*>)(.*?)</textarea>", RegexOptions.IgnoreCase | RegexOptions.Singleline))
-                if (Attr(m.Groups[1].Value, "name") != null)
-                    form[Attr(m.Groups[1].Value, "name")] = WebUtility.HtmlDecode(Regex.Replace(m.Groups[2].Value, "^\r?\n", ""));
+            foreach (Match m in Regex.Matches(Html, "<textarea[^>]*name=\"([^\"]*)\"[^>]*>(.*?)</textarea>", RegexOptions.IgnoreCase | RegexOptions.Singleline))
+                form[m.Groups[1].Value] = WebUtility.HtmlDecode(Regex.Replace(m.Groups[2].Value, "^\r?\n", ""));
             if (eventTarget != null) form["__EVENTTARGET"] = eventTarget;
             foreach (var kv in values)
                 if (kv.Value == null) form.Remove(kv.Key); else form[kv.Key] = kv.Value;

@@ -27,9 +27,10 @@ namespace DotNetNuke.Web.Api
             {
                 if (registered) return;
                 registered = true;
-                controllers = DotNetNuke.Framework.Reflection.SiteTypes().Where(t => typeof(IHttpController).IsAssignableFrom(t) && !t.IsAbstract).ToList();
+                var types = DotNetNuke.Framework.Reflection.SiteTypes().ToList();
+                controllers = types.Where(t => typeof(IHttpController).IsAssignableFrom(t) && !t.IsAbstract).ToList();
                 GlobalConfiguration.Configuration.Services.Replace(typeof(IHttpControllerSelector), new ServicesRoutingManager());
-                foreach (Type t in DotNetNuke.Framework.Reflection.SiteTypes())
+                foreach (Type t in types)
                     if (typeof(IServiceRouteMapper).IsAssignableFrom(t) && t.IsClass && !t.IsAbstract)
                         ((IServiceRouteMapper)Activator.CreateInstance(t)).RegisterRoutes(this);
             }
