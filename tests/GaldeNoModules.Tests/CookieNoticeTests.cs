@@ -131,6 +131,33 @@ namespace GaldeNoModules.Tests
         }
 
         [Fact]
+        public void AnotherModuleWithPortalTemplatesGetsItsOwnTemplateNotTheCachedOne()
+        {
+            string folder = Path.Combine(Site.SiteDir, "Portals/0/psCookieCompliancy/templates");
+            Directory.CreateDirectory(folder);
+            File.WriteAllText(Path.Combine(folder, "template2.htm"), "<div id=\"psCookieSliderConBot\" class=\"psCookieNotice\">Portal notice: [COOKIEMESSAGE]</div>");
+            File.WriteAllText(Path.Combine(folder, "template2.js"), "function showCookieNotice(){jQuery('#psCookieSliderConBot').show();}");
+            Set("NoticeDirection", "2");
+            Assert.Contains("<div id=\"psCookieSlider\">", Notice());
+            long other = HostDb.Execute("INSERT INTO Modules (PortalID, ModuleDefID) SELECT PortalID, ModuleDefID FROM Modules WHERE ModuleID = @0", moduleId);
+            HostDb.Execute("INSERT INTO TabModules (TabID, ModuleID, ModuleTitle) VALUES (@0, @1, 'Portal notice')", tabId, other);
+            try
+            {
+                foreach (var kv in new[] { "TemplateLocation=portal", "NoticeDirection=2", "TextMessage1=Ours." })
+                    HostDb.Execute("INSERT INTO ModuleSettings (ModuleID, SettingName, SettingValue) VALUES (@0, @1, @2)", other, kv.Split('=')[0] + "-en-US", kv.Split('=')[1]);
+                string html = new Site().Get("/Default.aspx?tabid=" + tabId + "&mid=" + other + "&ctl=NoticeTest");
+                Assert.Contains("Portal notice: Ours.", html);
+                Assert.Contains("jQuery('#psCookieSliderConBot').show();", html);
+            }
+            finally
+            {
+                HostDb.Execute("DELETE FROM TabModules WHERE ModuleID = @0", other);
+                HostDb.Execute("DELETE FROM ModuleSettings WHERE ModuleID = @0", other);
+                HostDb.Execute("DELETE FROM Modules WHERE ModuleID = @0", other);
+            }
+        }
+
+        [Fact]
         public void PageWithTheModuleShowsTheLicenceMessage()
         {
             Set("TextMessage1", "We use cookies.");

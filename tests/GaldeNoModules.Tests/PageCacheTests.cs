@@ -115,6 +115,9 @@ namespace GaldeNoModules.Tests
             Assert.Single(pages);
             Assert.Equal(1L, Convert.ToInt64(HostDb.Scalar("SELECT COUNT(*) FROM TabModules tm JOIN Modules m ON m.ModuleID = tm.ModuleID " +
                 "JOIN ModuleDefinitions d ON d.ModuleDefID = m.ModuleDefID WHERE tm.TabID = @0 AND d.FriendlyName = 'psPageCache'", pages[0]["TabID"])));
+            // Administrators are granted the page's view permission.
+            Assert.True(Convert.ToBoolean(HostDb.Scalar("SELECT p.AllowAccess FROM TabPermission p JOIN Roles r ON r.RoleID = p.RoleID " +
+                "WHERE p.TabID = @0 AND p.PermissionID = 3 AND r.RoleName = 'Administrators'", pages[0]["TabID"])));
         }
 
         [Fact]

@@ -21,13 +21,17 @@ namespace GaldeNo.Modules.psCookieCompliancy.Components
     public class Shared
     {
         /// <summary>
-        /// These statics are shared by every request in the application domain. SetMessage
-        /// overwrites them on each call and getTemplate reads them back, so concurrent requests for
-        /// different modules or portals can read each other's values.
+        /// These statics hold one value per request thread. SetMessage sets them on each call and
+        /// getTemplate reads them back on the same thread, so concurrent requests for different
+        /// modules or portals keep their own values.
         /// </summary>
+        [ThreadStatic]
         public static int ModuleId;
+        [ThreadStatic]
         public static int PortalId;
+        [ThreadStatic]
         public static string ModulePath;
+        [ThreadStatic]
         public static int TabId;
 
         public static void SetMessage(Page objParent, HttpRequest request, string modulePath, int moduleId, int portalId, int tabId)
@@ -351,11 +355,11 @@ namespace GaldeNo.Modules.psCookieCompliancy.Components
 
         public static string getTemplate(string templateName, string LocaleCode)
         {
-            // The cache key holds the template file name but not the locale or the template
-            // location. Once one locale's template is cached, every locale, and a later switch
-            // between module and portal folder, gets that same text until the cache entry is
-            // cleared.
-            object objTemplate = DataCache.GetCache("psCookieComp_template_" + templateName);
+            // The cache key holds the module, whose settings choose the template location, the
+            // locale and the template file name. A later switch between module and portal folder
+            // gets the cached text until the cache entry is cleared.
+            string cacheKey = "psCookieComp_template_" + ModuleId + "_" + LocaleCode + "_" + templateName;
+            object objTemplate = DataCache.GetCache(cacheKey);
             if (objTemplate != null)
             {
                 return Convert.ToString(objTemplate);
@@ -365,7 +369,7 @@ namespace GaldeNo.Modules.psCookieCompliancy.Components
                 // The boolean argument is never read. Locale is used only to choose the template
                 // folder.
                 objTemplate = getTemplate(templateName, true, LocaleCode);
-                DataCache.SetCache("psCookieComp_template_" + templateName, objTemplate);
+                DataCache.SetCache(cacheKey, objTemplate);
                 return objTemplate.ToString();
             }
         }

@@ -77,11 +77,10 @@ namespace GaldeNo.Modules.psPageCache.Components
                 MenuTab.TabID = tabController.AddTab(MenuTab);
 
                 RoleInfo roleInfo = new RoleController().GetRoleByName(PortalId, "Administrators");
-                // AllowAccess false makes this a deny entry for the Administrators role, not a
-                // grant.
+                // AllowAccess true grants the Administrators role the view permission.
                 TabPermissionInfo viewPermission = new TabPermissionInfo()
                 {
-                    AllowAccess = false,
+                    AllowAccess = true,
                     RoleID = roleInfo.RoleID,
                     TabID = MenuTab.TabID,
                     PermissionID = 3
@@ -101,8 +100,8 @@ namespace GaldeNo.Modules.psPageCache.Components
                     module.ModuleTitle = moduleDefinition.FriendlyName;
                     module.PaneName = "ContentPane";
                     module.ModuleDefID = moduleDefinition.ModuleDefID;
-                    // With this set, the module follows the page's permissions, including the deny
-                    // entry saved above.
+                    // With this set, the module follows the page's permissions, including the view
+                    // grant saved above.
                     module.InheritViewPermissions = true;
                     module.AllTabs = false;
                     new ModuleController().AddModule(module);
