@@ -230,6 +230,9 @@ namespace galdeno.Modules.ContentPro
     {
         HideSteps();
         pnlStepAdd.Visible = true;
+        // An earlier edit left its captions, which BAddArt_Click reads as the mode.
+        NewFSHeadlbl.Text = Localization.GetString("NewFSHeadlbl", LocalResourceFile);
+        BAddFS.Text = Localization.GetString("BAddFS", LocalResourceFile);
     }
 
     /// <summary>

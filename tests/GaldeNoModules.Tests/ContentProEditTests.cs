@@ -68,6 +68,11 @@ namespace GaldeNoModules.Tests
             Open("Admin");
             Post("ctr1_admin$BAdd");
             Post("ctr1_admin$BAddFS", "", "ctr1_admin$textName", "Cars " + tag, "ctr1_admin$txtNumberVersions", "3");
+            Post("ctr1_admin$DataGrid1", "Update$" + Row("DataGrid1", "Cars " + tag));
+            Post("ctr1_admin$BReturn");
+            Post("ctr1_admin$BAdd");
+            Post("ctr1_admin$BAddFS", "", "ctr1_admin$textName", "Vans " + tag);
+            Assert.Equal(2L, Db("SELECT COUNT(*) FROM ContentPro_FieldSet WHERE FieldSetName IN (@0, @1)", "Cars " + tag, "Vans " + tag));
             int set = Convert.ToInt32(Db("SELECT FieldSetID FROM ContentPro_FieldSet WHERE FieldSetName = @0 AND Version = 3", "Cars " + tag));
             Post("ctr1_admin$DataGrid1", "Edit$" + Row("DataGrid1", "Cars " + tag));
             foreach (var f in new[] { "Model 2", "Built 5", "Colour 8", "Extras 10" })
