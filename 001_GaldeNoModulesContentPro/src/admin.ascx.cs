@@ -1574,7 +1574,12 @@ namespace galdeno.Modules.ContentPro
         DGArt.SelectedIndex = -1;
         DGArt.DataSource = null;
 
-        if (!SortC.Checked)
+        // "false" lists the inactive items too, as in LoadStepShowArt.
+        if (hdnShowInactive.Value == "false")
+        {
+            DGArt.DataSource = CC.GetArticlesNonActiveSort(Convert.ToInt32(H_ID.Value), "DESC");
+        }
+        else if (!SortC.Checked)
         {
             DGArt.DataSource = CC.GetArticlesActiveSort(Convert.ToInt32(H_ID.Value), "DESC");
         }

@@ -140,6 +140,19 @@ namespace GaldeNoModules.Tests
         }
 
         [Fact]
+        public void InactiveItemsStayListedOnTheNextPage()
+        {
+            var set = NewSet();
+            for (int i = 0; i <= 20; i++)
+                new ContentController().CreateArticles(new ContentData { Title = "Item" + i + " " + tag, Url = "item" + i + "-" + tag, FieldSetID = set.FieldSetID,
+                    Active = i == 0 ? 0 : 1, Sort = i, CreatedDT = DateTime.Now, LastModifiedDT = DateTime.Now });
+            Open("Admin", "&saved=" + set.FieldSetID);
+            Post("ctr1_admin$ActiveC", "", "ctr1_admin$ActiveC", "on");
+            Post("ctr1_admin$DGArt", "Page$2");
+            Assert.Contains(">Item0 " + tag + "<", site.Html);
+        }
+
+        [Fact]
         public void EditScreenOpensOnlyForThoseWhoMayEditTheModule()
         {
             var visitor = new Site();
