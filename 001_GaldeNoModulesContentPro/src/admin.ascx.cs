@@ -1358,9 +1358,9 @@ namespace galdeno.Modules.ContentPro
     }
 
     /// <summary>
-    /// Builds the Article document for a field set. Fields with id 7, name Title and type 2 in set
-    /// 3 give &lt;Article FieldSetID="3"&gt;&lt;Field FieldID="7" FieldName="Title" TypeID="2"
-    /// /&gt;&lt;/Article&gt;.
+    /// Builds the Article document for a field set, each field holding its value from strF by
+    /// position. Field id 7, name Title and type 2 in set 3 with value "Hi" give &lt;Article
+    /// FieldSetID="3"&gt;&lt;Field FieldID="7" FieldName="Title" TypeID="2"&gt;Hi&lt;/Field&gt;&lt;/Article&gt;.
     /// </summary>
     protected string createxml(int FieldSetID, IEnumerable<Field> IF, string[] strF)
     {
@@ -1387,6 +1387,7 @@ namespace galdeno.Modules.ContentPro
                     xmlWriter.WriteAttributeString("FieldID", Convert.ToString(Fields.FieldID));
                     xmlWriter.WriteAttributeString("FieldName", Convert.ToString(Fields.FieldName));
                     xmlWriter.WriteAttributeString("TypeID", Convert.ToString(Fields.TypeID));
+                    xmlWriter.WriteString(strF[i]);
                     xmlWriter.WriteEndElement();
 
                     i = i + 1;
@@ -1443,9 +1444,13 @@ namespace galdeno.Modules.ContentPro
 
         ContentData CD1 = CC.GetArticlesAct(Convert.ToInt32(H_Content.Value));
 
-        ContentData CD = new ContentData();
+        // The stored row is updated, so title, URL, module, sort and metadata are kept.
+        ContentData CD = CD1;
 
         IEnumerable<Field> IF = FC.GetFields(Convert.ToInt32(H_ID.Value));
+        // The item's stored values, by field, go back into the rebuilt XML.
+        Dictionary<int, string> stored = CD1.ContentXML == null ? new Dictionary<int, string>() : Utilities.getFieldsFromXml(CD1.ContentXML, CD1.FieldSetID);
+        input = IF.Select(f => stored.ContainsKey(f.FieldID) ? stored[f.FieldID] : "").ToArray();
 
         CD.ContentID = Convert.ToInt32(H_Content.Value);
 
