@@ -584,7 +584,8 @@ namespace galdeno.Modules.ContentPro
             CatUrltxt.Text = "";
             txtCatDescription.Text = "";
             PublicCatTagChck.Checked = false;
-            IsTagchck.Checked = false;
+            // The tag box follows the list shown, so the next new item in the tags view is a tag.
+            IsTagchck.Checked = DDTagCat.SelectedValue != "Categories";
             // Index 0 is the "none" parent entry inserted by LoadDD.
             ParentDDL.SelectedIndex = 0;
             DeleteCat.Visible = false;

@@ -188,7 +188,6 @@ namespace GaldeNoModules.Tests
         static string Save(Site site, string name, int parent = 0, bool tag = false)
         {
             var values = new Dictionary<string, string> { { C + "txtAdd", name }, { C + "DDTagCat", tag ? "Tags" : "Categories" }, { C + "ParentDDL", parent.ToString() } };
-            if (tag) values[C + "IsTagchck"] = "on";
             return site.Post(values, C + "BAddNew");
         }
 
