@@ -68,6 +68,11 @@ namespace GaldeNoModules.Tests
             Open("Admin");
             Post("ctr1_admin$BAdd");
             Post("ctr1_admin$BAddFS", "", "ctr1_admin$textName", "Cars " + tag, "ctr1_admin$txtNumberVersions", "3");
+            Post("ctr1_admin$DataGrid1", "Update$" + Row("DataGrid1", "Cars " + tag));
+            Post("ctr1_admin$BReturn");
+            Post("ctr1_admin$BAdd");
+            Post("ctr1_admin$BAddFS", "", "ctr1_admin$textName", "Vans " + tag);
+            Assert.Equal(2L, Db("SELECT COUNT(*) FROM ContentPro_FieldSet WHERE FieldSetName IN (@0, @1)", "Cars " + tag, "Vans " + tag));
             int set = Convert.ToInt32(Db("SELECT FieldSetID FROM ContentPro_FieldSet WHERE FieldSetName = @0 AND Version = 3", "Cars " + tag));
             Post("ctr1_admin$DataGrid1", "Edit$" + Row("DataGrid1", "Cars " + tag));
             foreach (var f in new[] { "Model 2", "Built 5", "Colour 8", "Extras 10" })
@@ -132,6 +137,19 @@ namespace GaldeNoModules.Tests
             Assert.DoesNotContain("name=\"ctr1_admin$Act\" checked", site.Html);
             Post("ctr1_admin$BRMakeAct", "", "ctr1_admin$Act", "on");
             Assert.Equal(1, Convert.ToInt32(Db("SELECT Active FROM ContentPro_Content WHERE ContentID = @0", first.ContentID)));
+        }
+
+        [Fact]
+        public void InactiveItemsStayListedOnTheNextPage()
+        {
+            var set = NewSet();
+            for (int i = 0; i <= 20; i++)
+                new ContentController().CreateArticles(new ContentData { Title = "Item" + i + " " + tag, Url = "item" + i + "-" + tag, FieldSetID = set.FieldSetID,
+                    Active = i == 0 ? 0 : 1, Sort = i, CreatedDT = DateTime.Now, LastModifiedDT = DateTime.Now });
+            Open("Admin", "&saved=" + set.FieldSetID);
+            Post("ctr1_admin$ActiveC", "", "ctr1_admin$ActiveC", "on");
+            Post("ctr1_admin$DGArt", "Page$2");
+            Assert.Contains(">Item0 " + tag + "<", site.Html);
         }
 
         [Fact]
