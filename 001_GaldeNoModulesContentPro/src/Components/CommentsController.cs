@@ -216,7 +216,7 @@ namespace galdeno.Modules.ContentPro.Components
             using (IDataContext ctx = DataContext.Instance())
             {
 
-               int count =  ctx.ExecuteScalar<int>(CommandType.Text, "select count(Contentid) from ContentPro_Comments WHERE ContentID = @0",ContentID, null);
+               int count =  ctx.ExecuteScalar<int>(CommandType.Text, "select count(Contentid) from " + DataProvider.Instance().DatabaseOwner + DataProvider.Instance().ObjectQualifier + "ContentPro_Comments WHERE ContentID = @0",ContentID, null);
                return count;
             }
         }
