@@ -68,10 +68,10 @@ namespace GaldeNo.Modules.ContentPro
 
 
             CommentArea.InnerText = c.Comment;
-            Editlbl.Text = c.Author + " said on " + c.LastModifiedOnDate;
-            EmailEdit.Text = "Email: "; EmailEditlbl.Text = c.Email;
-            WebsiteEdit.Text = "Website: "; WebsiteEditlbl.Text = c.Website;
-            IPEdit.Text = "IP Address: "; IPEditlbl.Text = c.IP;
+            Editlbl.Text = HttpUtility.HtmlEncode(c.Author) + " said on " + c.LastModifiedOnDate;
+            EmailEdit.Text = "Email: "; EmailEditlbl.Text = HttpUtility.HtmlEncode(c.Email);
+            WebsiteEdit.Text = "Website: "; WebsiteEditlbl.Text = HttpUtility.HtmlEncode(c.Website);
+            IPEdit.Text = "IP Address: "; IPEditlbl.Text = HttpUtility.HtmlEncode(c.IP);
 
         }
 

@@ -172,8 +172,12 @@ namespace GaldeNoModules.Tests
         {
             var text = "Edit me " + Guid.NewGuid().ToString("N");
             var c = Comment(Item(Other), text, 0);
+            c.Author = "Ann <i>Lee</i>";
+            Comments.UpdateComments(c);
             var site = Find("1", text, Other);
-            Assert.Contains(">" + text + "</textarea>", Click(site, M + "DGModerateComment", "Edit$0", Form("1", text, Other)));
+            var html = Click(site, M + "DGModerateComment", "Edit$0", Form("1", text, Other));
+            Assert.Contains(">" + text + "</textarea>", html);
+            Assert.Contains("Ann &lt;i&gt;Lee&lt;/i&gt; said on", html);
             site.Post(new Dictionary<string, string> { { M + "CommentArea", "Edited " + text } }, M + "BEdit");
             Assert.Equal("Edited " + text, Comments.GetCommentsN(c.CommentID).Comment);
             site = Find("1", text, Other);
