@@ -61,7 +61,7 @@ namespace galdeno.Modules.ContentPro
             {
                 AddCommentAndReply(true, Convert.ToInt32(ReplyID.Value));
             }
-            if (Reply.Value == "False" || Reply.Value == "")
+            else if (Reply.Value == "False" || Reply.Value == "")
             {
                 AddCommentAndReply(false, -1);
             }

@@ -244,7 +244,7 @@ namespace GaldeNoModules.Tests
         }
 
         [Fact]
-        public void AnonymousVisitorCommentsAndAnEmptyCommentIsRefused()
+        public void AnonymousVisitorCommentsAndRepliesAndAnEmptyCommentIsRefused()
         {
             var site = new Site();
             s.Show(v => AsArticle(v, 1), "&id=" + s.Alpha.ContentID, site);
@@ -263,6 +263,9 @@ namespace GaldeNoModules.Tests
             ann.Approved = true;
             comments.UpdateComments(ann);
             Assert.Contains("Nice one, says Ann", site.Get(s.Url("&id=" + s.Alpha.ContentID)));
+            // A reply (the state lnkReply_Click leaves) is stored once, under Ann's comment.
+            Post(site, "BAddComment", "Reply", "True", "ReplyID", ann.CommentID.ToString(), "Nicknametxt", "Bob", "Emailtxt", "bob@example.org", "CommentArea", "Bob answers Ann");
+            Assert.Equal(ann.CommentID.ToString(), HostDb.Scalar("SELECT GROUP_CONCAT(ParentID) FROM ContentPro_Comments WHERE Comment = 'Bob answers Ann' AND ContentID = @0", s.Alpha.ContentID).ToString());
         }
 
         [Fact]
