@@ -2,6 +2,7 @@ using System.Web;
 using DotNetNuke.Entities.Portals;
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using System.Web.UI;
 using System.Web.UI.HtmlControls;
 using System.Web.UI.WebControls;
@@ -119,7 +120,9 @@ namespace galdeno.Modules.ContentPro
                 SingleComment.LastModifiedByUser = UserController.GetCurrentUserInfo().UserID;
                 SingleComment.LastModifiedOnDate = DateTime.Now;
                 EditCommentArea.InnerText = SingleComment.Comment;
-                CommentsController.UpdateComments(SingleComment);
+                var currentUser = UserController.GetCurrentUserInfo();
+                if (currentUser.UserID == SingleComment.CreatedByUser && currentUser.UserID != -1 || currentUser.IsSuperUser || currentUser.Roles.Contains("Administrators"))//Only the comment's author or an administrator changes it.
+                    CommentsController.UpdateComments(SingleComment);
                 PHComments.Visible = true;
                 ShowComments();
             }
@@ -151,7 +154,9 @@ namespace galdeno.Modules.ContentPro
             SingleComment.LastModifiedByUser = UserController.GetCurrentUserInfo().UserID;
             SingleComment.LastModifiedOnDate = DateTime.Now;
             EditCommentArea.InnerText = SingleComment.Comment;
-            CommentsController.UpdateComments(SingleComment);
+            var currentUser = UserController.GetCurrentUserInfo();
+            if (currentUser.UserID == SingleComment.CreatedByUser && currentUser.UserID != -1 || currentUser.IsSuperUser || currentUser.Roles.Contains("Administrators"))//Only the comment's author or an administrator changes it.
+                CommentsController.UpdateComments(SingleComment);
             PHComments.Visible = true;
             ShowComments();
         }
