@@ -76,6 +76,7 @@ namespace galdeno.Modules.ContentPro
                 objcomm.LastModifiedOnDate = DateTime.Now;
                 objcomm.Comment = CommentAreaLogged.InnerText;
                 CommentAreaLogged.InnerText = "";
+                Reply.Value = "False";
                 UserInfo currentUser = UserController.GetCurrentUserInfo();
                 if (currentUser.UserID == objcomm.CreatedByUser && currentUser.UserID != -1 || (currentUser.IsSuperUser || (currentUser.Roles.Contains("Administrators"))))//Only the comment's author or an administrator changes it.
                     c.UpdateComments(objcomm);

@@ -281,6 +281,7 @@ namespace GaldeNoModules.Tests
             Assert.Equal(id, HostDb.Scalar("SELECT ParentID FROM ContentPro_Comments WHERE Comment = 'A reply' AND Title = 'Re: Alpha' AND ContentID = @0", s.Alpha.ContentID).ToString());
             Assert.Contains(">Registered words</textarea>", Post(site, id + "Edit"));
             Assert.Contains("Registered words, edited", Post(site, "BAddCommentLogged", "CommentAreaLogged", "Registered words, edited"));
+            Post(site, "BAddCommentLogged", "CommentAreaLogged", "Registered again");
             Assert.Contains("This comment was deleted.", site.Post(new Dictionary<string, string> { { "confirm_value", "Yes" } }, ctr + id + "Delete"));
             Assert.Equal("Registered words, edited", HostDb.Scalar("SELECT Comment FROM ContentPro_Comments WHERE CommentID = @0 AND IsDeleted = 1", id));
         }
