@@ -61,7 +61,7 @@ namespace galdeno.Modules.ContentPro
             {
                 AddCommentAndReply(true, Convert.ToInt32(ReplyID.Value));
             }
-            if (Reply.Value == "False" || Reply.Value == "")
+            else if (Reply.Value == "False" || Reply.Value == "")
             {
                 AddCommentAndReply(false, -1);
             }
@@ -76,7 +76,10 @@ namespace galdeno.Modules.ContentPro
                 objcomm.LastModifiedOnDate = DateTime.Now;
                 objcomm.Comment = CommentAreaLogged.InnerText;
                 CommentAreaLogged.InnerText = "";
-                c.UpdateComments(objcomm);
+                Reply.Value = "False";
+                UserInfo currentUser = UserController.GetCurrentUserInfo();
+                if (currentUser.UserID == objcomm.CreatedByUser && currentUser.UserID != -1 || (currentUser.IsSuperUser || (currentUser.Roles.Contains("Administrators"))))//Only the comment's author or an administrator changes it.
+                    c.UpdateComments(objcomm);
                 PHComments.Visible = true;
                 ShowComments();
             }
