@@ -32,7 +32,7 @@ Public Class IncludeFunctions
             ' The uncompressed flag overrides strLocalLibraryPath. A custom path is used only for
             ' the minified build.
             If uncompressed Then
-                _jqueryPath = "http://ajax.googleapis.com/ajax/libs/jquery/1/jquery.js"
+                _jqueryPath = "https://ajax.googleapis.com/ajax/libs/jquery/1/jquery.js"
 
 
             Else
@@ -41,7 +41,7 @@ Public Class IncludeFunctions
                     _jqueryPath = strLocalLibraryPath
                 Else
                     ' default libary path
-                    _jqueryPath = "http://ajax.googleapis.com/ajax/libs/jquery/1/jquery.min.js"
+                    _jqueryPath = "https://ajax.googleapis.com/ajax/libs/jquery/1/jquery.min.js"
 
                 End If
 
@@ -78,10 +78,10 @@ Public Class IncludeFunctions
         If includejQueryUI Then
             Dim _jqueryUIPath As String
             If uncompressed Then
-                _jqueryUIPath = "http://ajax.googleapis.com/ajax/libs/jqueryui/1.7.2/jquery-ui.js"
+                _jqueryUIPath = "https://ajax.googleapis.com/ajax/libs/jqueryui/1.7.2/jquery-ui.js"
 
             Else
-                _jqueryUIPath = "http://ajax.googleapis.com/ajax/libs/jqueryui/1.7.2/jquery-ui.min.js"
+                _jqueryUIPath = "https://ajax.googleapis.com/ajax/libs/jqueryui/1.7.2/jquery-ui.min.js"
 
             End If
             page.ClientScript.RegisterClientScriptInclude("jqueryUI", _jqueryUIPath)
