@@ -59,7 +59,7 @@ Public Class DuplicateRules
         Dim arrValues As New System.Collections.ArrayList
 
         'get all entries
-        Dim root As XmlNode = oXmlDocument.SelectSingleNode("//duplicatePatterns")
+        Dim root As XmlNode = oXmlDocument.SelectSingleNode("//dupPatterns")
         If root IsNot Nothing Then
             For Each child As XmlNode In root.ChildNodes
                 If child IsNot Nothing Then

@@ -90,7 +90,9 @@ Public Class IndexerTests
         Assert.Contains("Adding " & Site.Root & "/Default.aspx?tabid=" & run.NewsTab & "<br />", run.Notes)
         Assert.DoesNotContain("DNN impersonation user", run.Notes)
         Assert.Contains("Total pages indexed", File.ReadAllText(Path.Combine(IndexerRun.ModuleDir, "log.txt")))
-        Assert.True(File.Exists(Path.Combine(IndexerRun.ModuleDir, "psSpiderRegExDups.xml")))
+        Dim rules As New Xml.XmlDocument()
+        rules.Load(Path.Combine(IndexerRun.ModuleDir, "psSpiderRegExDups.xml"))
+        Assert.Contains("tabid=(?<id>\d*[^&])|tabid/(?<id>\d*[^/])", New DuplicateRules().GetXmlDocValues(rules).Cast(Of String)())
         Dim copied As String = Path.Combine(IndexerRun.ModuleDir, "indexes", ViewpsSiteSearch.SiteFolder(Site.Root & "/Default.aspx") & ".search")
         Assert.NotEmpty(Directory.GetFiles(copied))
     End Sub
@@ -147,4 +149,5 @@ Public Class IndexerTests
         Dim logged = New psSiteSearchController().GetpsSiteUserQueriesBySiteID(run.SiteId, "QueryCount", 10)
         Assert.Contains(logged, Function(q) q.QueryText = "login" AndAlso q.QueryCount >= 1)
     End Sub
+
 End Class
