@@ -42,9 +42,9 @@ Public Class UtilityFunctions
         If objResult Is Nothing Then
             Dim objVersion As Version = Assembly.GetAssembly(GetType(DotNetNuke.Common.Globals)).GetName().Version
             Dim result As Double
-            ' Only Major.Minor is kept, e.g. version 9.4.x reads as 9.4; 7.3 is used whenever
-            ' parsing fails.
-            If Double.TryParse(objVersion.Major.ToString() & "." & objVersion.Minor.ToString(), result) Then
+            ' Only Major.Minor is kept, e.g. version 9.4.x reads as 9.4 in any culture; 7.3 is used
+            ' whenever parsing fails.
+            If Double.TryParse(objVersion.Major.ToString() & "." & objVersion.Minor.ToString(), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, result) Then
                 dblDNNVersion = result
             Else
                 dblDNNVersion = 7.3
@@ -65,7 +65,8 @@ Public Class UtilityFunctions
 
     ''' <summary>
     ''' The header row holds the column names. Each row has one field per column with a comma
-    ''' between fields, and DBNull cells are left empty. An empty table gives the header line only.
+    ''' between fields, and DBNull cells are left empty. A field holding a comma, quote or line break
+    ''' is put in quotes, with its quotes doubled. An empty table gives the header line only.
     ''' </summary>
     Public Function CreateCSVFileInMemory(ByVal dt As DataTable) As String
 
@@ -87,7 +88,11 @@ Public Class UtilityFunctions
         For Each dr In dt.Rows
             For i As Integer = 0 To icolcount - 1
                 If Not Convert.IsDBNull(dr(i)) Then
-                    sw.Write(dr(i).ToString)
+                    Dim strField As String = dr(i).ToString
+                    If strField.IndexOfAny(New Char() {","c, """"c, ControlChars.Cr, ControlChars.Lf}) <> -1 Then
+                        strField = """" & strField.Replace("""", """""") & """"
+                    End If
+                    sw.Write(strField)
                 End If
                 If i < icolcount - 1 Then
                     sw.Write(",")
@@ -119,7 +124,7 @@ Public Class UtilityFunctions
             Dim row As DataRow = table.NewRow()
 
             For Each prop As PropertyDescriptor In properties
-                row(prop.Name) = prop.GetValue(item)
+                row(prop.Name) = If(prop.GetValue(item), DBNull.Value)
             Next
 
             table.Rows.Add(row)
@@ -133,12 +138,13 @@ Public Class UtilityFunctions
     Function CreateTable(Of T)() As DataTable
 
         Dim entityType As Type = GetType(T)
-        ' The table is named after the type, and each column takes the property's own type.
+        ' The table is named after the type, and each column takes the property's own type, or
+        ' the underlying type of a nullable one, which a column cannot take.
         Dim table As DataTable = New DataTable(entityType.Name)
         Dim properties As PropertyDescriptorCollection = TypeDescriptor.GetProperties(entityType)
 
         For Each prop As PropertyDescriptor In properties
-            table.Columns.Add(prop.Name, prop.PropertyType)
+            table.Columns.Add(prop.Name, If(Nullable.GetUnderlyingType(prop.PropertyType), prop.PropertyType))
         Next
 
         Return table

@@ -150,4 +150,25 @@ Public Class IndexerTests
         Assert.Contains(logged, Function(q) q.QueryText = "login" AndAlso q.QueryCount >= 1)
     End Sub
 
+    <Fact>
+    Public Sub ListWithANullablePropertyTurnsIntoATableAndQuotedCsv()
+        Dim util As New UtilityFunctions()
+        Dim table = util.ConvertTo(New List(Of KeyValuePair(Of String, Integer?)) From {
+            New KeyValuePair(Of String, Integer?)("walrus, gazette", 2), New KeyValuePair(Of String, Integer?)("say ""hi""", Nothing)})
+        Dim n As String = Environment.NewLine
+        Assert.Equal("Key,Value" & n & """walrus, gazette"",2" & n & """say """"hi""""""," & n, util.CreateCSVFileInMemory(table))
+    End Sub
+
+    <Fact>
+    Public Sub PlatformVersionReadsAlikeWhereTheDecimalSeparatorIsAComma()
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        DotNetNuke.Common.Utilities.DataCache.RemoveCache("psSiteSearchDNNVersion")
+        Try
+            Assert.Equal(9.4, UtilityFunctions.GetDNNVersion())
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
 End Class
