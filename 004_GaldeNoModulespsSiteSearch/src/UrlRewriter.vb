@@ -24,10 +24,10 @@ Public Class UrlRewriter
         Dim strPortalAlias As String = ""
 
         'Get the root url and query details
-        strRoot = oUri.Scheme & "://" & oUri.Host & If(oUri.Port = 80, "", ":" & oUri.Port.ToString) & DotNetNuke.Common.Globals.ApplicationPath
+        strRoot = oUri.Scheme & "://" & oUri.Host & If(oUri.IsDefaultPort, "", ":" & oUri.Port.ToString) & DotNetNuke.Common.Globals.ApplicationPath
 
         If (oUri.Query <> "") Then
-            strQuerystring = oUri.Query
+            strQuerystring = oUri.Query.TrimStart("?"c)
             ' The query is removed so that rule patterns are matched against the path alone.
             strOriginalUrl = strOriginalUrl.Replace(oUri.Query, "")
         End If
@@ -278,7 +278,7 @@ FoundCode:
                                     ' in lowercase.
                                     If Not objTab.IsDeleted And objTab.TabPath.ToLower = strFullPart Then
                                         If oUri.Query <> "" Then
-                                            Return strRoot & "/Default.aspx?portalid=" & intPortalID.ToString & "&" & oUri.Query.TrimStart("?"c)
+                                            Return strRoot & "/Default.aspx?TabID=" & objTab.TabID.ToString & "&" & oUri.Query.TrimStart("?"c)
                                         Else
                                             Return strRoot & "/Default.aspx?TabID=" & objTab.TabID.ToString
                                         End If

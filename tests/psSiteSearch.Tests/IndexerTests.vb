@@ -171,4 +171,21 @@ Public Class IndexerTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub RewriterGivesThePageAddressOfAFriendlyUrlWithItsQuery()
+        ' A page of the site runs the rewriter on the given address; the site's SiteUrls.config holds one rule.
+        File.WriteAllText(Path.Combine(Site.SiteDir, "Portals/0/RewriteTest.aspx"),
+            "<%@ Page Language=""C#"" %><%= new GaldeNo.Modules.psSiteSearch.UrlRewriter().RewriteUrl(new Uri(Request[""u""]), """") %>")
+        Dim config As String = Path.Combine(Site.SiteDir, "SiteUrls.config")
+        File.WriteAllText(config, "<RewriterConfig><Rules><RewriterRule><LookFor>~/Walrus/(\d+)</LookFor><SendTo>~/Default.aspx?TabId=$1</SendTo></RewriterRule></Rules></RewriterConfig>")
+        Dim hostPage As Object = If(HostDb.Scalar("SELECT TabID FROM Tabs WHERE TabPath = '//Host//HostSettings'"),
+            HostDb.Execute("INSERT INTO Tabs (PortalID, TabName, Title, TabPath, TabOrder) VALUES (-1, 'Host Settings', 'Host Settings', '//Host//HostSettings', 1)"))
+        Dim rewrite = Function(url As String) New Site().Get("/Portals/0/RewriteTest.aspx?u=" & Uri.EscapeDataString(url))
+        Try
+            Assert.Equal("https://127.0.0.1/Default.aspx?TabId=5&page=2&sort=up", rewrite("https://127.0.0.1/Walrus/5?page=2&sort=up"))
+            Assert.Equal(Site.Root & "/Default.aspx?TabID=" & hostPage.ToString & "&page=2", rewrite(Site.Root & "/Host/HostSettings.aspx?page=2"))
+        Finally
+            File.Delete(config)
+        End Try
+    End Sub
 End Class
