@@ -132,6 +132,8 @@ Partial Public Class Settings
                 End If
                 If Not CStr(TabModuleSettings("ShowAllSites")) = "" Then
                     cbxShowAllSites.Checked = CBool(TabModuleSettings("ShowAllSites"))
+                    ' The list then holds every portal's sites, so their stored selections show.
+                    If cbxShowAllSites.Checked Then cbxShowAllSites_CheckedChanged(cbxShowAllSites, EventArgs.Empty)
                 Else
                     cbxShowAllSites.Checked = False
                 End If

@@ -68,4 +68,18 @@ Public Class ScreenTests
         Assert.Matches("name=""" & Regex.Escape(p) & "txtKey""[^>]*>\s*</textarea>", admin.Html)
     End Sub
 
+    <Fact>
+    Public Sub SettingsShowingAllSitesKeepASiteOfAnotherPortalSelected()
+        Dim ctl As New psSiteSearchController()
+        Dim other As Integer = 7100 + New Random().Next(800)
+        ctl.AddpsSiteSearch(New psSiteSearchInfo With {.ModuleId = other, .PortalId = 1, .URL = "http://127.0.0.1:9/other/"})
+        Dim id As Integer = ctl.GetpsSiteSearches(other)(0).SitePKID
+        Site.SetSetting(m.TabModuleId, "ModuleView", "3")
+        Site.SetSetting(m.TabModuleId, "ShowAllSites", "True")
+        Site.SetSetting(m.TabModuleId, "SiteURLID", id.ToString)
+        Dim html As String = New Site().SignIn("admin", "admin123").Get("/Default.aspx?tabid=" & m.TabId & "&mid=" & m.ModuleId & "&ctl=Settings")
+        Site.SetSetting(m.TabModuleId, "ShowAllSites", "False")
+        Assert.Contains("<option selected=""selected"" value=""" & id & """>http://127.0.0.1:9/other/</option>", html)
+    End Sub
+
 End Class
