@@ -34,6 +34,9 @@ Public Class ScreenTests
         Dim added As psSiteSearchInfo = ctl.GetpsSiteSearch(m.ModuleId, 1)
         Assert.Equal(1, added.EnableSpidering)
         Assert.Contains("value=""http://127.0.0.1:9/a/""", admin.Html)
+        ' A save that leaves the box as loaded keeps spidering on.
+        admin.Post(New Dictionary(Of String, String) From {{p & "tbxURL", "http://127.0.0.1:9/a/"}}, p & "cmdUpdate")
+        Assert.Equal(1, ctl.GetpsSiteSearch(m.ModuleId, 1).EnableSpidering)
 
         admin.Post(New Dictionary(Of String, String) From {{p & "tbxURL", "http://127.0.0.1:9/b/"}, {p & "cbxEnableSpidering", Nothing}}, p & "cmdUpdate")
         Dim edited As psSiteSearchInfo = ctl.GetpsSiteSearch(m.ModuleId, 1)
