@@ -90,7 +90,9 @@ Public Class IndexerTests
         Assert.Contains("Adding " & Site.Root & "/Default.aspx?tabid=" & run.NewsTab & "<br />", run.Notes)
         Assert.DoesNotContain("DNN impersonation user", run.Notes)
         Assert.Contains("Total pages indexed", File.ReadAllText(Path.Combine(IndexerRun.ModuleDir, "log.txt")))
-        Assert.True(File.Exists(Path.Combine(IndexerRun.ModuleDir, "psSpiderRegExDups.xml")))
+        Dim rules As New Xml.XmlDocument()
+        rules.Load(Path.Combine(IndexerRun.ModuleDir, "psSpiderRegExDups.xml"))
+        Assert.Contains("tabid=(?<id>\d*[^&])|tabid/(?<id>\d*[^/])", New DuplicateRules().GetXmlDocValues(rules).Cast(Of String)())
         Dim copied As String = Path.Combine(IndexerRun.ModuleDir, "indexes", ViewpsSiteSearch.SiteFolder(Site.Root & "/Default.aspx") & ".search")
         Assert.NotEmpty(Directory.GetFiles(copied))
     End Sub
@@ -146,5 +148,44 @@ Public Class IndexerTests
         Assert.Contains("search=login&amp;page=2"">2</a>", html)
         Dim logged = New psSiteSearchController().GetpsSiteUserQueriesBySiteID(run.SiteId, "QueryCount", 10)
         Assert.Contains(logged, Function(q) q.QueryText = "login" AndAlso q.QueryCount >= 1)
+    End Sub
+
+    <Fact>
+    Public Sub ListWithANullablePropertyTurnsIntoATableAndQuotedCsv()
+        Dim util As New UtilityFunctions()
+        Dim table = util.ConvertTo(New List(Of KeyValuePair(Of String, Integer?)) From {
+            New KeyValuePair(Of String, Integer?)("walrus, gazette", 2), New KeyValuePair(Of String, Integer?)("say ""hi""", Nothing)})
+        Dim n As String = Environment.NewLine
+        Assert.Equal("Key,Value" & n & """walrus, gazette"",2" & n & """say """"hi""""""," & n, util.CreateCSVFileInMemory(table))
+    End Sub
+
+    <Fact>
+    Public Sub PlatformVersionReadsAlikeWhereTheDecimalSeparatorIsAComma()
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        DotNetNuke.Common.Utilities.DataCache.RemoveCache("psSiteSearchDNNVersion")
+        Try
+            Assert.Equal(9.4, UtilityFunctions.GetDNNVersion())
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub RewriterGivesThePageAddressOfAFriendlyUrlWithItsQuery()
+        ' A page of the site runs the rewriter on the given address; the site's SiteUrls.config holds one rule.
+        File.WriteAllText(Path.Combine(Site.SiteDir, "Portals/0/RewriteTest.aspx"),
+            "<%@ Page Language=""C#"" %><%= new GaldeNo.Modules.psSiteSearch.UrlRewriter().RewriteUrl(new Uri(Request[""u""]), """") %>")
+        Dim config As String = Path.Combine(Site.SiteDir, "SiteUrls.config")
+        File.WriteAllText(config, "<RewriterConfig><Rules><RewriterRule><LookFor>~/Walrus/(\d+)</LookFor><SendTo>~/Default.aspx?TabId=$1</SendTo></RewriterRule></Rules></RewriterConfig>")
+        Dim hostPage As Object = If(HostDb.Scalar("SELECT TabID FROM Tabs WHERE TabPath = '//Host//HostSettings'"),
+            HostDb.Execute("INSERT INTO Tabs (PortalID, TabName, Title, TabPath, TabOrder) VALUES (-1, 'Host Settings', 'Host Settings', '//Host//HostSettings', 1)"))
+        Dim rewrite = Function(url As String) New Site().Get("/Portals/0/RewriteTest.aspx?u=" & Uri.EscapeDataString(url))
+        Try
+            Assert.Equal("https://127.0.0.1/Default.aspx?TabId=5&page=2&sort=up", rewrite("https://127.0.0.1/Walrus/5?page=2&sort=up"))
+            Assert.Equal(Site.Root & "/Default.aspx?TabID=" & hostPage.ToString & "&page=2", rewrite(Site.Root & "/Host/HostSettings.aspx?page=2"))
+        Finally
+            File.Delete(config)
+        End Try
     End Sub
 End Class

@@ -34,6 +34,9 @@ Public Class ScreenTests
         Dim added As psSiteSearchInfo = ctl.GetpsSiteSearch(m.ModuleId, 1)
         Assert.Equal(1, added.EnableSpidering)
         Assert.Contains("value=""http://127.0.0.1:9/a/""", admin.Html)
+        ' A save that leaves the box as loaded keeps spidering on.
+        admin.Post(New Dictionary(Of String, String) From {{p & "tbxURL", "http://127.0.0.1:9/a/"}}, p & "cmdUpdate")
+        Assert.Equal(1, ctl.GetpsSiteSearch(m.ModuleId, 1).EnableSpidering)
 
         admin.Post(New Dictionary(Of String, String) From {{p & "tbxURL", "http://127.0.0.1:9/b/"}, {p & "cbxEnableSpidering", Nothing}}, p & "cmdUpdate")
         Dim edited As psSiteSearchInfo = ctl.GetpsSiteSearch(m.ModuleId, 1)
@@ -66,6 +69,20 @@ Public Class ScreenTests
         admin.Post(New Dictionary(Of String, String) From {{p & "txtSerial", "ABCD-1234"}}, p & "lbValidate")
         Assert.Contains("License status: NotLicensed", admin.Html)
         Assert.Matches("name=""" & Regex.Escape(p) & "txtKey""[^>]*>\s*</textarea>", admin.Html)
+    End Sub
+
+    <Fact>
+    Public Sub SettingsShowingAllSitesKeepASiteOfAnotherPortalSelected()
+        Dim ctl As New psSiteSearchController()
+        Dim other As Integer = 7100 + New Random().Next(800)
+        ctl.AddpsSiteSearch(New psSiteSearchInfo With {.ModuleId = other, .PortalId = 1, .URL = "http://127.0.0.1:9/other/"})
+        Dim id As Integer = ctl.GetpsSiteSearches(other)(0).SitePKID
+        Site.SetSetting(m.TabModuleId, "ModuleView", "3")
+        Site.SetSetting(m.TabModuleId, "ShowAllSites", "True")
+        Site.SetSetting(m.TabModuleId, "SiteURLID", id.ToString)
+        Dim html As String = New Site().SignIn("admin", "admin123").Get("/Default.aspx?tabid=" & m.TabId & "&mid=" & m.ModuleId & "&ctl=Settings")
+        Site.SetSetting(m.TabModuleId, "ShowAllSites", "False")
+        Assert.Contains("<option selected=""selected"" value=""" & id & """>http://127.0.0.1:9/other/</option>", html)
     End Sub
 
 End Class
