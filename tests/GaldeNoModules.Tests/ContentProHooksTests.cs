@@ -24,6 +24,8 @@ namespace GaldeNoModules.Tests
             var site = new Site();
             if (user != null) site.SignIn(user, user + "123");
             var client = new HttpClient(new HttpClientHandler { CookieContainer = site.Cookies });
+            client.DefaultRequestHeaders.Add("ModuleId", "1");
+            client.DefaultRequestHeaders.Add("TabId", "1");
             return ids.Length == 0 ? client.GetAsync(Site.Root + Api + action).Result
                 : client.PostAsync(Site.Root + Api + action, new StringContent("[" + string.Join(",", ids) + "]", Encoding.UTF8, "application/json")).Result;
         }
@@ -37,10 +39,16 @@ namespace GaldeNoModules.Tests
         }
 
         [Fact]
-        public void PostedOrderReordersTheItemsAsListed()
+        public void PostedOrderReordersTheItemsAsListedForTheModulesEditors()
         {
-            Assert.True(Send("user", "SaveOrderArt", d.Charlie.ContentID, d.Alpha.ContentID, d.Bravo.ContentID).IsSuccessStatusCode);
+            int big = 40000 + d.Set.FieldSetID;
+            HostDb.Execute("REPLACE INTO ContentPro_Content (ContentID, CreatedDT, LastModifiedDT, FieldSetID) VALUES (@0, NOW(), NOW(), 0)", big);
+            Assert.Equal(HttpStatusCode.Unauthorized, Send("user", "SaveOrderArt", d.Charlie.ContentID, d.Alpha.ContentID, d.Bravo.ContentID).StatusCode);
+            Assert.Equal("Bravo,Charlie,Alpha", string.Join(",", content.GetArticlesActive(d.Set.FieldSetID).Select(c => c.Title)));
+            Assert.True(Send("admin", "SaveOrderArt", big, d.Charlie.ContentID, d.Alpha.ContentID, d.Bravo.ContentID).IsSuccessStatusCode);
             Assert.Equal("Charlie,Alpha,Bravo", string.Join(",", content.GetArticlesActive(d.Set.FieldSetID).Select(c => c.Title)));
+            content.DeleteArticles(big);
+            HostDb.Execute("ALTER TABLE ContentPro_Content AUTO_INCREMENT = 1");
         }
 
         [Fact]

@@ -33,7 +33,7 @@ namespace GaldeNo.Modules.ContentPro.Components
             return new GaldeNo.Modules.ContentPro.Controllers.CategoriesData { data = new galdeno.Modules.ContentPro.Components.CategoriesController().GetOnlyCategories().ToList() };
         }
 
-        [DotNetNuke.Web.Api.DnnAuthorize]
+        [DotNetNuke.Web.Api.DnnModuleAuthorize(AccessLevel = DotNetNuke.Security.SecurityAccessLevel.Edit)]
         [HttpPost]
         public void SaveOrderArt(object input)
         {
@@ -43,7 +43,7 @@ namespace GaldeNo.Modules.ContentPro.Components
                     for (int i = 0; i < ordenJSON.Length; i++)
                     {
                         galdeno.Modules.ContentPro.Components.ContentController cc = new galdeno.Modules.ContentPro.Components.ContentController();
-                        galdeno.Modules.ContentPro.Components.ContentData eContent = cc.GetArticlesd(Convert.ToInt16(ordenJSON[i]));
+                        galdeno.Modules.ContentPro.Components.ContentData eContent = cc.GetArticlesd(ordenJSON[i]);
                         eContent.Sort = i;
                         cc.UpdateArticles(eContent);
                     }

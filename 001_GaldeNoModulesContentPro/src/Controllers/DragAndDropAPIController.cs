@@ -19,7 +19,7 @@ namespace GaldeNo.Modules.ContentPro.Controllers
     public class DragAndDropAPIController : DnnApiController
     {
 
-        [DnnAuthorize]
+        [DnnModuleAuthorize(AccessLevel = DotNetNuke.Security.SecurityAccessLevel.Edit)]
         [HttpPost]
         public void SaveOrder(object input)
         {
@@ -40,7 +40,7 @@ namespace GaldeNo.Modules.ContentPro.Controllers
             }
         }
 
-        [DnnAuthorize]
+        [DnnModuleAuthorize(AccessLevel = DotNetNuke.Security.SecurityAccessLevel.Edit)]
         [HttpPost]
         public void SaveOrderArt(object input)
         {
@@ -51,7 +51,7 @@ namespace GaldeNo.Modules.ContentPro.Controllers
                 for (int i = 0; i < order.Length; i++)
                 {
                     ContentController fc = new ContentController();
-                    ContentData f = fc.GetArticlesd(Convert.ToInt16(order[i]));
+                    ContentData f = fc.GetArticlesd(order[i]);
                     f.Sort = i;
                     fc.UpdateArticles(f);
                 }

@@ -3,6 +3,8 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Linq;
+using System.Net.Http;
 using System.Web;
 using System.Web.Http;
 using System.Web.Http.Controllers;
@@ -12,7 +14,10 @@ using System.Web.UI.HtmlControls;
 using System.Web.UI.WebControls;
 using System.Web.WebPages;
 using DotNetNuke.Common;
+using DotNetNuke.Entities.Modules;
 using DotNetNuke.Entities.Users;
+using DotNetNuke.Security;
+using DotNetNuke.Security.Permissions;
 using DotNetNuke.UI.Modules;
 
 namespace DotNetNuke.Web.Api
@@ -28,6 +33,27 @@ namespace DotNetNuke.Web.Api
         public override void OnAuthorization(HttpActionContext actionContext)
         {
             if (!UserController.GetCurrentUserInfo().IsSuperUser) HandleUnauthorizedRequest(actionContext);
+        }
+    }
+
+    /// <summary>Lets through those with the access level on the module that the request's ModuleId and TabId
+    /// headers name (DNN's services framework sends them).</summary>
+    public partial class DnnModuleAuthorizeAttribute : AuthorizeAttribute
+    {
+        public SecurityAccessLevel AccessLevel { get; set; }
+
+        public override void OnAuthorization(HttpActionContext actionContext)
+        {
+            int moduleId = Header(actionContext.Request, "ModuleId"), tabId = Header(actionContext.Request, "TabId");
+            ModuleInfo module = moduleId < 0 || tabId < 0 ? null : new ModuleController().GetModule(moduleId, tabId, false);
+            if (module == null || !ModulePermissionController.HasModuleAccess(AccessLevel, "", module)) HandleUnauthorizedRequest(actionContext);
+        }
+
+        private static int Header(HttpRequestMessage request, string name)
+        {
+            IEnumerable<string> values;
+            int id;
+            return request.Headers.TryGetValues(name, out values) && int.TryParse(values.FirstOrDefault(), out id) ? id : -1;
         }
     }
 
