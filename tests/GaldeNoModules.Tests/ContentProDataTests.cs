@@ -118,6 +118,30 @@ namespace GaldeNoModules.Tests
             Assert.Equal(new[] { d.Child.CatName + ":1", d.Parent.CatName + ":2" }, counts.GetCountCategoriesContent(0, Set).Select(c => c.CatName + ":" + c.Count));
             Assert.Equal(d.Tag.CatUrl + ":1", counts.GetCountCategoriesContent(1, Set).Select(c => c.CatUrl + ":" + c.Count).Single());
             Assert.Equal(new[] { "2021/4:1", "2021/3:2" }, new ArchiveController().GetArchive(Set).Select(a => a.ArchiveYear + "/" + a.ArchiveMonth + ":" + a.Count));
+            Assert.Equal(3, Helper.GetArchive(content.GetArticlesActive(Set).ToList()));
+        }
+
+        [Fact]
+        public void LookupsByIdGiveThatRowAndCurrentItemsLeaveInactiveOnesOut()
+        {
+            var cc = new CategoriesController();
+            Assert.Equal(d.Child.CatID, cc.GetCategories(d.Child.CatID).Single().CatID);
+            Assert.Equal(cc.GetCategories().Count(), cc.Count());
+            Assert.Equal(d.Bravo.ContentID, content.GetArticles(d.Bravo.ContentID).Single().ContentID);
+            var current = content.GetArticlesActiveCurrentDates().Select(c => c.ContentID).ToList();
+            Assert.Contains(d.Alpha.ContentID, current);
+            Assert.DoesNotContain(d.Delta.ContentID, current);
+        }
+
+        [Fact]
+        public void FieldSetOfAnItemTakesItsDateAndFirstFieldAndCountsItsFields()
+        {
+            var sets = new FieldSetController();
+            d.Number.Sort = -1;
+            new FieldsController().UpdateFields(d.Number);
+            var set = sets.GetFieldsSetArt(Set, d.Alpha.ContentID).Single();
+            Assert.Equal(d.Alpha.CreatedDT + "/" + d.Number.FieldName, set.CreatedDT + "/" + set.FieldName);
+            Assert.Equal(2, sets.Count(Set));
         }
 
         [Fact]
@@ -157,6 +181,7 @@ namespace GaldeNoModules.Tests
             var fields = new FieldsController();
             var f = new Field { FieldName = "Extra", TypeID = 2, FieldSetID = Set };
             fields.CreateField(f);
+            Assert.Equal(new[] { "10", "Alpha text", "" }, fields.GetFieldsSetArt(Set, d.Alpha.ContentID).Select(x => x.ContentXML));
             Assert.NotNull(content.AddField(f.FieldID, f.FieldName, f.TypeID, null, Set));
             Assert.All(content.GetArticlesFSet(Set), i => Assert.Equal("", Utilities.getFieldsFromXml(i.ContentXML, Set)[f.FieldID]));
 

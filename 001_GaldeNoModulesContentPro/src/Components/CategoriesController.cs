@@ -78,9 +78,8 @@ namespace galdeno.Modules.ContentPro.Components
 	    {
 	        using (IDataContext ctx = DataContext.Instance())
             {
-                // This counts ContentData rows, not categories. Get() loads every row before
-                // counting in memory.
-                return ctx.GetRepository<ContentData>().Get().Count();
+                // Get() loads every row before counting in memory.
+                return ctx.GetRepository<Categories>().Get().Count();
             }   
 	    }
 	 public IEnumerable<Categories> GetCategoriesIDName(string CatName)
@@ -270,7 +269,7 @@ public IEnumerable<Categories> GetCategoriesFSet(int FieldSetID)
 			using(IDataContext ctx = DataContext.Instance())
 			{
 				var rep = ctx.GetRepository<Categories>();
-				return rep.Get();
+				return rep.Find("WHERE CatID = @0 AND IsTag = 0", CatID);
 			}
 		}
 		public IEnumerable<Categories> GetCategories()

@@ -98,16 +98,13 @@ namespace galdeno.Modules.ContentPro.Components
             return itemRem;
         }
 
-        /// <summary>
-        /// portalId is unused; the filter is on Active alone across all portals.
-        /// </summary>
         internal static IEnumerable<ContentData> ListAllEntriesByPortal(int portalId)
         {
             IEnumerable<ContentData> contentData;
             using (IDataContext ctx = DataContext.Instance())
             {
                 var rep = ctx.GetRepository<ContentData>();
-                contentData = rep.Find("WHERE Active = 1");
+                contentData = rep.Find("WHERE Active = 1 AND PortalID = @0", portalId);
             }
             return contentData;
         }
@@ -246,9 +243,7 @@ namespace galdeno.Modules.ContentPro.Components
             using (IDataContext ctx = DataContext.Instance())
             {
                 var rep = ctx.GetRepository<ContentData>();
-                // The empty condition applies no filter, so despite the name every row is
-                // returned.
-                ItemRem = rep.Find("");
+                ItemRem = rep.Find("WHERE Active = 1 AND ((StartDT<=GETDATE() AND EndDT >= GETDATE()) OR (StartDT IS NULL AND EndDT IS NULL) OR (StartDT IS NULL AND EndDT >= GETDATE()) OR (StartDT <= GETDATE() AND EndDT IS NULL))");
             }
             return ItemRem;
         }
@@ -275,16 +270,13 @@ namespace galdeno.Modules.ContentPro.Components
             return ItemRem;
         }
 
-        /// <summary>
-        /// ArtID is unused; every row is returned.
-        /// </summary>
         public IEnumerable<ContentData> GetArticles(int ArtID)
         {
             IEnumerable<ContentData> contentData;
             using (IDataContext ctx = DataContext.Instance())
             {
                 var rep = ctx.GetRepository<ContentData>();
-                contentData = rep.Get();
+                contentData = rep.Find("WHERE ContentID = @0", ArtID);
             }
             return contentData;
         }

@@ -37,8 +37,8 @@ namespace galdeno.Modules.ContentPro.Components
         }
 
         /// <summary>
-        /// Fills CreatedDT and FieldName on each matching set. FieldName is looked up by using the
-        /// set ID as a field ID.
+        /// Fills CreatedDT (the article's) and FieldName (the set's first field in Sort order, null
+        /// when it has none) on each matching set.
         /// </summary>
         public IEnumerable<FieldSet> GetFieldsSetArt(int FieldSetID, int ArtID)
         {
@@ -59,7 +59,7 @@ namespace galdeno.Modules.ContentPro.Components
             {
 
                 f.CreatedDT = ACont.GetArticlesDG(f.FieldSetID, ArtID).CreatedDT;
-                f.FieldName = FCont.GetFieldsd(f.FieldSetID).FieldName;
+                f.FieldName = FCont.GetFields(f.FieldSetID).Select(x => x.FieldName).FirstOrDefault();
 
             }
 
@@ -70,8 +70,7 @@ namespace galdeno.Modules.ContentPro.Components
             int i;
             using (IDataContext ctx = DataContext.Instance())
             {
-                // This queries the Field table with a filter on FSetTypeID.
-                i = ((IList<Field>)ctx.GetRepository<Field>().Find("WHERE FieldSetID = @0 AND FSetTypeID=1", FieldSetID)).Count;
+                i = ((IList<Field>)ctx.GetRepository<Field>().Find("WHERE FieldSetID = @0", FieldSetID)).Count;
             }
             return i;
         }

@@ -8,7 +8,7 @@ namespace galdeno.Modules.ContentPro.Components
     /// </summary>
     [TableName("ContentPro_FieldSetTypes")]
     [PrimaryKey("FieldSetTypeID", AutoIncrement = true)]
-    [Cacheable("ContentPro_FieldSet", CacheItemPriority.Normal, 20)]
+    [Cacheable("ContentPro_FieldSetTypes", CacheItemPriority.Normal, 20)]
     public class FieldSetType
     {
         public int FieldSetTypeID { get; set; }

@@ -193,7 +193,7 @@ namespace galdeno.Modules.ContentPro.Components
 
         /// <summary>
         /// Returns the inner text of the i-th &lt;Field&gt; element, counted from 0. Malformed XML
-        /// makes LoadXml throw. An empty document gives "".
+        /// makes LoadXml throw. A document with no i-th element gives "".
         /// </summary>
         public string getxml(string ContentXML, int i)
         {
@@ -201,7 +201,7 @@ namespace galdeno.Modules.ContentPro.Components
             XmlDocument doc = new XmlDocument();
             doc.LoadXml(ContentXML);
             XmlNodeList nodeLst = doc.GetElementsByTagName("Field");
-            if (nodeLst != null)
+            if (nodeLst != null && i < nodeLst.Count)
             {
                 foreach (XmlNode ft in nodeLst)
                 {

@@ -700,14 +700,13 @@ namespace galdeno.Modules.ContentPro.Components
                 int year = Latest.Year;
                 DateTime Earliest = ContentList.Min(r => (r.LastModifiedDT));
                 int year1 = Earliest.Year;
-                // Each month's count overwrites the previous one, so the returned value is the
-                // count for December of the latest year. An empty list makes Max throw, and the
-                // catch returns 0.
+                // Each month's count is added, so the returned value is the total from the earliest
+                // to the latest year. An empty list makes Max throw, and the catch returns 0.
                 for (int iYear = year1; iYear <= year; iYear++)
                 {
                     for (int iMonth = 1; iMonth <= 12; iMonth++)
                     {
-                        archiveCount = ContentList.Where(y => y.LastModifiedDT.Month == iMonth && y.LastModifiedDT.Year == iYear).Count();
+                        archiveCount += ContentList.Where(y => y.LastModifiedDT.Month == iMonth && y.LastModifiedDT.Year == iYear).Count();
 
                     }
                 }
