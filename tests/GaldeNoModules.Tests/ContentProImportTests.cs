@@ -157,8 +157,8 @@ namespace GaldeNoModules.Tests
                 + "<wp:comment_date>2020-05-01 10:00:00</wp:comment_date><wp:comment_date_gmt>2020-05-01 10:00:00</wp:comment_date_gmt><wp:comment_content>" + text
                 + "</wp:comment_content><wp:comment_approved>1</wp:comment_approved><wp:comment_type></wp:comment_type><wp:comment_parent>" + parent + "</wp:comment_parent></wp:comment>";
             Func<int, string, string, string, string> item = (id, type, title, rest) => "<item><title>" + title + "</title><pubDate>Fri, 01 May 2020 10:00:00 +0000</pubDate>"
-                + "<dc:creator>wp" + u + "</dc:creator><content:encoded>Text of " + title + "</content:encoded><wp:post_id>" + id + "</wp:post_id><wp:post_date>2020-05-01 10:00:00</wp:post_date>"
-                + "<wp:post_name>" + title.ToLower() + "</wp:post_name><wp:status>publish</wp:status><wp:post_parent>" + (id == 70000 ? 40000 : 0) + "</wp:post_parent><wp:menu_order>0</wp:menu_order>"
+                + "<dc:creator>wp" + u + "</dc:creator><content:encoded>Text of " + title + " [embed]https://vimeo.com/1[/embed]</content:encoded><wp:post_id>" + id + "</wp:post_id><wp:post_date>2020-05-01 10:00:00</wp:post_date>"
+                + "<wp:post_name>" + title.ToLower() + "</wp:post_name><wp:status>publish</wp:status><wp:post_parent>" + (id >= 70000 ? 40000 : 0) + "</wp:post_parent><wp:menu_order>0</wp:menu_order>"
                 + "<wp:post_type>" + type + "</wp:post_type>" + rest + "</item>";
             File.WriteAllText(Home + "wp" + u + ".xml", "<rss xmlns:content=\"http://purl.org/rss/1.0/modules/content/\" xmlns:dc=\"http://purl.org/dc/elements/1.1/\" xmlns:wp=\"http://wordpress.org/export/1.2/\"><channel>"
                 + "<wp:base_blog_url></wp:base_blog_url><wp:author><wp:author_id>1</wp:author_id><wp:author_login>wp" + u + "</wp:author_login><wp:author_email>wp" + u + "@b.c</wp:author_email>"
@@ -169,10 +169,12 @@ namespace GaldeNoModules.Tests
                 + item(40000, "post", "One" + u, "<category domain=\"category\">Europe" + u + "</category>" + comment(11, "0", "First") + comment(12, "0", "Second") + comment(13, "11", "Reply"))
                 + item(40001, "post", "Two" + u, "<category domain=\"category\">World" + u + "</category><category domain=\"post_tag\">travel" + u + "</category>")
                 + item(70000, "attachment", "pic" + u, "<wp:attachment_url>" + Site.Root + "/Portals/0/wp" + u + ".png</wp:attachment_url>")
+                + item(70001, "attachment", "gone" + u, "<wp:attachment_url>" + Site.Root + "/Portals/0/gone" + u + ".png</wp:attachment_url>")
                 + "</channel></rss>");
 
             var (page, items) = Import("WordPress", "TFile", "wp" + u + ".xml");
             Holds(page, items, new[] { "Europe" + u }, new[] { "World" + u, "travel" + u });
+            Assert.Contains("Text of Two" + u + " [embed]https://vimeo.com/1[/embed]", items[1].ContentXML);
             Assert.Equal(new CategoriesController().GetCategoryByName("World" + u).CatID, new CategoriesController().GetCategoryByName("Europe" + u).ParentID);
             var comments = Comments(items[0]);
             Assert.Equal(comments[0].CommentID, comments[2].ParentID);

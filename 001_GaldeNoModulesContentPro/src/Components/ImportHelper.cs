@@ -351,7 +351,7 @@ namespace galdeno.Modules.ContentPro.Components
                             int start = fda1[1].IndexOf("[embed]") + "[embed]".Length;
                             int end = fda1[1].IndexOf("[/embed]");
                             string clipVar = fda1[1].Substring(start, end - start);
-                            string newValue = "";
+                            string newValue = fda1[1];
                             if (clipVar.Contains("youtu")) {
                                 /// remove the embed
                                 fda1[1] = fda1[1].Replace(clipVar, "");
@@ -459,7 +459,7 @@ namespace galdeno.Modules.ContentPro.Components
                                         {
                                             title = title ?? "";
                                             DotNetNuke.Services.Exceptions.Exceptions.LogException(exc);
-                                            return 0;
+                                            continue;
                                         }
                                 }
                             }
