@@ -7,7 +7,7 @@
         <asp:ListItem Value="Ventrian">Ventrian News Articles</asp:ListItem>
         <asp:ListItem Value="LiveBlog">LiveBlog</asp:ListItem>
         <asp:ListItem Value="SunBlog">SunBlog</asp:ListItem>
-        <asp:ListItem Value="CSV">CSV (MASTER FD DIRECTORY_FINAL.csv)</asp:ListItem>
+        <asp:ListItem Value="CSV">CSV</asp:ListItem>
         <asp:ListItem Value="WordPress">WordPress</asp:ListItem>
     </asp:DropDownList>
 </div>

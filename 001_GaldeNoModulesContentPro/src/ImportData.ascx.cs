@@ -35,7 +35,7 @@ namespace galdeno.Modules.ContentPro
                 switch (DDSource.SelectedValue)
                 {
                     case "DNNArticle": ImportHelper.ImportDNNArticles(PortalId, TModule.Text, TFSetName.Text); break;
-                    case "CSV": ImportHelper.ImportCSV(PortalId); break;
+                    case "CSV": ImportHelper.ImportCSV(PortalId, TFile.Text); break;
                     case "WordPress": ImportHelper.ImportWordPressXML(TFile.Text); break;
                     default: ImportHelper.Import(DDSource.SelectedValue, PortalId); break;
                 }

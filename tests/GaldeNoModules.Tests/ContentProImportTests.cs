@@ -140,11 +140,12 @@ namespace GaldeNoModules.Tests
         }
 
         [Fact]
-        public void CSV_import_makes_an_item_per_row()
+        public void CSV_import_makes_an_item_per_row_of_the_named_file()
         {
-            File.WriteAllText(Home + "MASTER FD DIRECTORY_FINAL.csv", "Name,City\nAlpha" + u + ",Oslo\nBravo" + u + ",Rome\n");
-            var (page, items) = Import("CSV");
+            File.WriteAllText(Home + "csv" + u + ".csv", "Name,City\nAlpha" + u + ",Oslo\nBravo" + u + ",Rome\n");
+            var (page, items) = Import("CSV", "TFile", "csv" + u + ".csv");
             Holds(page, items, new string[0], new string[0]);
+            Assert.Equal("Alpha" + u, items[0].Title);
             Assert.Contains("FieldName=\"City\" TypeID=\"2\">Oslo<", items[0].ContentXML);
         }
 

@@ -592,8 +592,9 @@ namespace galdeno.Modules.ContentPro.Components
         /// Imports CSV in to new Field Set.
         /// </summary>
         /// <param name="pid">Portal ID</param>
+        /// <param name="fileName">File Name</param>
         /// <returns></returns>
-        public static string ImportCSV(int pid)
+        public static string ImportCSV(int pid, string fileName)
         {
             bool flag = false;
             FieldSetController tcController = new FieldSetController();
@@ -607,7 +608,7 @@ namespace galdeno.Modules.ContentPro.Components
             ContentController conCon = new ContentController();
             ContentData article = new ContentData();
 
-            using (TextFieldParser parser = new TextFieldParser(PortalController.GetCurrentPortalSettings().HomeDirectoryMapPath + "MASTER FD DIRECTORY_FINAL.csv"))
+            using (TextFieldParser parser = new TextFieldParser(PortalController.GetCurrentPortalSettings().HomeDirectoryMapPath + fileName))
             {
                 parser.SetDelimiters(new string[] { "," });
                 string[] heads = parser.ReadFields();
