@@ -69,19 +69,24 @@ namespace GaldeNoModules.Tests
         [Fact]
         public void DNNArticle_import_links_child_categories_tags_and_replies_by_their_new_ids()
         {
-            Source(new DNNArticle_Category { ItemID = 1, Title = "News" + u, ParentID = -1 }, new DNNArticle_Category { ItemID = 2, Title = "Local" + u, ParentID = 1 });
+            new CategoriesController().CreateCategory(new Categories { CatName = "News" + u, CatUrl = "news" + u, IsPublic = true });
+            Source(new DNNArticle_Category { ItemID = 1, Title = "News" + u, ParentID = -1 }, new DNNArticle_Category { ItemID = 2, Title = "Local" + u, ParentID = 1 },
+                new DNNArticle_Category { ItemID = 3, Title = "Town" + u, ParentID = 2 });
             Source(new DNNArticle_Tag { ItemID = 1, Tag = "hot" + u });
             Source(new DNNArticle_Post { ItemID = 1, Title = "One" + u, Content = "Body", IsPublished = true }, new DNNArticle_Post { ItemID = 2, Title = "Two" + u, Content = "Body" });
             Source(new DNNArticle_CategoryPost { ItemID = 1, CategoryID = 2, ArticleID = 1 }, new DNNArticle_CategoryPost { ItemID = 2, CategoryID = 1, ArticleID = 2 });
             Source(new DNNArticle_TagPost { ItemID = 7, TagID = 1, ArticleID = 2 });
-            Source(new DNNArticle_Comment { CommentID = 1, DNNArticleID = 1, ParentCommentID = -1, Comment = "First" }, new DNNArticle_Comment { CommentID = 2, DNNArticleID = 1, ParentCommentID = 1, Comment = "Reply" });
+            Source(new DNNArticle_Comment { CommentID = 1, DNNArticleID = 1, ParentCommentID = -1, Comment = "First" }, new DNNArticle_Comment { CommentID = 2, DNNArticleID = 1, ParentCommentID = 1, Comment = "Reply" },
+                new DNNArticle_Comment { CommentID = 3, DNNArticleID = 1, ParentCommentID = 2, Comment = "Reply again" });
             Source<DNNArticle_CustomField>();
 
             var (page, items) = Import("DNNArticle", "TModule", "1", "TFSetName", "Articles" + u);
             Holds(page, items, new[] { "Local" + u }, new[] { "News" + u, "hot" + u });
             Assert.Equal(new CategoriesController().GetCategoryByName("News" + u).CatID, new CategoriesController().GetCategoryByName("Local" + u).ParentID);
+            Assert.Equal(new CategoriesController().GetCategoryByName("Local" + u).CatID, new CategoriesController().GetCategoryByName("Town" + u).ParentID);
             var comments = Comments(items[0]);
             Assert.Equal(comments[0].CommentID, comments[1].ParentID);
+            Assert.Equal(comments[1].CommentID, comments[2].ParentID);
         }
 
         [Fact]
@@ -131,12 +136,14 @@ namespace GaldeNoModules.Tests
             Source(new SunBlog_Tag { ID = 1, EntryID = 3, Tag = "beach" + u });
             Source(new SunBlog_Post { EntryID = 2, PostID = 1, Title = "One" + u, IsPublished = true }, new SunBlog_Post { EntryID = 3, PostID = 1, Title = "Two" + u });
             Source(new SunBlog_PostCategory { PostCategoryID = 1, CategoryID = 1, PostID = 2 });
-            Source(new SunBlog_Comments { CommentID = 5, EntryID = 3, ParentID = -1, Comment = "Hi" }, new SunBlog_Comments { CommentID = 6, EntryID = 3, ParentID = 5, Comment = "Re" });
+            Source(new SunBlog_Comments { CommentID = 5, EntryID = 3, ParentID = -1, Comment = "Hi" }, new SunBlog_Comments { CommentID = 6, EntryID = 3, ParentID = 5, Comment = "Re" },
+                new SunBlog_Comments { CommentID = 7, EntryID = 3, ParentID = 6, Comment = "Re re" });
 
             var (page, items) = Import("SunBlog");
             Holds(page, items, new[] { "Trips" + u }, new[] { "beach" + u });
             var comments = Comments(items[1]);
             Assert.Equal(comments[0].CommentID, comments[1].ParentID);
+            Assert.Equal(comments[1].CommentID, comments[2].ParentID);
         }
 
         [Fact]

@@ -114,8 +114,10 @@ namespace galdeno.Modules.ContentPro.Components
                             cate.IsPublic = true;
                             cate.CatUrl = MakeCatUrl(getCates.Title);
                             Catctr.CreateCategory(cate);
+                            hCatID.Add(getCates.ItemID, cate.CatID);
                         }
                     }
+                    else hCatID.Add(getCates.ItemID, Catctr.GetCategoryByName(getCates.Title).CatID);
                 //Transfer DNN Articles Custom Fields to CPRO Field Set
                 FieldSetController FSctr = new FieldSetController();
                 FieldSet FSet = new FieldSet();
@@ -446,6 +448,7 @@ namespace galdeno.Modules.ContentPro.Components
                                             // returns null and Convert.ToInt32 turns it into 0.
                                             Comment.ParentID = Convert.ToInt32(hCommentID[getcomment.ParentCommentID]);
                                             commentsCTR.CreateComments(Comment);
+                                            hCommentID.Add(getcomment.CommentID, Comment.CommentID);
                                         }
                                     }
                                 }

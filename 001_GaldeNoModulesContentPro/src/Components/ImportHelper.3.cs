@@ -951,9 +951,9 @@ namespace galdeno.Modules.ContentPro.Components
                                     comm.LastModifiedByUser =DotNetNuke.Entities.Users.UserController.GetCurrentUserInfo().UserID;
                                     comm.LastModifiedOnDate = comment.CreatedOnDate;
 
-                                    // Only top-level comments are recorded in the comments table.
-                                    // A reply finds its parent there, so the parent must come
-                                    // first in comments_p.
+                                    // Each comment is recorded in the comments table. A reply
+                                    // finds its parent there, so the parent must come first in
+                                    // comments_p.
                                     if (comment.ParentID == -1)
                                     {
                                         comm.ParentID = -1;
@@ -965,6 +965,7 @@ namespace galdeno.Modules.ContentPro.Components
                                         // Convert.ToInt32 turns a missing entry (null) into 0.
                                         comm.ParentID = Convert.ToInt32(comments[comment.ParentID]);
                                         comm_cm.CreateComments(comm);
+                                        comments.Add(comment.CommentID, comm.CommentID);
                                     }
 
                                 }
