@@ -160,7 +160,7 @@ namespace galdeno.Modules.ContentPro.Components
     #region SunBlog_Tags
     [TableName("SunBlog_Tags")]
     [PrimaryKey("ID", AutoIncrement = true)]
-    [Cacheable("SunBlog_SettingModuleID", System.Web.Caching.CacheItemPriority.Normal, 20)]
+    [Cacheable("SunBlog_SettingTagID", System.Web.Caching.CacheItemPriority.Normal, 20)]
     public class SunBlog_Tag
     {
         public int ID { get; set; }

@@ -5,12 +5,11 @@ using DotNetNuke.ComponentModel.DataAnnotations;
 namespace galdeno.Modules.ContentPro.Components
 {
     /// <summary>
-    /// Join row assigning a category to an article; its cache key is the same one
-    /// DNNArticle_Category uses.
+    /// Join row assigning a category to an article.
     /// </summary>
     [TableName("ZLDNN_DNNArticleAssignedCategories")]
     [PrimaryKey("ItemID", AutoIncrement = true)]
-    [Cacheable("DNNArticleCategory_ItemID", System.Web.Caching.CacheItemPriority.Normal, 20)]
+    [Cacheable("DNNArticleCategoryPost_ItemID", System.Web.Caching.CacheItemPriority.Normal, 20)]
     public class DNNArticle_CategoryPost
     {
         #region Private Members

@@ -5,11 +5,11 @@ using DotNetNuke.ComponentModel.DataAnnotations;
 namespace galdeno.Modules.ContentPro.Components
 {
     /// <summary>
-    /// Join row linking a tag to an article; its cache key is the same one DNNArticle_Tag uses.
+    /// Join row linking a tag to an article.
     /// </summary>
     [TableName("ZLDNN_DNNArticleTagInArticle")]
     [PrimaryKey("ItemID", AutoIncrement = true)]
-    [Cacheable("DNNArticleTag_ItemID", System.Web.Caching.CacheItemPriority.Normal, 20)]
+    [Cacheable("DNNArticleTagPost_ItemID", System.Web.Caching.CacheItemPriority.Normal, 20)]
     public class DNNArticle_TagPost
     {
         #region Private Members

@@ -15,7 +15,7 @@ namespace galdeno.Modules.ContentPro.Components
     /// </summary>
     [TableName("SunBlog_Comments")]
     [PrimaryKey("CommentID", AutoIncrement = true)]
-    [Cacheable("SunBlog_BlogCategoryID", CacheItemPriority.Normal, 20)]
+    [Cacheable("SunBlog_BlogCommentID", CacheItemPriority.Normal, 20)]
     public class SunBlog_Comments
 	{
 		/// <summary>
