@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
+using DotNetNuke.Data;
 using DotNetNuke.Data.PetaPoco;
 using DotNetNuke.Host;
 using galdeno.Modules.ContentPro.Components;
@@ -189,6 +190,24 @@ namespace GaldeNoModules.Tests
             var file = Files.Instance.GetFile(0, "wpimages/pic" + u + ".png");
             Assert.Equal(new byte[] { 9, 8, 7 }, File.ReadAllBytes(Home + "wpimages/pic" + u + ".png"));
             Assert.Contains("TypeID=\"3\">" + file.FileId + "<", items[0].ContentXML);
+        }
+
+        [Fact]
+        public void Source_rows_go_through_the_repository_by_their_own_keys()
+        {
+            Source<LiveBlog_Setting>(); Source<Ventrian_ArticleCategory>(); Source<Ventrian_ArticleTag>();
+            Source(new SunBlog_Post { EntryID = 2, PostID = 1, Title = "One" + u }, new SunBlog_Post { EntryID = 3, PostID = 1, Title = "Two" + u });
+            using (var ctx = DataContext.Instance())
+            {
+                ctx.GetRepository<LiveBlog_Setting>().Insert(new LiveBlog_Setting { ModuleID = 7, BlogName = "Live" + u });
+                ctx.GetRepository<Ventrian_ArticleCategory>().Insert(new Ventrian_ArticleCategory { ArticleID = 2, CategoryID = 3 });
+                ctx.GetRepository<Ventrian_ArticleTag>().Insert(new Ventrian_ArticleTag { ArticleID = 2, TagID = 4 });
+                Assert.Equal("Two" + u, ctx.GetRepository<SunBlog_Post>().GetById(3).Title);
+            }
+            var ic = new ImportController();
+            Assert.Equal("Live" + u, ic.GetLiveBlogBlogs().Single(b => b.ModuleID == 7).BlogName);
+            Assert.Equal(3, ic.GetVentrianArticleCategories(2).Single().CategoryID);
+            Assert.Equal(4, ic.GetVentrianArticleTag(2).Single().TagID);
         }
 
         [Fact]

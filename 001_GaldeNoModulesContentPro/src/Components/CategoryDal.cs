@@ -18,13 +18,13 @@ namespace galdeno.Modules.ContentPro.Components
     /// column, so renaming a property does not change the column it reads.
     /// </summary>
     [TableName("SunBlog_CategoryEntry")]
-    [PrimaryKey("PostCategoryID", AutoIncrement = true)]
+    [PrimaryKey("ID", "PostCategoryID", AutoIncrement = true)]
     [Cacheable("SunBlog_SettingPostCategoryID", System.Web.Caching.CacheItemPriority.Normal, 20)]
     public class SunBlog_PostCategory
     {
         /// <summary>
-        /// The key property is PostCategoryID but the column is ID, and the PrimaryKey attribute
-        /// names the property rather than the column.
+        /// The key property is PostCategoryID but the column is ID; the PrimaryKey attribute names
+        /// both.
         /// </summary>
         [PetaPoco.Column("ID")]
         public int PostCategoryID { get; set; }
@@ -115,7 +115,7 @@ namespace galdeno.Modules.ContentPro.Components
     /// ModuleID serves as this table's primary key, so each module has at most one settings row.
     /// </summary>
     [TableName("LiveBlog_Setting")]
-    [PrimaryKey("ModuleID", AutoIncrement = true)]
+    [PrimaryKey("ModuleID", AutoIncrement = false)]
     [Cacheable("LiveBlog_SettingModuleID", System.Web.Caching.CacheItemPriority.Normal, 20)]
     public class LiveBlog_Setting
     {

@@ -69,10 +69,10 @@ namespace galdeno.Modules.ContentPro.Components
     }
 
     /// <summary>
-    /// The declared primary key is BlogID, which is the column behind PostID, not EntryID.
+    /// The primary key is EntryID; BlogID is the column behind PostID.
     /// </summary>
     [TableName("SunBlog_Entries")]
-    [PrimaryKey("BlogID", AutoIncrement = true)]
+    [PrimaryKey("EntryID", AutoIncrement = true)]
     [Cacheable("SunBlog_SettingPostID", CacheItemPriority.Normal, 20)]
     public class SunBlog_Post
     {

@@ -7,7 +7,7 @@ namespace galdeno.Modules.ContentPro.Components
     /// article's categories.
     /// </summary>
     [TableName("DnnForge_NewsArticles_ArticleCategories")]
-    [PrimaryKey("ArticleID", AutoIncrement = true)]
+    [PrimaryKey("ArticleID", AutoIncrement = false)]
     [Cacheable("DnnForge_NewsArticles_ArticleCategoryID", System.Web.Caching.CacheItemPriority.Normal, 20)]
     public class Ventrian_ArticleCategory
     {

@@ -16,8 +16,10 @@ namespace DotNetNuke.ComponentModel.DataAnnotations
     [AttributeUsage(AttributeTargets.Class)]
     public partial class PrimaryKeyAttribute : Attribute
     {
-        public PrimaryKeyAttribute(string columnName) { ColumnName = columnName; AutoIncrement = true; }
+        public PrimaryKeyAttribute(string columnName) : this(columnName, columnName) { }
+        public PrimaryKeyAttribute(string columnName, string propertyName) { ColumnName = columnName; PropertyName = propertyName; AutoIncrement = true; }
         public string ColumnName { get; set; }
+        public string PropertyName { get; set; }
         public bool AutoIncrement { get; set; }
     }
 

@@ -190,7 +190,7 @@ namespace DotNetNuke.Data.PetaPoco
                     AutoIncrement = pk != null && pk.AutoIncrement,
                     Columns = cols,
                     Key = pk == null ? null : cols.FirstOrDefault(c => string.Equals(c.Column, pk.ColumnName, StringComparison.OrdinalIgnoreCase))
-                                              ?? cols.FirstOrDefault(c => string.Equals(c.Property.Name, pk.ColumnName, StringComparison.OrdinalIgnoreCase)),
+                                              ?? cols.FirstOrDefault(c => string.Equals(c.Property.Name, pk.PropertyName, StringComparison.OrdinalIgnoreCase)),
                 };
             });
         }
