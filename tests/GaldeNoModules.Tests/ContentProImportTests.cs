@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
+using DotNetNuke.Data;
 using DotNetNuke.Data.PetaPoco;
 using DotNetNuke.Host;
 using galdeno.Modules.ContentPro.Components;
@@ -69,19 +70,24 @@ namespace GaldeNoModules.Tests
         [Fact]
         public void DNNArticle_import_links_child_categories_tags_and_replies_by_their_new_ids()
         {
-            Source(new DNNArticle_Category { ItemID = 1, Title = "News" + u, ParentID = -1 }, new DNNArticle_Category { ItemID = 2, Title = "Local" + u, ParentID = 1 });
+            new CategoriesController().CreateCategory(new Categories { CatName = "News" + u, CatUrl = "news" + u, IsPublic = true });
+            Source(new DNNArticle_Category { ItemID = 1, Title = "News" + u, ParentID = -1 }, new DNNArticle_Category { ItemID = 2, Title = "Local" + u, ParentID = 1 },
+                new DNNArticle_Category { ItemID = 3, Title = "Town" + u, ParentID = 2 });
             Source(new DNNArticle_Tag { ItemID = 1, Tag = "hot" + u });
             Source(new DNNArticle_Post { ItemID = 1, Title = "One" + u, Content = "Body", IsPublished = true }, new DNNArticle_Post { ItemID = 2, Title = "Two" + u, Content = "Body" });
             Source(new DNNArticle_CategoryPost { ItemID = 1, CategoryID = 2, ArticleID = 1 }, new DNNArticle_CategoryPost { ItemID = 2, CategoryID = 1, ArticleID = 2 });
             Source(new DNNArticle_TagPost { ItemID = 7, TagID = 1, ArticleID = 2 });
-            Source(new DNNArticle_Comment { CommentID = 1, DNNArticleID = 1, ParentCommentID = -1, Comment = "First" }, new DNNArticle_Comment { CommentID = 2, DNNArticleID = 1, ParentCommentID = 1, Comment = "Reply" });
+            Source(new DNNArticle_Comment { CommentID = 1, DNNArticleID = 1, ParentCommentID = -1, Comment = "First" }, new DNNArticle_Comment { CommentID = 2, DNNArticleID = 1, ParentCommentID = 1, Comment = "Reply" },
+                new DNNArticle_Comment { CommentID = 3, DNNArticleID = 1, ParentCommentID = 2, Comment = "Reply again" });
             Source<DNNArticle_CustomField>();
 
             var (page, items) = Import("DNNArticle", "TModule", "1", "TFSetName", "Articles" + u);
             Holds(page, items, new[] { "Local" + u }, new[] { "News" + u, "hot" + u });
             Assert.Equal(new CategoriesController().GetCategoryByName("News" + u).CatID, new CategoriesController().GetCategoryByName("Local" + u).ParentID);
+            Assert.Equal(new CategoriesController().GetCategoryByName("Local" + u).CatID, new CategoriesController().GetCategoryByName("Town" + u).ParentID);
             var comments = Comments(items[0]);
             Assert.Equal(comments[0].CommentID, comments[1].ParentID);
+            Assert.Equal(comments[1].CommentID, comments[2].ParentID);
         }
 
         [Fact]
@@ -131,20 +137,23 @@ namespace GaldeNoModules.Tests
             Source(new SunBlog_Tag { ID = 1, EntryID = 3, Tag = "beach" + u });
             Source(new SunBlog_Post { EntryID = 2, PostID = 1, Title = "One" + u, IsPublished = true }, new SunBlog_Post { EntryID = 3, PostID = 1, Title = "Two" + u });
             Source(new SunBlog_PostCategory { PostCategoryID = 1, CategoryID = 1, PostID = 2 });
-            Source(new SunBlog_Comments { CommentID = 5, EntryID = 3, ParentID = -1, Comment = "Hi" }, new SunBlog_Comments { CommentID = 6, EntryID = 3, ParentID = 5, Comment = "Re" });
+            Source(new SunBlog_Comments { CommentID = 5, EntryID = 3, ParentID = -1, Comment = "Hi" }, new SunBlog_Comments { CommentID = 6, EntryID = 3, ParentID = 5, Comment = "Re" },
+                new SunBlog_Comments { CommentID = 7, EntryID = 3, ParentID = 6, Comment = "Re re" });
 
             var (page, items) = Import("SunBlog");
             Holds(page, items, new[] { "Trips" + u }, new[] { "beach" + u });
             var comments = Comments(items[1]);
             Assert.Equal(comments[0].CommentID, comments[1].ParentID);
+            Assert.Equal(comments[1].CommentID, comments[2].ParentID);
         }
 
         [Fact]
-        public void CSV_import_makes_an_item_per_row()
+        public void CSV_import_makes_an_item_per_row_of_the_named_file()
         {
-            File.WriteAllText(Home + "MASTER FD DIRECTORY_FINAL.csv", "Name,City\nAlpha" + u + ",Oslo\nBravo" + u + ",Rome\n");
-            var (page, items) = Import("CSV");
+            File.WriteAllText(Home + "csv" + u + ".csv", "Name,City\nAlpha" + u + ",Oslo\nBravo" + u + ",Rome\n");
+            var (page, items) = Import("CSV", "TFile", "csv" + u + ".csv");
             Holds(page, items, new string[0], new string[0]);
+            Assert.Equal("Alpha" + u, items[0].Title);
             Assert.Contains("FieldName=\"City\" TypeID=\"2\">Oslo<", items[0].ContentXML);
         }
 
@@ -157,8 +166,8 @@ namespace GaldeNoModules.Tests
                 + "<wp:comment_date>2020-05-01 10:00:00</wp:comment_date><wp:comment_date_gmt>2020-05-01 10:00:00</wp:comment_date_gmt><wp:comment_content>" + text
                 + "</wp:comment_content><wp:comment_approved>1</wp:comment_approved><wp:comment_type></wp:comment_type><wp:comment_parent>" + parent + "</wp:comment_parent></wp:comment>";
             Func<int, string, string, string, string> item = (id, type, title, rest) => "<item><title>" + title + "</title><pubDate>Fri, 01 May 2020 10:00:00 +0000</pubDate>"
-                + "<dc:creator>wp" + u + "</dc:creator><content:encoded>Text of " + title + "</content:encoded><wp:post_id>" + id + "</wp:post_id><wp:post_date>2020-05-01 10:00:00</wp:post_date>"
-                + "<wp:post_name>" + title.ToLower() + "</wp:post_name><wp:status>publish</wp:status><wp:post_parent>" + (id == 70000 ? 40000 : 0) + "</wp:post_parent><wp:menu_order>0</wp:menu_order>"
+                + "<dc:creator>wp" + u + "</dc:creator><content:encoded>Text of " + title + " [embed]https://vimeo.com/1[/embed]</content:encoded><wp:post_id>" + id + "</wp:post_id><wp:post_date>2020-05-01 10:00:00</wp:post_date>"
+                + "<wp:post_name>" + title.ToLower() + "</wp:post_name><wp:status>publish</wp:status><wp:post_parent>" + (id >= 70000 ? 40000 : 0) + "</wp:post_parent><wp:menu_order>0</wp:menu_order>"
                 + "<wp:post_type>" + type + "</wp:post_type>" + rest + "</item>";
             File.WriteAllText(Home + "wp" + u + ".xml", "<rss xmlns:content=\"http://purl.org/rss/1.0/modules/content/\" xmlns:dc=\"http://purl.org/dc/elements/1.1/\" xmlns:wp=\"http://wordpress.org/export/1.2/\"><channel>"
                 + "<wp:base_blog_url></wp:base_blog_url><wp:author><wp:author_id>1</wp:author_id><wp:author_login>wp" + u + "</wp:author_login><wp:author_email>wp" + u + "@b.c</wp:author_email>"
@@ -169,16 +178,36 @@ namespace GaldeNoModules.Tests
                 + item(40000, "post", "One" + u, "<category domain=\"category\">Europe" + u + "</category>" + comment(11, "0", "First") + comment(12, "0", "Second") + comment(13, "11", "Reply"))
                 + item(40001, "post", "Two" + u, "<category domain=\"category\">World" + u + "</category><category domain=\"post_tag\">travel" + u + "</category>")
                 + item(70000, "attachment", "pic" + u, "<wp:attachment_url>" + Site.Root + "/Portals/0/wp" + u + ".png</wp:attachment_url>")
+                + item(70001, "attachment", "gone" + u, "<wp:attachment_url>" + Site.Root + "/Portals/0/gone" + u + ".png</wp:attachment_url>")
                 + "</channel></rss>");
 
             var (page, items) = Import("WordPress", "TFile", "wp" + u + ".xml");
             Holds(page, items, new[] { "Europe" + u }, new[] { "World" + u, "travel" + u });
+            Assert.Contains("Text of Two" + u + " [embed]https://vimeo.com/1[/embed]", items[1].ContentXML);
             Assert.Equal(new CategoriesController().GetCategoryByName("World" + u).CatID, new CategoriesController().GetCategoryByName("Europe" + u).ParentID);
             var comments = Comments(items[0]);
             Assert.Equal(comments[0].CommentID, comments[2].ParentID);
             var file = Files.Instance.GetFile(0, "wpimages/pic" + u + ".png");
             Assert.Equal(new byte[] { 9, 8, 7 }, File.ReadAllBytes(Home + "wpimages/pic" + u + ".png"));
             Assert.Contains("TypeID=\"3\">" + file.FileId + "<", items[0].ContentXML);
+        }
+
+        [Fact]
+        public void Source_rows_go_through_the_repository_by_their_own_keys()
+        {
+            Source<LiveBlog_Setting>(); Source<Ventrian_ArticleCategory>(); Source<Ventrian_ArticleTag>();
+            Source(new SunBlog_Post { EntryID = 2, PostID = 1, Title = "One" + u }, new SunBlog_Post { EntryID = 3, PostID = 1, Title = "Two" + u });
+            using (var ctx = DataContext.Instance())
+            {
+                ctx.GetRepository<LiveBlog_Setting>().Insert(new LiveBlog_Setting { ModuleID = 7, BlogName = "Live" + u });
+                ctx.GetRepository<Ventrian_ArticleCategory>().Insert(new Ventrian_ArticleCategory { ArticleID = 2, CategoryID = 3 });
+                ctx.GetRepository<Ventrian_ArticleTag>().Insert(new Ventrian_ArticleTag { ArticleID = 2, TagID = 4 });
+                Assert.Equal("Two" + u, ctx.GetRepository<SunBlog_Post>().GetById(3).Title);
+            }
+            var ic = new ImportController();
+            Assert.Equal("Live" + u, ic.GetLiveBlogBlogs().Single(b => b.ModuleID == 7).BlogName);
+            Assert.Equal(3, ic.GetVentrianArticleCategories(2).Single().CategoryID);
+            Assert.Equal(4, ic.GetVentrianArticleTag(2).Single().TagID);
         }
 
         [Fact]

@@ -351,7 +351,7 @@ namespace galdeno.Modules.ContentPro.Components
                             int start = fda1[1].IndexOf("[embed]") + "[embed]".Length;
                             int end = fda1[1].IndexOf("[/embed]");
                             string clipVar = fda1[1].Substring(start, end - start);
-                            string newValue = "";
+                            string newValue = fda1[1];
                             if (clipVar.Contains("youtu")) {
                                 /// remove the embed
                                 fda1[1] = fda1[1].Replace(clipVar, "");
@@ -459,7 +459,7 @@ namespace galdeno.Modules.ContentPro.Components
                                         {
                                             title = title ?? "";
                                             DotNetNuke.Services.Exceptions.Exceptions.LogException(exc);
-                                            return 0;
+                                            continue;
                                         }
                                 }
                             }
@@ -592,8 +592,9 @@ namespace galdeno.Modules.ContentPro.Components
         /// Imports CSV in to new Field Set.
         /// </summary>
         /// <param name="pid">Portal ID</param>
+        /// <param name="fileName">File Name</param>
         /// <returns></returns>
-        public static string ImportCSV(int pid)
+        public static string ImportCSV(int pid, string fileName)
         {
             bool flag = false;
             FieldSetController tcController = new FieldSetController();
@@ -607,7 +608,7 @@ namespace galdeno.Modules.ContentPro.Components
             ContentController conCon = new ContentController();
             ContentData article = new ContentData();
 
-            using (TextFieldParser parser = new TextFieldParser(PortalController.GetCurrentPortalSettings().HomeDirectoryMapPath + "MASTER FD DIRECTORY_FINAL.csv"))
+            using (TextFieldParser parser = new TextFieldParser(PortalController.GetCurrentPortalSettings().HomeDirectoryMapPath + fileName))
             {
                 parser.SetDelimiters(new string[] { "," });
                 string[] heads = parser.ReadFields();
