@@ -113,6 +113,7 @@ namespace galdeno.Modules.ContentPro
                 
                 if (objView != null)
                 {
+                    AddBootstrap.Checked = objView.Bootstrap;
                     // The Dynamic flag alone picks the editor. Category/tag and archive views are
                     // stored as non-dynamic and are recognised later inside loadArticle.
                     if (objView.Dynamic)
@@ -831,6 +832,7 @@ namespace galdeno.Modules.ContentPro
                 else
                 {
                     PagingCB.Checked = false;
+                    ScrollingCB.Checked = objView.Scrolling;
                 }
 
                 if (objView.AllowComments)
@@ -971,6 +973,13 @@ namespace galdeno.Modules.ContentPro
                         SelectSamePage.Visible = OtherPageCB.Visible = SelectTempListlbl.Visible = OtherTablblDiv.Visible = SelectTemplatelbl.Visible = DDSelectTemplateDiv.Visible = BFinish.Visible = true;
                         BFinish.Text = Localization.GetString("BFinish", LocalResourceFile);
                         SelectSamePage.Text = Localization.GetString("SelectSamePage", LocalResourceFile);
+                        if (objView.SamePage == false)
+                        {
+                            OtherTabDiv.Visible = true;
+                            OtherPageCB.Checked = true;
+                            LoadDetailsPageTabs();
+                            TabID.SelectedValue = objView.TabID;
+                        }
 
                         // Select Template
                         TemplatesController objTemplatesController = new TemplatesController();
@@ -1012,6 +1021,10 @@ namespace galdeno.Modules.ContentPro
                         DDSelectTemplate.DataBind();
                         DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(objView.ArchiveFSet, 4);
                         DDSelectTemplate.DataBind();
+                        if (DDSelectTemplate.Items.FindByValue(objView.TemplateID.ToString()) != null)
+                        {
+                            DDSelectTemplate.SelectedValue = objView.TemplateID.ToString();
+                        }
                     }
 
                     else if ((objFieldsetController.GetFieldSetByID(objView.ListFieldSetID)).FSetTypeID == 2) // IS CATEGORY TAGS

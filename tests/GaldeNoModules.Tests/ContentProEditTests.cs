@@ -222,6 +222,31 @@ namespace GaldeNoModules.Tests
             finally { HostDb.Execute("DELETE FROM ContentPro_View WHERE ModuleID = 1"); }
         }
 
+        /// <summary>A stored list view, then a stored archive view shown on another page, each opened and saved untouched.</summary>
+        [Fact]
+        public void DisplayOptionsResavesStoredListAndArchiveViewsAsTheyWere()
+        {
+            var set = NewSet(2);
+            var t = new[] { 1, 2, 4, 4 }.Select((type, i) => new Templates { TemplateName = "R" + i + tag, TemplateTypeID = type, FieldSetID = set.FieldSetID, TemplateContent = "" }).ToList();
+            t.ForEach(x => new TemplatesController().CreateTemplate(x));
+            HostDb.Execute("DELETE FROM ContentPro_View WHERE ModuleID = 1");
+            try
+            {
+                new ViewController().CreateView(new Views { ModuleID = 1, ListFieldSetID = set.FieldSetID, TemplateID = t[0].TemplateID, TemplateDetailsID = t[1].TemplateID,
+                    SamePage = true, TabID = "1", Bootstrap = true, Scrolling = true, CreatedDT = DateTime.Now, LastModifiedDT = DateTime.Now });
+                Open("DisplayOptions");
+                Post("ctr1_DisplayOptions$BFinish");
+                Assert.Equal("1 1", Db("SELECT CONCAT_WS(' ', Bootstrap, Scrolling) FROM ContentPro_View WHERE ModuleID = 1"));
+
+                HostDb.Execute("UPDATE ContentPro_View SET ListFieldSetID = (SELECT MIN(FieldSetID) FROM ContentPro_FieldSet WHERE FSetTypeID = 3), " +
+                    "ArchiveFSet = @0, TemplateID = @1, SamePage = 0 WHERE ModuleID = 1", set.FieldSetID, t[3].TemplateID);
+                Open("DisplayOptions");
+                Post("ctr1_DisplayOptions$BFinish");
+                Assert.Equal(t[3].TemplateID + " 0 1", Db("SELECT CONCAT_WS(' ', TemplateID, SamePage, TabID) FROM ContentPro_View WHERE ModuleID = 1"));
+            }
+            finally { HostDb.Execute("DELETE FROM ContentPro_View WHERE ModuleID = 1"); }
+        }
+
         [Fact]
         public void TemplateIsAddedEditedAndDeletedWithItsFile()
         {
