@@ -524,11 +524,10 @@ namespace galdeno.Modules.ContentPro
             // Strips the characters ? : / \ * " < > | so the name can be used as a single path
             // segment. For example, "a/b:c" becomes "abc".
             string strCleanTitle = Regex.Replace(name, @"[?:\/*" + "\"<>" + @"|]", "");
-            // Location is already a physical path. MapPath on a combined physical path may reject
-            // it, since MapPath expects a virtual path.
+            // Location is already a physical path, so the joined path needs no MapPath.
             string strPath = Path.Combine(Location, Folder);
             strPath = Path.Combine(strPath, strCleanTitle);
-            return HttpContext.Current.Server.MapPath(strPath);
+            return strPath;
         }
         #endregion
 
@@ -1592,8 +1591,8 @@ namespace galdeno.Modules.ContentPro
            
         }
         /// <summary>
-        /// DDFSetDyn holds field set IDs as values, yet the lookup below is by name with that
-        /// value. intFieldSetValue stays 0 when nothing matches.
+        /// DDFSetDyn holds field set IDs as values, and GetFieldSetByName compares its argument
+        /// with FieldSetID. intFieldSetValue stays 0 when nothing matches.
         /// </summary>
         protected void DDFSetDyn_SelectedIndexChanged(object sender, EventArgs e)
         {
