@@ -348,11 +348,11 @@ namespace galdeno.Modules.ContentPro
             Helplbl.Text = Localization.GetString("Helplbl", LocalResourceFile);
             // The virtual folder, for MapPath; the shared Location keeps the physical path.
             string pathName = PortalController.GetCurrentPortalSettings().HomeDirectory + Folder;
-            HelpCTemplateLocationlbl.Text = pathName + "_" + objTemplate.TemplateName + ".cshtml";
+            HelpCTemplateLocationlbl.Text = pathName + Utilities.getPath(objTemplate.TemplateName);
             HelpCTemplatelbl.Text = objTemplate.TemplateName;
             // This must match the "_Name.cshtml" form written by CreateTemplateFile and
             // EditTemplateFile.
-            string templateFile = Server.MapPath(pathName + "_" + objTemplate.TemplateName + ".cshtml");
+            string templateFile = Server.MapPath(pathName + Utilities.getPath(objTemplate.TemplateName));
             // The check runs before the read, so a stored name containing ".." cannot open a file
             // outside the templates folder.
             if (!IsInFolder(templateFile, Server.MapPath(pathName)))
@@ -539,18 +539,18 @@ namespace galdeno.Modules.ContentPro
         // Get Default Created so won't lose bits
         public string getPath(string name)
         {
-            // The file CreateTemplateFile wrote: "_" + name + ".cshtml" in the templates folder.
+            // The file CreateTemplateFile wrote: name in its "_Name.cshtml" form in the templates folder.
             Location = PortalController.GetCurrentPortalSettings().HomeDirectoryMapPath.ToString();
-            string pathName = Location + Folder + "_" + name + ".cshtml";
+            string pathName = Location + Folder + Utilities.getPath(name);
             return pathName;
         }
 
         //Create a Default Template File
         public static string CreateTemplateFile(string name, string contents)
         {            
-            // The name is normalised to "_Name.cshtml". LoadStepDesignTemplate later reads "_" +
-            // TemplateName + ".cshtml", so this must stay in step with it. For example, "News"
-            // becomes "_News.cshtml".
+            // The name is normalised to "_Name.cshtml". LoadStepDesignTemplate later reads the
+            // same form through Utilities.getPath, so this must stay in step with it. For example,
+            // "News" becomes "_News.cshtml".
             if (!name.StartsWith("_"))
             {
                 name = "_" + name;

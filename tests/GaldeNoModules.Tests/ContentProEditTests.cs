@@ -264,5 +264,19 @@ namespace GaldeNoModules.Tests
             Assert.False(File.Exists(file));
             Assert.Equal(0L, Db("SELECT COUNT(*) FROM ContentPro_Template WHERE TemplateName = @0", "T" + tag));
         }
+
+        [Fact]
+        public void TemplateNamedAsItsFileIsOpenedAndDeletedWithIt()
+        {
+            var set = NewSet(2);
+            string name = "_U" + tag + ".cshtml";
+            Open("Template");
+            Post("ctr1_Template$BAddTemplate");
+            Post("ctr1_Template$BAddTemplates", "", "ctr1_Template$txtAddTName", name, "ctr1_Template$ddlTemplateType", "2", "ctr1_Template$DDAddTFieldSet", set.FieldSetID.ToString());
+            Assert.Contains("Model.Content.List", Post("ctr1_Template$DGTemplates", "Edit$" + Row("DGTemplates", name)));
+            Post("ctr1_Template$BREditTemplate");
+            Post("ctr1_Template$DGTemplates", "Delete$" + Row("DGTemplates", name));
+            Assert.False(File.Exists(Templates + name));
+        }
     }
 }
