@@ -113,6 +113,7 @@ namespace galdeno.Modules.ContentPro
                 
                 if (objView != null)
                 {
+                    AddBootstrap.Checked = objView.Bootstrap;
                     // The Dynamic flag alone picks the editor. Category/tag and archive views are
                     // stored as non-dynamic and are recognised later inside loadArticle.
                     if (objView.Dynamic)
@@ -523,11 +524,10 @@ namespace galdeno.Modules.ContentPro
             // Strips the characters ? : / \ * " < > | so the name can be used as a single path
             // segment. For example, "a/b:c" becomes "abc".
             string strCleanTitle = Regex.Replace(name, @"[?:\/*" + "\"<>" + @"|]", "");
-            // Location is already a physical path. MapPath on a combined physical path may reject
-            // it, since MapPath expects a virtual path.
+            // Location is already a physical path, so the joined path needs no MapPath.
             string strPath = Path.Combine(Location, Folder);
             strPath = Path.Combine(strPath, strCleanTitle);
-            return HttpContext.Current.Server.MapPath(strPath);
+            return strPath;
         }
         #endregion
 
@@ -831,6 +831,7 @@ namespace galdeno.Modules.ContentPro
                 else
                 {
                     PagingCB.Checked = false;
+                    ScrollingCB.Checked = objView.Scrolling;
                 }
 
                 if (objView.AllowComments)
@@ -971,6 +972,13 @@ namespace galdeno.Modules.ContentPro
                         SelectSamePage.Visible = OtherPageCB.Visible = SelectTempListlbl.Visible = OtherTablblDiv.Visible = SelectTemplatelbl.Visible = DDSelectTemplateDiv.Visible = BFinish.Visible = true;
                         BFinish.Text = Localization.GetString("BFinish", LocalResourceFile);
                         SelectSamePage.Text = Localization.GetString("SelectSamePage", LocalResourceFile);
+                        if (objView.SamePage == false)
+                        {
+                            OtherTabDiv.Visible = true;
+                            OtherPageCB.Checked = true;
+                            LoadDetailsPageTabs();
+                            TabID.SelectedValue = objView.TabID;
+                        }
 
                         // Select Template
                         TemplatesController objTemplatesController = new TemplatesController();
@@ -1012,6 +1020,10 @@ namespace galdeno.Modules.ContentPro
                         DDSelectTemplate.DataBind();
                         DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(objView.ArchiveFSet, 4);
                         DDSelectTemplate.DataBind();
+                        if (DDSelectTemplate.Items.FindByValue(objView.TemplateID.ToString()) != null)
+                        {
+                            DDSelectTemplate.SelectedValue = objView.TemplateID.ToString();
+                        }
                     }
 
                     else if ((objFieldsetController.GetFieldSetByID(objView.ListFieldSetID)).FSetTypeID == 2) // IS CATEGORY TAGS
@@ -1579,8 +1591,8 @@ namespace galdeno.Modules.ContentPro
            
         }
         /// <summary>
-        /// DDFSetDyn holds field set IDs as values, yet the lookup below is by name with that
-        /// value. intFieldSetValue stays 0 when nothing matches.
+        /// DDFSetDyn holds field set IDs as values, and GetFieldSetByName compares its argument
+        /// with FieldSetID. intFieldSetValue stays 0 when nothing matches.
         /// </summary>
         protected void DDFSetDyn_SelectedIndexChanged(object sender, EventArgs e)
         {
