@@ -87,7 +87,7 @@
     </div>
     <div>
         <asp:Label ID="SelectTabID" runat="server" />
-        <ui:UserControl ID="TabID" runat="server" />
+        <asp:DropDownList ID="TabID" runat="server" DataTextField="TabName" DataValueField="TabID" />
     </div>
     <div>
         <asp:Label ID="SelectArticlelbl" runat="server" />

@@ -1043,8 +1043,8 @@ namespace galdeno.Modules.ContentPro
                 v.ModuleID = this.ModuleId;
 
                 v.ListFieldSetID = Convert.ToInt32(hdnFieldSetId.Value);
-                // Neither box checked is treated like SamePage. With OtherPage, TabID is not set
-                // here.
+                // Neither box checked is treated like SamePage. With OtherPage, TabID is the page
+                // picked in TabID.
                 if (SamePage.Checked)
                 {
                     v.SamePage = true;
@@ -1053,6 +1053,7 @@ namespace galdeno.Modules.ContentPro
                 else if (OtherPage.Checked)
                 {
                     v.SamePage = false;
+                    v.TabID = TabID.SelectedValue;
                 }
                 else
                 {
@@ -1116,6 +1117,8 @@ namespace galdeno.Modules.ContentPro
             SamePage.Checked = false;
             pnlStepShow.Visible = true;
             SelectTabID.Visible = TabID.Visible = true;
+            TabID.DataSource = DotNetNuke.Entities.Tabs.TabController.GetPortalTabs(PortalId, 0, true, true);
+            TabID.DataBind();
         }
 
         protected void BSelectTemplate_Click(object sender, EventArgs e)

@@ -57,7 +57,7 @@ namespace galdeno.Modules.ContentPro
         protected global::System.Web.UI.WebControls.CheckBox OtherPage;
         protected global::System.Web.UI.WebControls.Label SelectTabID;
         protected global::System.Web.UI.WebControls.HiddenField H_TabID;
-        protected global::System.Web.UI.UserControl TabID;
+        protected global::System.Web.UI.WebControls.DropDownList TabID;
         protected global::System.Web.UI.WebControls.Label SelectArticlelbl;
         protected global::System.Web.UI.WebControls.DropDownList DDSelectArticle;
         protected global::System.Web.UI.WebControls.LinkButton BFinish;

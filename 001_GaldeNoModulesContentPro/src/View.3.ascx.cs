@@ -288,7 +288,7 @@ namespace galdeno.Modules.ContentPro
         /// <param name="ReplyID">The comment that was replied</param>
         public void AddCommentAndReply(bool ReplyBool, int ReplyID)
         {
-            UserInfo currentUser = UserController.GetUserById(PortalSettings.PortalId, Convert.ToInt32(userid.Value));
+            UserInfo currentUser = UserController.GetCurrentUserInfo();
             Comments objComments = new Comments();
             ContentController objD = new ContentController();
 
