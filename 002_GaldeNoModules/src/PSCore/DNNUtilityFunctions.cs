@@ -16,7 +16,7 @@ namespace GaldeNo.Modules.PSCore
         public static double GetDNNVersion()
         {
             double dnnVersion = 0;
-            string cacheKey = string.Format("psDNNVersion");
+            string cacheKey = "psDNNVersion";
             object cache = DotNetNuke.Common.Utilities.DataCache.GetCache(cacheKey);
             if (cache == null)
             {

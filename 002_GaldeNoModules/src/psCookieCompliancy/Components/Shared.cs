@@ -43,13 +43,11 @@ namespace GaldeNo.Modules.psCookieCompliancy.Components
             ModulePath = modulePath;
             TabId = tabId;
 
-            HttpServerUtility Server = HttpContext.Current.Server;
             // Settings are read before the try block, so a failure here skips
             // ProcessModuleLoadException and reaches the caller.
             Hashtable settings = ServiceLocator<IModuleController, ModuleController>.Instance.GetModule(ModuleId, TabId, false).ModuleSettings;
             try
             {
-                HttpCookie noticeCookie = new HttpCookie("psConfirmCookies");
                 //if no cookie, show the notice
                 if (request.Cookies["psConfirmCookies"] == null)
                 {
@@ -140,13 +138,11 @@ namespace GaldeNo.Modules.psCookieCompliancy.Components
                     // it does not fall back to a resource default.
                     if (settings["TextMessage1-" + LocaleCode] != null)
                     {
-                        StringBuilder tmp1 = new StringBuilder(settings["TextMessage1-" + LocaleCode].ToString());
-                        noticeText = tmp1.ToString();
+                        noticeText = settings["TextMessage1-" + LocaleCode].ToString();
                     }
                     if (settings["TextCookieInfo-" + LocaleCode] != null)
                     {
-                        StringBuilder tmp1 = new StringBuilder(settings["TextCookieInfo-" + LocaleCode].ToString());
-                        cookieInfo = tmp1.ToString();
+                        cookieInfo = settings["TextCookieInfo-" + LocaleCode].ToString();
                     }
                     // The delay is stored in seconds, so 2 becomes 2000 ms for setTimeout. A value
                     // that is not a number makes Convert.ToInt32 throw, and the module load
@@ -181,7 +177,7 @@ namespace GaldeNo.Modules.psCookieCompliancy.Components
                     }
                     // Only the exact lowercase string "true" shows the policy button. A missing
                     // setting or any other value hides it.
-                    bool showPrivacyBtn = (string)settings["ShowPolicyBtn-" + LocaleCode] == "true" ? true : false;
+                    bool showPrivacyBtn = (string)settings["ShowPolicyBtn-" + LocaleCode] == "true";
 
                     string templateJS = "";
                     int noticeDirection = 1;
@@ -271,12 +267,11 @@ namespace GaldeNo.Modules.psCookieCompliancy.Components
                         noticeContainerIDwrapper = "psCookieSliderConTop";
                     }
 
-                    HtmlGenericControl tmpstyle = null;
-                    tmpstyle = new HtmlGenericControl();
-                    tmpstyle.TagName = "style";
-                    tmpstyle.Attributes.Add("type", "text/css");
-                    tmpstyle.InnerHtml = "#" + noticeContainerIDwrapper + "{background:" + bgColour + ";}#psCookieSlider span{color:" + fontColour + ";}#psCookieSlider a{color:" + linkColour + ";}";
-                    objParent.Header.Controls.Add(tmpstyle);
+                    HtmlGenericControl noticeStyle = new HtmlGenericControl();
+                    noticeStyle.TagName = "style";
+                    noticeStyle.Attributes.Add("type", "text/css");
+                    noticeStyle.InnerHtml = "#" + noticeContainerIDwrapper + "{background:" + bgColour + ";}#psCookieSlider span{color:" + fontColour + ";}#psCookieSlider a{color:" + linkColour + ";}";
+                    objParent.Header.Controls.Add(noticeStyle);
 
                     if (settings["Mode-" + LocaleCode] != null)
                     {
@@ -294,8 +289,8 @@ namespace GaldeNo.Modules.psCookieCompliancy.Components
                     // The script has to be in the form. It defines showCookieNotice before the
                     // ready handler calls it, and it runs only while the client cookie is still
                     // unset. The handle is stored in psCookieNoticeTimer.
-                    LiteralControl linkToCss = new LiteralControl("<script type=\"text/javascript\">" + templateJS + cookieCheckJS + "</script>");
-                    objParent.Form.Controls.Add(linkToCss);
+                    LiteralControl noticeScript = new LiteralControl("<script type=\"text/javascript\">" + templateJS + cookieCheckJS + "</script>");
+                    objParent.Form.Controls.Add(noticeScript);
 
                     //put the notice HTML in the Form at the designated place
                     LiteralControl noticeMsg = new LiteralControl(templateHTML);
@@ -303,10 +298,10 @@ namespace GaldeNo.Modules.psCookieCompliancy.Components
 
                     if (noticeDirection == 1)
                     {
-                        LiteralControl notice2 = new LiteralControl("<div id=\"psCookieSliderConTop\"></div>");
+                        LiteralControl topWrapper = new LiteralControl("<div id=\"psCookieSliderConTop\"></div>");
                         // The top wrapper is inserted at index 0, so it comes before every other
                         // form control, including the notice added just above.
-                        objParent.Form.Controls.AddAt(0, notice2);
+                        objParent.Form.Controls.AddAt(0, topWrapper);
 
                     }
                 }
@@ -321,8 +316,7 @@ namespace GaldeNo.Modules.psCookieCompliancy.Components
 
         private static string ReplaceTokens(string templateHTML, string cookieMessage, string cookieBtnText, string privacyBtnText, string cookieInfo, string privacyPageUrl, bool showPrivacyBtn, int cookieType)
         {
-            string templateReplaced = "";
-            templateReplaced = templateHTML.Replace("[COOKIEMESSAGE]", cookieMessage);
+            string templateReplaced = templateHTML.Replace("[COOKIEMESSAGE]", cookieMessage);
             templateReplaced = templateReplaced.Replace("[CONTINUEBUTTON]", cookieBtnText);
             templateReplaced = templateReplaced.Replace("[PRIVACYBUTTON]", privacyBtnText);
             templateReplaced = templateReplaced.Replace("[PRIVACYURL]", privacyPageUrl);
@@ -374,7 +368,7 @@ namespace GaldeNo.Modules.psCookieCompliancy.Components
             }
         }
 
-        public static string getTemplate(string templateName, bool forceDefaultm, string strLocaleCode)
+        public static string getTemplate(string templateName, bool forceDefault, string strLocaleCode)
         {
             HttpServerUtility Server = HttpContext.Current.Server;
             Hashtable settings = ServiceLocator<IModuleController, ModuleController>.Instance.GetModule(ModuleId, TabId, false).ModuleSettings;
