@@ -6,9 +6,9 @@ namespace GaldeNo.Modules.UI
 {
     public class PureUI
     {
-        public static void ShowModuleMessage(string message, Control objObject, DotNetNuke.UI.Skins.Controls.ModuleMessage.ModuleMessageType messageType)
+        public static void ShowModuleMessage(string message, Control control, DotNetNuke.UI.Skins.Controls.ModuleMessage.ModuleMessageType messageType)
         {
-            DotNetNuke.UI.Skins.Skin.AddModuleMessage(objObject, message, messageType);
+            DotNetNuke.UI.Skins.Skin.AddModuleMessage(control, message, messageType);
         }
     }
 }
