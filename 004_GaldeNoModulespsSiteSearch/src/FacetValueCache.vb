@@ -7,10 +7,10 @@ Imports GaldeNo.Modules.Lucene.Net.Util
 ''' </summary>
 Public Class FacetValueCache
 
-    Public Sub New(ByVal facetValue__1 As String, _
-                   ByVal filter__2 As CachingWrapperFilter)
-        FacetValue = facetValue__1
-        Filter = filter__2
+    Public Sub New(ByVal strFacetValue As String, _
+                   ByVal objFilter As CachingWrapperFilter)
+        FacetValue = strFacetValue
+        Filter = objFilter
     End Sub
 
     Public Property FacetValue() As String

@@ -12,7 +12,7 @@ Public Class IncludeFunctions
 
         ' If the version cannot be read, the code treats the platform as older and adds its own
         ' script tag.
-        If SafeDNNVersion(intMajorVersion, intMinorVersion, intBuildVersion, intRevisionVersion) = True Then
+        If SafeDNNVersion(intMajorVersion, intMinorVersion, intRevisionVersion, intBuildVersion) = True Then
             ' JQuery moved in DNN 5
             If intMajorVersion > 5 Then
                 blnLoadLocalJQuery = False

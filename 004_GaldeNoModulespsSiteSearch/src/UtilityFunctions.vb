@@ -15,13 +15,13 @@ Imports DotNetNuke.Common
 ''' </summary>
 Public Class UtilityFunctions
 
-    Public Shared Function GetDNNFolderPath(PortalId As Integer, FolderPath As Integer) As String
-        Dim objPortalSettingsController As New PortalController
-        Dim objportalSettings As PortalInfo = objPortalSettingsController.GetPortal(PortalId)
+    Public Shared Function GetDNNFolderPath(PortalId As Integer, FolderID As Integer) As String
+        Dim objPortalController As New PortalController
+        Dim objPortal As PortalInfo = objPortalController.GetPortal(PortalId)
         Dim folderInfo As FolderInfo
-        folderInfo = FolderManager.Instance.GetFolder(FolderPath)
-        ' FolderPath holds the folder's ID; the result is the folder's path under the portal's home directory.
-        Return objportalSettings.HomeDirectoryMapPath & folderInfo.FolderPath
+        folderInfo = FolderManager.Instance.GetFolder(FolderID)
+        ' The result is the folder's path under the portal's home directory.
+        Return objPortal.HomeDirectoryMapPath & folderInfo.FolderPath
     End Function
 
     Public Shared Sub LogToDNNEventLog(ByVal strEntryTitle As String, ByVal strEntryValue As String)

@@ -130,7 +130,7 @@ Public Class psSiteIndex
         File.Delete(strLogPath)
         File.Delete(strSpiderLogPath)
 
-        For Each foo As String In strSiteURL
+        For Each strURL As String In strSiteURL
             If intCrawl(intRow) = 1 Then
                 If intDebug(intRow) = 1 Then
                     UpdateLogFile("psSiteSearch indexing site " & strSiteURL(intRow))
@@ -180,7 +180,7 @@ Public Class psSiteIndex
 
                 Try
                     UpdateLogFile("Starting Crawl for " & strSiteURL(intRow))
-                    intLinesProcessed = Crawl(foo, intWinAuth(intRow), strWinDomain(intRow), strWinUsername(intRow), strWinPassword(intRow), strDNNUser(intRow), strDefaultDoc(intRow), intDebug(intRow), strTempPath, intIgnoreLinkText(intRow), intPortalID(intRow), strPortalAliases(intRow), intSiteID(intRow), strCanonicalLinkRegEx(intRow), intUseFileLinkTitle(intRow), intCanonicalLinkURLCaseSensitive(intRow))
+                    intLinesProcessed = Crawl(strURL, intWinAuth(intRow), strWinDomain(intRow), strWinUsername(intRow), strWinPassword(intRow), strDNNUser(intRow), strDefaultDoc(intRow), intDebug(intRow), strTempPath, intIgnoreLinkText(intRow), intPortalID(intRow), strPortalAliases(intRow), intSiteID(intRow), strCanonicalLinkRegEx(intRow), intUseFileLinkTitle(intRow), intCanonicalLinkURLCaseSensitive(intRow))
                 Catch ex As Exception
                     UpdateLogFile("Crawl() exception caught. " & strSiteURL(intRow) & ":" & ex.ToString)
                 End Try
@@ -332,9 +332,9 @@ Public Class psSiteIndex
 
             sp.IndexDNNFolderDocuments(_writer)
 
-            Dim arrNotAllowedDocs As New ArrayList
+            Dim arrIndexedDocs As New ArrayList
             Try
-                arrNotAllowedDocs = sp.BuildDocumentList(baseUri, intEnableWinAuth, strWinDomain, strWinUsername, strWinPassword, strDNNUser, strDefaultDoc, intDebug, strSpiderLogPath, strTempPath, _writer)
+                arrIndexedDocs = sp.BuildDocumentList(baseUri, intEnableWinAuth, strWinDomain, strWinUsername, strWinPassword, strDNNUser, strDefaultDoc, intDebug, strSpiderLogPath, strTempPath, _writer)
             Catch exc As Exception
                 'Error in Crawl routine.
                 UpdateLogFile("BuildDocumentList failed. Portal ID " & _intPortalID & ": " & baseUri.AbsoluteUri & ". Exception=" & If(exc.InnerException, exc).ToString & ". Source=" & exc.Source.ToString)
@@ -361,15 +361,15 @@ Public Class psSiteIndex
             Next
 
             blnIndexFinished = True
-            intLinesProcessed = arrNotAllowedDocs.Count
-            If (arrNotAllowedDocs.Count > 0) Then
-                For Each d As Object In arrNotAllowedDocs
+            intLinesProcessed = arrIndexedDocs.Count
+            If (arrIndexedDocs.Count > 0) Then
+                For Each d As Object In arrIndexedDocs
                     'Log all docs that are indexed.
                     ScheduleHistoryItem.AddLogNote("Adding " & d.ToString & "<br />")
                 Next
             End If
 
-            arrNotAllowedDocs = Nothing
+            arrIndexedDocs = Nothing
             If intDebug = 1 Then
                 UpdateLogFile("Total pages indexed: " & intLinesProcessed)
             End If
