@@ -60,7 +60,7 @@ Partial Public Class SearchObject
             If Not Request.QueryString("Search") Is Nothing Then
                 ' The query key is not case-sensitive, so the "search" value from a results
                 ' address refills the box.
-                txtSearchSkin.Text = Request.QueryString("Search").ToString
+                txtSearchSkin.Text = Request.QueryString("Search")
             End If
             ' 13 is the Enter key, which fires the search button.
             DotNetNuke.UI.Utilities.ClientAPI.RegisterKeyCapture(txtSearchSkin, cmdSearch, 13)

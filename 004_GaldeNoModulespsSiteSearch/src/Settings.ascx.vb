@@ -321,11 +321,11 @@ Partial Public Class Settings
 
             objModules.UpdateTabModuleSetting(TabModuleId, "ShowDescription", CStr(cbxShowDescription.Checked))
 
-            objModules.UpdateTabModuleSetting(TabModuleId, "URLLength", CStr(tbxMaxURLLength.Text))
+            objModules.UpdateTabModuleSetting(TabModuleId, "URLLength", tbxMaxURLLength.Text)
 
-            objModules.UpdateTabModuleSetting(TabModuleId, "ResultsPerPage", CStr(tbxResultsPerPage.Text))
+            objModules.UpdateTabModuleSetting(TabModuleId, "ResultsPerPage", tbxResultsPerPage.Text)
 
-            objModules.UpdateTabModuleSetting(TabModuleId, "MaxResults", CStr(tbxMaxResults.Text))
+            objModules.UpdateTabModuleSetting(TabModuleId, "MaxResults", tbxMaxResults.Text)
 
             objModules.UpdateTabModuleSetting(TabModuleId, "QueryOperator", ddlQueryOperator.SelectedValue)
 
@@ -339,20 +339,20 @@ Partial Public Class Settings
 
             objModules.UpdateTabModuleSetting(TabModuleId, "DefaultSearchType", ddlDefaultQueryType.SelectedValue)
             objModules.UpdateTabModuleSetting(TabModuleId, "FuzzyMinSimilarity", ddlFuzzyMinSimilarity.SelectedValue)
-            objModules.UpdateTabModuleSetting(TabModuleId, "FuzzyPrefixLength", CStr(tbxFuzzyPrefixLength.Text))
+            objModules.UpdateTabModuleSetting(TabModuleId, "FuzzyPrefixLength", tbxFuzzyPrefixLength.Text)
             objModules.UpdateTabModuleSetting(TabModuleId, "PreserveOrigURL", CStr(cbxPreserveOrigURL2.Checked))
 
-            objModules.UpdateTabModuleSetting(TabModuleId, "DescriptionLength", CStr(tbxDescriptionLength.Text))
+            objModules.UpdateTabModuleSetting(TabModuleId, "DescriptionLength", tbxDescriptionLength.Text)
 
-            objModules.UpdateTabModuleSetting(TabModuleId, "TitleReplace", CStr(tbxTitleReplace.Text))
+            objModules.UpdateTabModuleSetting(TabModuleId, "TitleReplace", tbxTitleReplace.Text)
 
             objModules.UpdateTabModuleSetting(TabModuleId, "HideSearchResultsForEmptyQuery", CStr(cbxHideSearchResultsForEmptyQuery.Checked))
 
-            objModules.UpdateTabModuleSetting(TabModuleId, "MaxFragments", CStr(tbxDescriptionFragments.Text))
+            objModules.UpdateTabModuleSetting(TabModuleId, "MaxFragments", tbxDescriptionFragments.Text)
 
             ' This saves whichever value the list holds. LoadSettings reacts only to
             ' "LinkButton" and "ImageButton".
-            objModules.UpdateTabModuleSetting(TabModuleId, "SearchButtonType", CStr(rbtSubmitBtnType.SelectedValue))
+            objModules.UpdateTabModuleSetting(TabModuleId, "SearchButtonType", rbtSubmitBtnType.SelectedValue)
 
             Dim txtImageContent As DotNetNuke.UI.UserControls.UrlControl
             txtImageContent = ctlButtonFile
@@ -365,7 +365,7 @@ Partial Public Class Settings
             objModules.UpdateTabModuleSetting(TabModuleId, "IndexAnalyzer", ddlAnalyzer.SelectedValue)
 
             Dim objModuleInfo As Entities.Modules.ModuleInfo = objModules.GetModuleByDefinition(PortalId, "psSiteSearch")
-            Dim iModuleId As Integer = CType(objModuleInfo, Entities.Content.ContentItem).ModuleID
+            Dim iModuleId As Integer = objModuleInfo.ModuleID
 
             ' Serial and key are stored before ValidateSerial runs. A new key it returns only
             ' fills txtKey and reaches the portal setting on the next save.

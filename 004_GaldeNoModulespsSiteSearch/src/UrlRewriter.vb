@@ -179,7 +179,7 @@ Public Class UrlRewriter
                     ' locale. A five-character path segment equal to a locale key, ignoring case,
                     ' sets the language and is removed from the path.
                     If Locales.Count > 1 Then
-                        For Each sItems As String In oUri.AbsolutePath.ToString().Split("/"c)
+                        For Each sItems As String In oUri.AbsolutePath.Split("/"c)
                             Select Case sItems.Length
                                 Case 5
                                     For Each Key As String In Locales.Keys

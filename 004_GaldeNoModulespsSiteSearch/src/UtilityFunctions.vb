@@ -37,7 +37,7 @@ Public Class UtilityFunctions
         Dim dblDNNVersion As Double
         ' The version is cached under one fixed key for 24 hours, so an upgrade may show up only
         ' after the cache entry expires.
-        Dim strKey As String = String.Format("psSiteSearchDNNVersion")
+        Dim strKey As String = "psSiteSearchDNNVersion"
         Dim objResult As Object = DataCache.GetCache(strKey)
         If objResult Is Nothing Then
             Dim objVersion As Version = Assembly.GetAssembly(GetType(DotNetNuke.Common.Globals)).GetName().Version

@@ -218,7 +218,7 @@ Public Class psSiteIndex
                         ' Loop through all files in the source folder
 
                         For Each fiIndexFile In _dirIndex.GetFiles()
-                            fiIndexFile.CopyTo(System.IO.Path.Combine(strBackupOutputPath.ToString(), fiIndexFile.Name), True)
+                            fiIndexFile.CopyTo(System.IO.Path.Combine(strBackupOutputPath, fiIndexFile.Name), True)
                         Next fiIndexFile
 
                     Else
@@ -430,29 +430,29 @@ Public Class psSiteIndex
 
         If intNumRows > 0 Then
             For Each psSiteSearchInfo In arrayValues
-                strSiteURL(intRow) = psSiteSearchInfo.URL.ToString
+                strSiteURL(intRow) = psSiteSearchInfo.URL
                 intCrawl(intRow) = psSiteSearchInfo.EnableSpidering
                 intWinAuth(intRow) = psSiteSearchInfo.WinAuthentication
-                strWinDomain(intRow) = psSiteSearchInfo.WinDomain.ToString
-                strWinUsername(intRow) = psSiteSearchInfo.WinUsername.ToString
-                strDefaultDoc(intRow) = psSiteSearchInfo.DefaultDoc.ToString
-                intDebug(intRow) = CInt(psSiteSearchInfo.Debug.ToString)
-                intIgnoreLinkText(intRow) = CInt(psSiteSearchInfo.IgnoreLinkText.ToString)
+                strWinDomain(intRow) = psSiteSearchInfo.WinDomain
+                strWinUsername(intRow) = psSiteSearchInfo.WinUsername
+                strDefaultDoc(intRow) = psSiteSearchInfo.DefaultDoc
+                intDebug(intRow) = psSiteSearchInfo.Debug
+                intIgnoreLinkText(intRow) = psSiteSearchInfo.IgnoreLinkText
                 intPortalID(intRow) = psSiteSearchInfo.PortalId
                 strPortalAliases(intRow) = psSiteSearchInfo.DirIndexPortalAlias
                 intSiteID(intRow) = psSiteSearchInfo.SitePKID
                 strCanonicalLinkRegEx(intRow) = psSiteSearchInfo.CanonicalLinkRegEx
-                intUseFileLinkTitle(intRow) = CInt(psSiteSearchInfo.UseFileLinkTitle.ToString)
-                intCanonicalLinkURLCaseSensitive(intRow) = CInt(psSiteSearchInfo.CanonicalLinkURLCaseSensitive.ToString)
-                strIndexAnalyzer(intRow) = psSiteSearchInfo.IndexAnalyzer.ToString
+                intUseFileLinkTitle(intRow) = psSiteSearchInfo.UseFileLinkTitle
+                intCanonicalLinkURLCaseSensitive(intRow) = psSiteSearchInfo.CanonicalLinkURLCaseSensitive
+                strIndexAnalyzer(intRow) = psSiteSearchInfo.IndexAnalyzer
 
-                If (psSiteSearchInfo.WinPassword.ToString <> "") Then
-                    strWinPassword(intRow) = DecryptString(psSiteSearchInfo.WinPassword.ToString)
+                If (psSiteSearchInfo.WinPassword <> "") Then
+                    strWinPassword(intRow) = DecryptString(psSiteSearchInfo.WinPassword)
                 Else
                     strWinPassword(intRow) = ""
                 End If
 
-                strDNNUser(intRow) = psSiteSearchInfo.DNNUser.ToString
+                strDNNUser(intRow) = psSiteSearchInfo.DNNUser
 
                 intRow = intRow + 1
             Next
