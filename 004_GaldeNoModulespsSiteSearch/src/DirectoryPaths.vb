@@ -104,7 +104,6 @@ Public Class DirectoryPaths
     End Function
 
     Public Function GetSiteDirPaths(ByVal intSiteID As Integer) As XmlNodeList
-        Dim objXmlDoc As New XmlDocument
         Return LoadXmlDoc().SelectNodes("dirPaths/dirPath[@site = '" & intSiteID & "']")
     End Function
 

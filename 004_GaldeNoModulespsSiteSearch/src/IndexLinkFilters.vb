@@ -103,7 +103,6 @@ Public Class IndexLinkFilters
     End Function
 
     Public Function GetSiteLinkFilters(ByVal intSiteID As Integer) As XmlNodeList
-        Dim objXmlDoc As New XmlDocument
         Return LoadXmlDoc().SelectNodes("indexlinkfilters/indexlinkfilter[@site = '" & intSiteID & "']")
     End Function
 

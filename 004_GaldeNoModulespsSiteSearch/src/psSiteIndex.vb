@@ -162,7 +162,6 @@ Public Class psSiteIndex
                     _analyzer = New GaldeNo.Modules.Lucene.Net.Analysis.Standard.StandardAnalyzer(GaldeNo.Modules.Lucene.Net.Util.Version.LUCENE_30)
                 End If
 
-                Dim objRoleController As New DotNetNuke.Security.Roles.RoleController
                 Dim objUser As DotNetNuke.Entities.Users.UserInfo
 
                 objUser = DotNetNuke.Entities.Users.UserController.GetUserByName(intPortalID(intRow), strDNNUser(intRow))
@@ -198,8 +197,7 @@ Public Class psSiteIndex
                         Dim dir As DirectoryInfo
                         dir = System.IO.Directory.CreateDirectory(strBackupOutputPath)
 
-                        Dim path As String = strBackupOutputPath
-                        If (System.IO.Directory.Exists(path)) Then
+                        If (System.IO.Directory.Exists(strBackupOutputPath)) Then
                             For Each fi As FileInfo In dir.GetFiles()
                                 fi.Delete()
                             Next
@@ -212,8 +210,7 @@ Public Class psSiteIndex
                         ScheduleHistoryItem.AddLogNote("Error deleting old index files from .search output directory." & strSiteURL(intRow))
                     End Try
 
-                    Dim pathToIndexFiles As String = strBackupOutputPath
-                    If (System.IO.Directory.Exists(pathToIndexFiles)) Then
+                    If (System.IO.Directory.Exists(strBackupOutputPath)) Then
                         Dim fiIndexFile As FileInfo
                         ' Loop through all files in the source folder
 
@@ -242,14 +239,11 @@ Public Class psSiteIndex
         Dim intLinesProcessed As Integer = 0
 
         If (Not String.IsNullOrEmpty(strSiteURL)) Then
-            Dim arrAllCatalogs As New ArrayList
             Dim sp As New Spider
             Dim baseUri As Uri
-            Dim strProtocol As String
 
             baseUri = New Uri(strSiteURL)
 
-            strProtocol = ""
             Dim objPortalController As New PortalController
             Dim objPortal As PortalInfo
 
@@ -257,7 +251,6 @@ Public Class psSiteIndex
 
             _directory = GaldeNo.Modules.Lucene.Net.Store.FSDirectory.Open(_path)
 
-            Dim blnRemove As Boolean = False
             Try
                 'check for locked index directory remove any locks?
                 If GaldeNo.Modules.Lucene.Net.Index.IndexWriter.IsLocked(_directory) Then
@@ -293,13 +286,10 @@ Public Class psSiteIndex
             Next
 
             If (InStr(strSiteURL, "http://") <> 0) Then
-                strProtocol = "http://"
                 sp.PortalAlias = "http://" & _strPortalAlias
             ElseIf (InStr(strSiteURL, "https://") <> 0) Then
-                strProtocol = "https://"
                 sp.PortalAlias = "https://" & _strPortalAlias
             Else
-                strProtocol = "http://"
                 sp.PortalAlias = "http://" & _strPortalAlias
             End If
 
@@ -351,12 +341,10 @@ Public Class psSiteIndex
             End Try
 
             'Process sp.badLinks
-            Dim aBadLinks As ArrayList
             Dim objBadLinkController As New psSiteSearchController
-            aBadLinks = sp.BadLinks
 
             objBadLinkController.DeletepsSiteSearchBadLinks(_siteID)
-            For Each objBadLink As Common.BadLink In aBadLinks
+            For Each objBadLink As Common.BadLink In sp.BadLinks
                 objBadLinkController.AddpsSiteSearchBadLink(objBadLink)
             Next
 
@@ -381,9 +369,7 @@ Public Class psSiteIndex
     End Function
 
     Public Function GetDuplicateRules() As ArrayList
-        Dim result As ArrayList
-
-        Return result
+        Return Nothing
 
     End Function
 
