@@ -20,9 +20,9 @@ Partial Public Class Settings
         ImageBtnURL.Visible = False
         submitBtnText.Visible = False
         ' 2 selects search-box settings and 3 results settings. Other values hide both panels.
-        If ddlModuleView.SelectedValue = 2 Then
+        If ddlModuleView.SelectedValue = DisplayFmt.SearchControlOnly Then
             pnlSearchControl.Visible = True
-        ElseIf ddlModuleView.SelectedValue = 3 Then
+        ElseIf ddlModuleView.SelectedValue = DisplayFmt.SearchResultsOnly Then
             pnlSearchResults.Visible = True
         End If
     End Sub
@@ -57,9 +57,9 @@ Partial Public Class Settings
                     ' View 2 opens the search-box settings and 3 opens the results settings.
                     ' Any other value leaves both panels hidden. The string SelectedValue is
                     ' converted implicitly for the numeric comparison.
-                    If ddlModuleView.SelectedValue = 2 Then
+                    If ddlModuleView.SelectedValue = DisplayFmt.SearchControlOnly Then
                         pnlSearchControl.Visible = True
-                    ElseIf ddlModuleView.SelectedValue = 3 Then
+                    ElseIf ddlModuleView.SelectedValue = DisplayFmt.SearchResultsOnly Then
                         pnlSearchResults.Visible = True
                     End If
                 End If

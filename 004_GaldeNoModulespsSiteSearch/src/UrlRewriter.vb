@@ -208,7 +208,7 @@ FoundCode:
                         _Tabid = CInt(TCType.InvokeMember("GetTabByTabPath", System.Reflection.BindingFlags.InvokeMethod Or System.Reflection.BindingFlags.Static Or System.Reflection.BindingFlags.Public, Type.DefaultBinder, Nothing, New Object() {intPortalID, strFullPart.Replace("/", "//").Replace(".aspx", ""), Null.NullString}))
                     End If
                     ' Both 0 and -1 mean no page was found.
-                    If _Tabid <> 0 And _Tabid <> -1 Then
+                    If _Tabid <> 0 And _Tabid <> Null.NullInteger Then
                         If oUri.Query <> "" Then
                             Return strRoot & "/Default.aspx?TabID=" & _Tabid.ToString & "&" & oUri.Query.TrimStart("?"c)
                         Else
