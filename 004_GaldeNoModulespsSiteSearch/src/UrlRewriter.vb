@@ -179,7 +179,7 @@ Public Class UrlRewriter
                     ' locale. A five-character path segment equal to a locale key, ignoring case,
                     ' sets the language and is removed from the path.
                     If Locales.Count > 1 Then
-                        For Each sItems As String In oUri.AbsolutePath.ToString().Split("/"c)
+                        For Each sItems As String In oUri.AbsolutePath.Split("/"c)
                             Select Case sItems.Length
                                 Case 5
                                     For Each Key As String In Locales.Keys
@@ -208,7 +208,7 @@ FoundCode:
                         _Tabid = CInt(TCType.InvokeMember("GetTabByTabPath", System.Reflection.BindingFlags.InvokeMethod Or System.Reflection.BindingFlags.Static Or System.Reflection.BindingFlags.Public, Type.DefaultBinder, Nothing, New Object() {intPortalID, strFullPart.Replace("/", "//").Replace(".aspx", ""), Null.NullString}))
                     End If
                     ' Both 0 and -1 mean no page was found.
-                    If _Tabid <> 0 And _Tabid <> -1 Then
+                    If _Tabid <> 0 And _Tabid <> Null.NullInteger Then
                         If oUri.Query <> "" Then
                             Return strRoot & "/Default.aspx?TabID=" & _Tabid.ToString & "&" & oUri.Query.TrimStart("?"c)
                         Else

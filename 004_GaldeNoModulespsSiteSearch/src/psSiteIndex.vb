@@ -130,7 +130,7 @@ Public Class psSiteIndex
         File.Delete(strLogPath)
         File.Delete(strSpiderLogPath)
 
-        For Each foo As String In strSiteURL
+        For Each strURL As String In strSiteURL
             If intCrawl(intRow) = 1 Then
                 If intDebug(intRow) = 1 Then
                     UpdateLogFile("psSiteSearch indexing site " & strSiteURL(intRow))
@@ -162,7 +162,6 @@ Public Class psSiteIndex
                     _analyzer = New GaldeNo.Modules.Lucene.Net.Analysis.Standard.StandardAnalyzer(GaldeNo.Modules.Lucene.Net.Util.Version.LUCENE_30)
                 End If
 
-                Dim objRoleController As New DotNetNuke.Security.Roles.RoleController
                 Dim objUser As DotNetNuke.Entities.Users.UserInfo
 
                 objUser = DotNetNuke.Entities.Users.UserController.GetUserByName(intPortalID(intRow), strDNNUser(intRow))
@@ -180,7 +179,7 @@ Public Class psSiteIndex
 
                 Try
                     UpdateLogFile("Starting Crawl for " & strSiteURL(intRow))
-                    intLinesProcessed = Crawl(foo, intWinAuth(intRow), strWinDomain(intRow), strWinUsername(intRow), strWinPassword(intRow), strDNNUser(intRow), strDefaultDoc(intRow), intDebug(intRow), strTempPath, intIgnoreLinkText(intRow), intPortalID(intRow), strPortalAliases(intRow), intSiteID(intRow), strCanonicalLinkRegEx(intRow), intUseFileLinkTitle(intRow), intCanonicalLinkURLCaseSensitive(intRow))
+                    intLinesProcessed = Crawl(strURL, intWinAuth(intRow), strWinDomain(intRow), strWinUsername(intRow), strWinPassword(intRow), strDNNUser(intRow), strDefaultDoc(intRow), intDebug(intRow), strTempPath, intIgnoreLinkText(intRow), intPortalID(intRow), strPortalAliases(intRow), intSiteID(intRow), strCanonicalLinkRegEx(intRow), intUseFileLinkTitle(intRow), intCanonicalLinkURLCaseSensitive(intRow))
                 Catch ex As Exception
                     UpdateLogFile("Crawl() exception caught. " & strSiteURL(intRow) & ":" & ex.ToString)
                 End Try
@@ -198,8 +197,7 @@ Public Class psSiteIndex
                         Dim dir As DirectoryInfo
                         dir = System.IO.Directory.CreateDirectory(strBackupOutputPath)
 
-                        Dim path As String = strBackupOutputPath
-                        If (System.IO.Directory.Exists(path)) Then
+                        If (System.IO.Directory.Exists(strBackupOutputPath)) Then
                             For Each fi As FileInfo In dir.GetFiles()
                                 fi.Delete()
                             Next
@@ -212,13 +210,12 @@ Public Class psSiteIndex
                         ScheduleHistoryItem.AddLogNote("Error deleting old index files from .search output directory." & strSiteURL(intRow))
                     End Try
 
-                    Dim pathToIndexFiles As String = strBackupOutputPath
-                    If (System.IO.Directory.Exists(pathToIndexFiles)) Then
+                    If (System.IO.Directory.Exists(strBackupOutputPath)) Then
                         Dim fiIndexFile As FileInfo
                         ' Loop through all files in the source folder
 
                         For Each fiIndexFile In _dirIndex.GetFiles()
-                            fiIndexFile.CopyTo(System.IO.Path.Combine(strBackupOutputPath.ToString(), fiIndexFile.Name), True)
+                            fiIndexFile.CopyTo(System.IO.Path.Combine(strBackupOutputPath, fiIndexFile.Name), True)
                         Next fiIndexFile
 
                     Else
@@ -242,14 +239,11 @@ Public Class psSiteIndex
         Dim intLinesProcessed As Integer = 0
 
         If (Not String.IsNullOrEmpty(strSiteURL)) Then
-            Dim arrAllCatalogs As New ArrayList
             Dim sp As New Spider
             Dim baseUri As Uri
-            Dim strProtocol As String
 
             baseUri = New Uri(strSiteURL)
 
-            strProtocol = ""
             Dim objPortalController As New PortalController
             Dim objPortal As PortalInfo
 
@@ -257,7 +251,6 @@ Public Class psSiteIndex
 
             _directory = GaldeNo.Modules.Lucene.Net.Store.FSDirectory.Open(_path)
 
-            Dim blnRemove As Boolean = False
             Try
                 'check for locked index directory remove any locks?
                 If GaldeNo.Modules.Lucene.Net.Index.IndexWriter.IsLocked(_directory) Then
@@ -293,13 +286,10 @@ Public Class psSiteIndex
             Next
 
             If (InStr(strSiteURL, "http://") <> 0) Then
-                strProtocol = "http://"
                 sp.PortalAlias = "http://" & _strPortalAlias
             ElseIf (InStr(strSiteURL, "https://") <> 0) Then
-                strProtocol = "https://"
                 sp.PortalAlias = "https://" & _strPortalAlias
             Else
-                strProtocol = "http://"
                 sp.PortalAlias = "http://" & _strPortalAlias
             End If
 
@@ -332,9 +322,9 @@ Public Class psSiteIndex
 
             sp.IndexDNNFolderDocuments(_writer)
 
-            Dim arrNotAllowedDocs As New ArrayList
+            Dim arrIndexedDocs As New ArrayList
             Try
-                arrNotAllowedDocs = sp.BuildDocumentList(baseUri, intEnableWinAuth, strWinDomain, strWinUsername, strWinPassword, strDNNUser, strDefaultDoc, intDebug, strSpiderLogPath, strTempPath, _writer)
+                arrIndexedDocs = sp.BuildDocumentList(baseUri, intEnableWinAuth, strWinDomain, strWinUsername, strWinPassword, strDNNUser, strDefaultDoc, intDebug, strSpiderLogPath, strTempPath, _writer)
             Catch exc As Exception
                 'Error in Crawl routine.
                 UpdateLogFile("BuildDocumentList failed. Portal ID " & _intPortalID & ": " & baseUri.AbsoluteUri & ". Exception=" & If(exc.InnerException, exc).ToString & ". Source=" & exc.Source.ToString)
@@ -351,25 +341,23 @@ Public Class psSiteIndex
             End Try
 
             'Process sp.badLinks
-            Dim aBadLinks As ArrayList
             Dim objBadLinkController As New psSiteSearchController
-            aBadLinks = sp.BadLinks
 
             objBadLinkController.DeletepsSiteSearchBadLinks(_siteID)
-            For Each objBadLink As Common.BadLink In aBadLinks
+            For Each objBadLink As Common.BadLink In sp.BadLinks
                 objBadLinkController.AddpsSiteSearchBadLink(objBadLink)
             Next
 
             blnIndexFinished = True
-            intLinesProcessed = arrNotAllowedDocs.Count
-            If (arrNotAllowedDocs.Count > 0) Then
-                For Each d As Object In arrNotAllowedDocs
+            intLinesProcessed = arrIndexedDocs.Count
+            If (arrIndexedDocs.Count > 0) Then
+                For Each d As Object In arrIndexedDocs
                     'Log all docs that are indexed.
                     ScheduleHistoryItem.AddLogNote("Adding " & d.ToString & "<br />")
                 Next
             End If
 
-            arrNotAllowedDocs = Nothing
+            arrIndexedDocs = Nothing
             If intDebug = 1 Then
                 UpdateLogFile("Total pages indexed: " & intLinesProcessed)
             End If
@@ -381,9 +369,7 @@ Public Class psSiteIndex
     End Function
 
     Public Function GetDuplicateRules() As ArrayList
-        Dim result As ArrayList
-
-        Return result
+        Return Nothing
 
     End Function
 
@@ -430,29 +416,29 @@ Public Class psSiteIndex
 
         If intNumRows > 0 Then
             For Each psSiteSearchInfo In arrayValues
-                strSiteURL(intRow) = psSiteSearchInfo.URL.ToString
+                strSiteURL(intRow) = psSiteSearchInfo.URL
                 intCrawl(intRow) = psSiteSearchInfo.EnableSpidering
                 intWinAuth(intRow) = psSiteSearchInfo.WinAuthentication
-                strWinDomain(intRow) = psSiteSearchInfo.WinDomain.ToString
-                strWinUsername(intRow) = psSiteSearchInfo.WinUsername.ToString
-                strDefaultDoc(intRow) = psSiteSearchInfo.DefaultDoc.ToString
-                intDebug(intRow) = CInt(psSiteSearchInfo.Debug.ToString)
-                intIgnoreLinkText(intRow) = CInt(psSiteSearchInfo.IgnoreLinkText.ToString)
+                strWinDomain(intRow) = psSiteSearchInfo.WinDomain
+                strWinUsername(intRow) = psSiteSearchInfo.WinUsername
+                strDefaultDoc(intRow) = psSiteSearchInfo.DefaultDoc
+                intDebug(intRow) = psSiteSearchInfo.Debug
+                intIgnoreLinkText(intRow) = psSiteSearchInfo.IgnoreLinkText
                 intPortalID(intRow) = psSiteSearchInfo.PortalId
                 strPortalAliases(intRow) = psSiteSearchInfo.DirIndexPortalAlias
                 intSiteID(intRow) = psSiteSearchInfo.SitePKID
                 strCanonicalLinkRegEx(intRow) = psSiteSearchInfo.CanonicalLinkRegEx
-                intUseFileLinkTitle(intRow) = CInt(psSiteSearchInfo.UseFileLinkTitle.ToString)
-                intCanonicalLinkURLCaseSensitive(intRow) = CInt(psSiteSearchInfo.CanonicalLinkURLCaseSensitive.ToString)
-                strIndexAnalyzer(intRow) = psSiteSearchInfo.IndexAnalyzer.ToString
+                intUseFileLinkTitle(intRow) = psSiteSearchInfo.UseFileLinkTitle
+                intCanonicalLinkURLCaseSensitive(intRow) = psSiteSearchInfo.CanonicalLinkURLCaseSensitive
+                strIndexAnalyzer(intRow) = psSiteSearchInfo.IndexAnalyzer
 
-                If (psSiteSearchInfo.WinPassword.ToString <> "") Then
-                    strWinPassword(intRow) = DecryptString(psSiteSearchInfo.WinPassword.ToString)
+                If (psSiteSearchInfo.WinPassword <> "") Then
+                    strWinPassword(intRow) = DecryptString(psSiteSearchInfo.WinPassword)
                 Else
                     strWinPassword(intRow) = ""
                 End If
 
-                strDNNUser(intRow) = psSiteSearchInfo.DNNUser.ToString
+                strDNNUser(intRow) = psSiteSearchInfo.DNNUser
 
                 intRow = intRow + 1
             Next
