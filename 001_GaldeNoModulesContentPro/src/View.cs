@@ -46,7 +46,7 @@ namespace galdeno.Modules.ContentPro
 
             // One slot per field in the template's field set; the array is never filled in this
             // method.
-            string[][] str = new string[Convert.ToInt32(objFieldsController.Count(fieldset1))][];
+            string[][] str = new string[objFieldsController.Count(fieldset1)][];
 
             CategoriesController objCategoriesController = new CategoriesController();
             // Repeats the template lookup above with the same TemplateID, so every value is
@@ -79,8 +79,8 @@ namespace galdeno.Modules.ContentPro
             // Materialised once so entries can be read by index; the loop bound still enumerates
             // the original sequence.
             List<CountCategoriesContent> objCountCategoriesContents = objCountCategoriesContent.ToList();
-            int counter = Convert.ToInt32(objCountCategoriesContents.Count());
-            for (int p = 1; p <= Convert.ToInt32(objCountCategoriesContent.Count()); p++)
+            int counter = objCountCategoriesContents.Count();
+            for (int p = 1; p <= objCountCategoriesContent.Count(); p++)
             {
                 // Index runs from 0 to Count - 1 because the loop makes exactly Count passes; an
                 // empty result adds no entries.
@@ -109,7 +109,7 @@ namespace galdeno.Modules.ContentPro
                     blockList.Add(recordSub);
                     index++;
                     // After the last entry p is set to Count, so the loop's increment ends it.
-                    if (index >= Convert.ToInt32(objCountCategoriesContents.Count()))
+                    if (index >= objCountCategoriesContents.Count())
                     {
                         p = counter;
                     }

@@ -66,7 +66,7 @@ namespace galdeno.Modules.ContentPro
 
 
 			// Holds one entry per field in the template's field set, as counted by fv.Count.
-			string[][] fieldarr = new string[Convert.ToInt32(fv.Count(fieldset))][];
+			string[][] fieldarr = new string[fv.Count(fieldset)][];
 
 				
 			if (objView1.CategoryOneFilter)

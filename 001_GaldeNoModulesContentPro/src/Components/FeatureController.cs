@@ -167,7 +167,7 @@ namespace galdeno.Modules.ContentPro.Components
                         {
                             // Holds two slots per field in the item's field set. For example, 5
                             // fields give an array of 10.
-                            string[] lstFields = new string[Convert.ToInt32(FCont.Count(c.FieldSetID)) * 2];
+                            string[] lstFields = new string[FCont.Count(c.FieldSetID) * 2];
                             var b = Utilities.ConvertStringArrayToString(Utilities.getxmlrazorImg(c.ContentID, c.FieldSetID));
 
                             int searchLength;

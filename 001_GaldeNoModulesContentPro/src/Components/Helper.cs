@@ -126,7 +126,7 @@ namespace galdeno.Modules.ContentPro.Components
             ContentData c;
             // The array holds two slots per field in the set: the field id followed by its display
             // value. For example, a set with 3 fields gives 6 slots.
-            object[] row1 = new object[Convert.ToInt32(fc.Count(FieldSetID)) * 2];
+            object[] row1 = new object[fc.Count(FieldSetID) * 2];
             List<Field> fields = fc.GetFieldByFSet(FieldSetID).ToList();
             c = con.GetArticlesN(ArtID);
             string s = "";
@@ -331,7 +331,7 @@ namespace galdeno.Modules.ContentPro.Components
             // The maximum number of results depends on which branch runs. It is NumArtFor when
             // filtering by a tag or category URL, and MaxArticlesToReturn when using the view's
             // own categories.
-            string[][] intTypeID = new string[Convert.ToInt32(fController.Count(inventoryId))][];
+            string[][] intTypeID = new string[fController.Count(inventoryId)][];
 
             if (objView1.CategoryOneFilter)
             {

@@ -33,7 +33,7 @@ namespace galdeno.Modules.ContentPro.Components
             ContentData artContent;
             // Sized from the field set's count, not from the XML, so an article with more Field
             // elements than the set has fields overflows the array.
-            string[] arrNoGen = new string[Convert.ToInt32(fc.Count(FieldSetID)) * 2];
+            string[] arrNoGen = new string[fc.Count(FieldSetID) * 2];
 
             int FSContenPintId = ArtID;
 
@@ -118,7 +118,7 @@ namespace galdeno.Modules.ContentPro.Components
             ContentController artController = new ContentController();
             FieldsController fc = new FieldsController();
             ContentData artContent;
-            string[] arrNoGen = new string[Convert.ToInt32(fc.Count(FieldSetID)) * 2];
+            string[] arrNoGen = new string[fc.Count(FieldSetID) * 2];
 
             int FSContenPintId = ArtID;
 
@@ -380,7 +380,7 @@ namespace galdeno.Modules.ContentPro.Components
             FieldsController fc = new FieldsController();
             // The array built here is replaced at once by the result of getxmlrazor, so only that
             // result's length and order matter.
-            string[] arrFuckUp = new string[Convert.ToInt32(fc.Count(FieldSetID) - 1) * 2];
+            string[] arrFuckUp = new string[(fc.Count(FieldSetID) - 1) * 2];
             arrFuckUp = getxmlrazor(ArtID, FieldSetID);
 
             int s = a.Length;
