@@ -35,9 +35,7 @@ namespace galdeno.Modules.ContentPro.Components
             // elements than the set has fields overflows the array.
             string[] arrNoGen = new string[fc.Count(FieldSetID) * 2];
 
-            int FSContenPintId = ArtID;
-
-            artContent = artController.GetArticlesN(FSContenPintId);
+            artContent = artController.GetArticlesN(ArtID);
 
             string FName = "";
             string FValue = "";
@@ -120,9 +118,7 @@ namespace galdeno.Modules.ContentPro.Components
             ContentData artContent;
             string[] arrNoGen = new string[fc.Count(FieldSetID) * 2];
 
-            int FSContenPintId = ArtID;
-
-            artContent = artController.GetArticlesN(FSContenPintId);
+            artContent = artController.GetArticlesN(ArtID);
 
             string FName = "";
             string FValue = "";
@@ -450,9 +446,7 @@ namespace galdeno.Modules.ContentPro.Components
             ContentController artController = new ContentController();
             ContentData artContent;
 
-            int ident = ArtID;
-
-            artContent = artController.GetArticlesN(ident);
+            artContent = artController.GetArticlesN(ArtID);
 
             XmlDocument articleContentDocument = new XmlDocument();
 
