@@ -376,14 +376,14 @@ namespace galdeno.Modules.ContentPro.Components
             FieldsController fc = new FieldsController();
             // The array built here is replaced at once by the result of getxmlrazor, so only that
             // result's length and order matter.
-            string[] arrFuckUp = new string[(fc.Count(FieldSetID) - 1) * 2];
-            arrFuckUp = getxmlrazor(ArtID, FieldSetID);
+            string[] storedValues = new string[(fc.Count(FieldSetID) - 1) * 2];
+            storedValues = getxmlrazor(ArtID, FieldSetID);
 
             int s = a.Length;
 
             using (XmlWriter writer = XmlWriter.Create(sb, settings))
             {
-                // Loose fallback: arrFuckUp is the name/value array from getxmlrazor, so stored
+                // Loose fallback: storedValues is the name/value array from getxmlrazor, so stored
                 // values sit at odd indexes 1, 3, 5. With l starting at 1 and rising by 2, field
                 // ii reads the value at index 2*ii+1, e.g. the third field (ii=2) reads index 5.
                 writer.WriteStartDocument(true);
@@ -405,7 +405,7 @@ namespace galdeno.Modules.ContentPro.Components
                     {
                         if (a[ii] == null)
                         {
-                            writer.WriteString(arrFuckUp[l]);
+                            writer.WriteString(storedValues[l]);
                         }
                         else
                         {
@@ -414,7 +414,7 @@ namespace galdeno.Modules.ContentPro.Components
                     }
                     else 
                     { 
-                        writer.WriteString(arrFuckUp[l]);
+                        writer.WriteString(storedValues[l]);
                     }
                     writer.WriteEndElement();
                     ii = ii + 1;
