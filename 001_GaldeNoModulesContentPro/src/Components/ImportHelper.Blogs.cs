@@ -70,10 +70,10 @@ namespace galdeno.Modules.ContentPro.Components
                         }
                         else
                         {
-                            int cattest = cc.GetTagByName(tag.Name).CatID;
+                            int existingCatID = cc.GetTagByName(tag.Name).CatID;
                             // This branch reuses an existing tag of the same name, so two source
                             // tags whose names match both map through that one CatID.
-                            tagscats[cattest] = tag.TagID;
+                            tagscats[existingCatID] = tag.TagID;
                         }
                     }
                 }
@@ -109,12 +109,12 @@ namespace galdeno.Modules.ContentPro.Components
                             }
                             else
                             {
-                                int contID = checkTag.CatID;
+                                int existingCatID = checkTag.CatID;
                                 // The guard keeps Hashtable.Add from throwing when several source
                                 // tags trim to the same name.
                                 if (!tagscats.ContainsKey(tag.Tag.Trim()))
                                 {
-                                    tagscats.Add(tag.Tag.Trim(), contID);
+                                    tagscats.Add(tag.Tag.Trim(), existingCatID);
                                 }
                             }
                         }
@@ -152,11 +152,11 @@ namespace galdeno.Modules.ContentPro.Components
                             // The parent must already be in cats, which means it has to come
                             // earlier in categories. Otherwise the int cast of a missing entry
                             // throws.
-                            Ventrian_Category test = ic.GetVentrianCatParent(cat.ParentID);
+                            Ventrian_Category parent = ic.GetVentrianCatParent(cat.ParentID);
                             c.FieldSetID = 0;
                             c.CatName = cat.Name.Trim();
                             c.CatDescription = cat.Name.Trim() + "Description";
-                            c.ParentID = (int)cats[test.CategoryID];
+                            c.ParentID = (int)cats[parent.CategoryID];
                             c.IsTag = false;
                             c.IsPublic = true;
                             c.CatUrl = MakeCatUrl(cat.Name.Trim());
@@ -215,13 +215,13 @@ namespace galdeno.Modules.ContentPro.Components
                                 }
                                 else
                                 {
-                                    LiveBlog_Category test = ic.GetLiveBlogCatParent(cat.ParentID);
+                                    LiveBlog_Category parent = ic.GetLiveBlogCatParent(cat.ParentID);
                                     c.FieldSetID = 0;
                                     c.CatName = cat.Name.Trim();
                                     c.CatDescription = cat.Name.Trim() + " Description";
                                     // As with Ventrian, the parent must come earlier in this
                                     // loop, or the cast throws.
-                                    c.ParentID = (int)cats[test.CategoryID];
+                                    c.ParentID = (int)cats[parent.CategoryID];
                                     c.IsTag = false;
                                     c.IsPublic = true;
                                     c.CatUrl = MakeCatUrl(cat.Name.Trim());
@@ -318,7 +318,7 @@ namespace galdeno.Modules.ContentPro.Components
                     IEnumerable<Field> definitive;
                     // Set for box, combo and radio fields, which need options made from
                     // FieldElements.
-                    bool first = false; //to get Options
+                    bool hasOptions = false; //to get Options
                     if (mod == "Ventrian")
                     {
                         IEnumerable<Ventrian_CustomField> customs = ic.GetVentrianCustomFields();
@@ -343,18 +343,18 @@ namespace galdeno.Modules.ContentPro.Components
                                     break;
                                 case 3:
                                     custom.TypeID = (int)FType.box;
-                                    first = true;
+                                    hasOptions = true;
                                     break;
                                 case 4:
                                     custom.TypeID = (int)FType.checkbox;
                                     break;
                                 case 5:
                                     custom.TypeID = (int)FType.combo;
-                                    first = true;
+                                    hasOptions = true;
                                     break;
                                 case 6:
                                     custom.TypeID = (int)FType.radio;
-                                    first = true;
+                                    hasOptions = true;
                                     break;
                             }                            
                             // Sort equals the slot in conheader, so the field order matches the
@@ -363,7 +363,7 @@ namespace galdeno.Modules.ContentPro.Components
                             custom.Required = c.IsRequired;
                             conheader[posfields++] = custom;
                             fields.CreateField(custom);
-                            if (first)
+                            if (hasOptions)
                             {
                                 // Options come from the '|'-separated element list, with the same
                                 // string used for text and value. For example, "Red|Green" gives
@@ -378,7 +378,7 @@ namespace galdeno.Modules.ContentPro.Components
                                     op.Text = fel;
                                     op.Value = fel;
                                     foc.CreateFieldOptions(op);
-                                    first = false;
+                                    hasOptions = false;
                                 }
                             }
                         }
@@ -447,14 +447,14 @@ namespace galdeno.Modules.ContentPro.Components
                             // keyvalues, so writing through them fills those arrays.
                             String[] avmain = coneready;
                             avmain[0] = HtmlEncoder(post.Summary);
-                            var blah = ic.GetVentrianPagesByArticle(post.ArticleID);
+                            var pages = ic.GetVentrianPagesByArticle(post.ArticleID);
                             // Only the first page of a Ventrian article becomes the body, and the
                             // article must have at least one page.
-                            avmain[1] = HtmlEncoder(blah[0].PageText);
+                            avmain[1] = HtmlEncoder(pages[0].PageText);
                             coneready[2] = "No Image";
                             String[] avheader = keyvalues;
                             avheader[0] = HtmlEncoder(post.Summary);
-                            avheader[1] = HtmlEncoder(blah[0].PageText);
+                            avheader[1] = HtmlEncoder(pages[0].PageText);
                             avheader[2] = "No Image";
                         }
                         else
@@ -495,8 +495,8 @@ namespace galdeno.Modules.ContentPro.Components
                         if (mod == "Ventrian")
                         {
                             // Custom values start at index 3, right after the fixed fields. When
-                            // the loop ends, cont1 equals 3 plus the number of custom fields.
-                            int cont1 = 3;
+                            // the loop ends, fieldPos equals 3 plus the number of custom fields.
+                            int fieldPos = 3;
                             var customs = ic.GetVentrianCustomFields();
                             ic.GetVentrianCustomValuesByArticle(post.ArticleID);
 
@@ -505,12 +505,12 @@ namespace galdeno.Modules.ContentPro.Components
                                 // A field with no stored value for this article gets an empty
                                 // string, not null.
                                 Ventrian_CustomValue cvalue = ic.GetVentrianCustomValueByArticleAndCustomField(post.ArticleID, c.CustomFieldID);
-                                keyvalues[cont1] = "";
+                                keyvalues[fieldPos] = "";
                                 if (cvalue != null)
                                 {
-                                    keyvalues[cont1] = cvalue.CustomValue;
+                                    keyvalues[fieldPos] = cvalue.CustomValue;
                                 }
-                                cont1++;
+                                fieldPos++;
                             }
 
                             DotNetNuke.Services.Log.EventLog.EventLogController elc = new DotNetNuke.Services.Log.EventLog.EventLogController();
@@ -611,31 +611,31 @@ namespace galdeno.Modules.ContentPro.Components
                                     {
                                         if (f.FileName == file.FileName)
                                         {
-                                            DotNetNuke.Services.FileSystem.IFileInfo doesntexist = DotNetNuke.ComponentModel.ComponentBase<DotNetNuke.Services.FileSystem.IFileManager, DotNetNuke.Services.FileSystem.FileManager>.Instance.GetFile(folder, file.FileName);
-                                            if (doesntexist == null)
+                                            DotNetNuke.Services.FileSystem.IFileInfo existingFile = DotNetNuke.ComponentModel.ComponentBase<DotNetNuke.Services.FileSystem.IFileManager, DotNetNuke.Services.FileSystem.FileManager>.Instance.GetFile(folder, file.FileName);
+                                            if (existingFile == null)
                                             {
-                                            DotNetNuke.ComponentModel.ComponentBase<DotNetNuke.Services.FileSystem.IFileManager, DotNetNuke.Services.FileSystem.FileManager>.Instance.AddFile(folder, file.FileName, DotNetNuke.ComponentModel.ComponentBase<DotNetNuke.Services.FileSystem.IFileManager, DotNetNuke.Services.FileSystem.FileManager>.Instance.GetFileContent(doesntexist), false);
-                                            doesntexist = DotNetNuke.ComponentModel.ComponentBase<DotNetNuke.Services.FileSystem.IFileManager, DotNetNuke.Services.FileSystem.FileManager>.Instance.GetFile(folder, file.FileName);
+                                            DotNetNuke.ComponentModel.ComponentBase<DotNetNuke.Services.FileSystem.IFileManager, DotNetNuke.Services.FileSystem.FileManager>.Instance.AddFile(folder, file.FileName, DotNetNuke.ComponentModel.ComponentBase<DotNetNuke.Services.FileSystem.IFileManager, DotNetNuke.Services.FileSystem.FileManager>.Instance.GetFileContent(existingFile), false);
+                                            existingFile = DotNetNuke.ComponentModel.ComponentBase<DotNetNuke.Services.FileSystem.IFileManager, DotNetNuke.Services.FileSystem.FileManager>.Instance.GetFile(folder, file.FileName);
                                             }
                                             if (once)
                                             {
                                                 once = false;
-                                                fileids += doesntexist.FileId;
+                                                fileids += existingFile.FileId;
                                             }
                                             else
                                             {
-                                                fileids += "," + doesntexist.FileId;
+                                                fileids += "," + existingFile.FileId;
                                             }
                                         }
 
                                     }
                                 }
                             }
-                            // With 4 custom fields, pos is 7 (images) and cont1 ends at 8 (files),
+                            // With 4 custom fields, pos is 7 (images) and fieldPos ends at 8 (files),
                             // matching the last two slots of conheader.
-                            int pos = cont1++;
+                            int pos = fieldPos++;
                             keyvalues[pos] = imageids;
-                            keyvalues[cont1] = fileids;
+                            keyvalues[fieldPos] = fileids;
                         }
 
                         if (mod == "Ventrian")
@@ -741,23 +741,23 @@ namespace galdeno.Modules.ContentPro.Components
                                 string target;
                                 string source = "";
                                 
-                                string post2 = System.Web.HttpContext.Current.Request.UrlReferrer.AbsolutePath;
+                                string pagePath = System.Web.HttpContext.Current.Request.UrlReferrer.AbsolutePath;
 
                                 // Everything from "/ctl" onward is cut off, which leaves the page
                                 // path of the referring page.
-                                int currentCulturePos = post2.IndexOf("/ctl");
+                                int currentCulturePos = pagePath.IndexOf("/ctl");
 
                                 if (currentCulturePos != -1)
                                 {
-                                    post2 = post2.Remove(currentCulturePos);
+                                    pagePath = pagePath.Remove(currentCulturePos);
                                 }
 
                                 String req = "http://" + System.Web.HttpContext.Current.Request.Url.Host;
 
 
-                                // post2 begins with "/", so this string begins with "//". The
+                                // pagePath begins with "/", so this string begins with "//". The
                                 // Replace calls below collapse the doubled slashes.
-                                String req2 = "/" + post2 + "/postid/" + post.PostID + "/";
+                                String req2 = "/" + pagePath + "/postid/" + post.PostID + "/";
                                     target = req2 + post.Slug;
                                     source = target.Replace("postid", "id");
                                     string[] dots = source.Split('/');
@@ -839,18 +839,18 @@ namespace galdeno.Modules.ContentPro.Components
 
                         if (mod == "Ventrian")
                         {
-                            int temvar = 0;
+                            int tagCatID = 0;
                             CategoriesController cc = new CategoriesController();
                             foreach (var o in tagcats)
                             {
                                 foreach (Ventrian_Tag tag in ic.GetVentrianTagByID(o.TagID))
                                 {
                                     // When several tags match, the last one wins. If none match,
-                                    // temvar keeps its earlier value, starting from 0.
-                                    temvar = cc.GetCategoryByTagName(tag.Name).CatID;
+                                    // tagCatID keeps its earlier value, starting from 0.
+                                    tagCatID = cc.GetCategoryByTagName(tag.Name).CatID;
                                 }
                                 ContentCategories c = new ContentCategories();
-                                c.CatID = temvar;                                    
+                                c.CatID = tagCatID;                                    
                                 c.ContentID = newPId;
                                 correlationCC.CreateContentCategory(c);                                                                    
                             }

@@ -45,7 +45,7 @@ namespace galdeno.Modules.ContentPro.Components
             Hashtable hTagID = new Hashtable(); 
             Hashtable hContentID = new Hashtable();
             Hashtable hCommentID = new Hashtable();
-            string sw;
+            string sourceUrl;
             ImportController import = new ImportController();
             //For Url rewrite
             StreamWriter writer = new StreamWriter(DotNetNuke.Entities.Portals.PortalController.GetCurrentPortalSettings().HomeDirectoryMapPath + "contentpro_rewritemaps_" + FSetName + ".config", true, Encoding.UTF8);
@@ -186,7 +186,7 @@ namespace galdeno.Modules.ContentPro.Components
                         case "DropDownList":
                             // Dropdown settings are read by position: the sixth child holds the
                             // option list and the seventh holds the display style.
-                            var Or = x.ChildNodes[1].ChildNodes[5].InnerText;
+                            var optionList = x.ChildNodes[1].ChildNodes[5].InnerText;
                             //fro RadioButtons
                             if (x.ChildNodes[1].ChildNodes[6].InnerText == "RadioButtons")
                                 field.TypeID = 11;
@@ -195,7 +195,7 @@ namespace galdeno.Modules.ContentPro.Components
                             // Options are split on ';' and each option on ',' into text and value.
                             // For example, "Red,1;Blue,2" gives Red/1 and Blue/2. An option with
                             // no comma throws IndexOutOfRangeException.
-                            ops=Or.Split(';');
+                            ops=optionList.Split(';');
                             options = true;
                             break;
                         case "TextBox": field.TypeID = 2; break;
@@ -359,13 +359,13 @@ namespace galdeno.Modules.ContentPro.Components
                             folderExtra += HttpContext.Current.Request.UrlReferrer.Segments[ii];
                     }
                     var header = HttpContext.Current.Request.Url.Scheme + "://" + HttpContext.Current.Request.Url.Host;
-                    sw = header + folderExtra + "ArticleID/" + getDNNPost.ItemID + "/" + URLTitle.ToLower();
-                    var url = sw.Replace("ArticleID", "id");
+                    sourceUrl = header + folderExtra + "ArticleID/" + getDNNPost.ItemID + "/" + URLTitle.ToLower();
+                    var url = sourceUrl.Replace("ArticleID", "id");
                     var outURL = url.Replace("id/" + getDNNPost.ItemID + "/", "id/" + content.ContentID + "/");
                     content.Url = URLTitle.ToLower();
                     Ctr.UpdateArticles(content);
                     // Each post adds one entry mapping its old address to its new one.
-                    s = "<add key=\"" + sw + "\" value=\"" + outURL + "\" />";
+                    s = "<add key=\"" + sourceUrl + "\" value=\"" + outURL + "\" />";
                     writer.WriteLine(s);
                     //map old and new ids
                     int oldID = 0;
@@ -383,31 +383,31 @@ namespace galdeno.Modules.ContentPro.Components
                             //Move Post and Catagory relationship from DNN to CPRO
                             foreach (DNNArticle_CategoryPost getCateP in getCategoryPost)
                             {
-                                int fsetID =0;
+                                int catID =0;
                                 foreach (DNNArticle_Category getCata in import.GetDNNArticlesCategoryByID(getCateP.CategoryID))
                                 {
                                     //Get new CPRO Catagory ID's 
-                                    fsetID = Catctr.GetCategoriesIDName(getCata.Title).FirstOrDefault().CatID;
+                                    catID = Catctr.GetCategoriesIDName(getCata.Title).FirstOrDefault().CatID;
                                 }
-                                // When the old category id matches no rows, fsetID stays 0 and the
+                                // When the old category id matches no rows, catID stays 0 and the
                                 // link is still created with CatID 0.
                                 ContentCategoriesController contentCategory = new ContentCategoriesController();
                                 ContentCategories ContCategory = new ContentCategories();
-                                ContCategory.CatID = fsetID;
+                                ContCategory.CatID = catID;
                                 ContCategory.ContentID = newID;
                                 contentCategory.CreateContentCategory(ContCategory);
                             }
                             foreach (DNNArticle_TagPost getTagP in getTagPost)
                             {
-                                int fsetID = 0;
+                                int catID = 0;
                                 foreach (DNNArticle_Tag getTag in import.GetDNNArticlesTagByID(getTagP.TagID))
                                 {
                                     //Get new CPRO Tag ID's 
-                                    fsetID = Catctr.GetTagIDName(getTag.Tag).FirstOrDefault().CatID;
+                                    catID = Catctr.GetTagIDName(getTag.Tag).FirstOrDefault().CatID;
                                 }
                                 ContentCategoriesController contentCategory = new ContentCategoriesController();
                                 ContentCategories ContCategory = new ContentCategories();
-                                ContCategory.CatID = fsetID;
+                                ContCategory.CatID = catID;
                                 ContCategory.ContentID = newID;
                                 contentCategory.CreateContentCategory(ContCategory);
                             }

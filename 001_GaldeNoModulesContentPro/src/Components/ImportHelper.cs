@@ -102,7 +102,7 @@ namespace galdeno.Modules.ContentPro.Components
         /// <returns></returns>
         public static int ImportWordPressXML(string fileName)
         {
-            int fSYID = 0;
+            int fieldSetId = 0;
             try
             {
                 //read in our wordpress file as XML
@@ -128,7 +128,7 @@ namespace galdeno.Modules.ContentPro.Components
                 UserInfo author = new UserInfo();
                 foreach (XmlElement user in doc.SelectNodes("rss/channel/wp:author", nsmgrNSNameTable))
                 {
-                    for (int ringo = 0; ringo < user.ChildNodes.Count; ringo += user.ChildNodes.Count)
+                    for (int i = 0; i < user.ChildNodes.Count; i += user.ChildNodes.Count)
                     {
                         UserInfo newUser = new UserInfo();
                         newUser.DisplayName = user.ChildNodes[1].InnerText;
@@ -214,7 +214,7 @@ namespace galdeno.Modules.ContentPro.Components
                 fset.FieldSetDescription = "WordPress Import";
                 fset.FSetTypeID = 1;
                 tcController.CreateFieldSet(fset);
-                fSYID = fset.FieldSetID;
+                fieldSetId = fset.FieldSetID;
 
                 //create a Field that would match that of a "WordPress record"
                 FieldsController fc = new FieldsController();
@@ -253,7 +253,7 @@ namespace galdeno.Modules.ContentPro.Components
                 var retList = new List<int>();
                 var fields = fc.GetFields(fset.FieldSetID);
                 int flCount = fields.Count();
-                bool flagItis = false;
+                bool isPublishedPost = false;
 
                 string[] fda1 = new string[flCount];
 
@@ -276,7 +276,7 @@ namespace galdeno.Modules.ContentPro.Components
                     {
                         //get article id
                         wpMainID = Convert.ToInt32(postIDNode[0].InnerText);
-                        flagItis = true;
+                        isPublishedPost = true;
                         //get the article's pubDate
                         XmlNodeList pubDateNode = item.GetElementsByTagName("pubDate");
 
@@ -407,7 +407,7 @@ namespace galdeno.Modules.ContentPro.Components
                             }
                         }
 
-                        bool catit = false;
+                        bool imageSaved = false;
                         foreach (XmlElement itemrepeats in doc.SelectNodes("rss/channel/item"))
                         {
                             XmlNodeList IDNode = itemrepeats.GetElementsByTagName("wp:post_id");
@@ -421,7 +421,7 @@ namespace galdeno.Modules.ContentPro.Components
                                     XmlNodeList attlinkNode = itemrepeats.GetElementsByTagName("wp:attachment_url");
                                     new HtmlAgilityPack.HtmlDocument().LoadHtml(attlinkNode[0].InnerText);
                                     string parsedText = "";
-                                    int att2 = 0;
+                                    int attachmentId = 0;
                                                                        
                                     Uri MyUrl = new Uri(attlinkNode[0].InnerText);
                                     string ext = System.IO.Path.GetExtension(MyUrl.AbsoluteUri);
@@ -447,11 +447,11 @@ namespace galdeno.Modules.ContentPro.Components
 
                                                 IFileInfo file = FileManager.Instance.AddFile(destinationFolder, title + ext.ToString(), stream, false, false, "");
                                                 stream.Close();
-                                                att2 = file.FileId;
+                                                attachmentId = file.FileId;
                                                 fda1[3] = file.FileId.ToString();
-                                                catit = true;
+                                                imageSaved = true;
                                                 if (fda1[1] != "")
-                                                { string pre = GetPath(att2).Replace("/Portals/" + PortalSettings.Current.PortalId + "//Portals/" + PortalSettings.Current.PortalId + "/", "/Portals/" + PortalSettings.Current.PortalId + "/"); fda1[1] = fda1[1].Replace(parsedText, pre); fda1[3] = att2.ToString(); }
+                                                { string pre = GetPath(attachmentId).Replace("/Portals/" + PortalSettings.Current.PortalId + "//Portals/" + PortalSettings.Current.PortalId + "/", "/Portals/" + PortalSettings.Current.PortalId + "/"); fda1[1] = fda1[1].Replace(parsedText, pre); fda1[3] = attachmentId.ToString(); }
                                             }
                                             continue;
                                         }
@@ -464,17 +464,17 @@ namespace galdeno.Modules.ContentPro.Components
                                 }
                             }
 
-                            if (!catit)
+                            if (!imageSaved)
                             {
                                 fda1[3] = "";
                             }
                         }
-                        catit = false;
+                        imageSaved = false;
                     }
                     
 
                     ////Creating the articles with their associated values
-                    if (flagItis)
+                    if (isPublishedPost)
                     {
                         article.FieldSetID = fset.FieldSetID;
                         article.PortalID = PortalSettings.Current.PortalId;
@@ -537,10 +537,10 @@ namespace galdeno.Modules.ContentPro.Components
                                 conContconCat.CreateContentCategory(conCatArt);
                             }
                         }
-                        flagItis = false;
+                        isPublishedPost = false;
                     }
                 }
-                return fSYID;
+                return fieldSetId;
             }
             catch (Exception exc)
             {
@@ -596,7 +596,7 @@ namespace galdeno.Modules.ContentPro.Components
         /// <returns></returns>
         public static string ImportCSV(int pid, string fileName)
         {
-            bool flag = false;
+            bool headerRead = false;
             FieldSetController tcController = new FieldSetController();
             FieldSet fset = new FieldSet();
             fset.FieldSetName = "CSV Import";
@@ -618,7 +618,7 @@ namespace galdeno.Modules.ContentPro.Components
                     int arWrite = 0;
                     foreach (string line in heads)
                     {
-                        if (!flag)
+                        if (!headerRead)
                         {
                             f.TypeID = 2;
                             f.FieldName = line;
@@ -635,7 +635,7 @@ namespace galdeno.Modules.ContentPro.Components
                         }
                     }
 
-                    if (flag)
+                    if (headerRead)
                     {
                         article.Active = 1;
                         article.StartDT = null;
@@ -656,7 +656,7 @@ namespace galdeno.Modules.ContentPro.Components
                     }
                     else
                     {
-                        flag = true;
+                        headerRead = true;
                     }
                     heads = parser.ReadFields();
                 }
