@@ -123,7 +123,7 @@ namespace galdeno.Modules.ContentPro.Components
                 FieldSet FSet = new FieldSet();
                 FSet.FieldSetName = FSetName + " - " + MInfo.Content;
                 FSet.FieldSetDescription = FSetName + " - " + MInfo.Content;
-                FSet.FSetTypeID = 1;
+                FSet.FSetTypeID = (int)FSetType.blog;
                 FSctr.CreateFieldSet(FSet);                
                 //Get new CPRO FieldSetId
                 getFSetID = FSet.FieldSetID;
@@ -133,19 +133,19 @@ namespace galdeno.Modules.ContentPro.Components
                 Field Field1 = new Field();
                 Field1.FieldSetID = getFSetID;
                 Field1.FieldName = "Extract";
-                Field1.TypeID = 4;
+                Field1.TypeID = (int)FType.html;
                 Field1.Sort = 0;
                 FieldCtr.CreateField(Field1);
                 Field Field2 = new Field();
                 Field2.FieldSetID = getFSetID;
                 Field2.FieldName = "Body";
-                Field2.TypeID = 4;
+                Field2.TypeID = (int)FType.html;
                 Field2.Sort = 1;
                 FieldCtr.CreateField(Field2);
                 Field Field3 = new Field();
                 Field3.FieldSetID = getFSetID;
                 Field3.FieldName = "Image";
-                Field3.TypeID = 3;
+                Field3.TypeID = (int)FType.file;
                 Field3.Sort = 2;
                 FieldCtr.CreateField(Field3);
                 int countField = 0;
@@ -181,25 +181,25 @@ namespace galdeno.Modules.ContentPro.Components
                     //For CPRO TypeId
                     switch (DNNCustomfiled.Type)
                     {
-                        case "Integer": field.TypeID = 1; break;
-                        case "Decimal": field.TypeID = 1; break;
+                        case "Integer": field.TypeID = (int)FType.integer; break;
+                        case "Decimal": field.TypeID = (int)FType.integer; break;
                         case "DropDownList":
                             // Dropdown settings are read by position: the sixth child holds the
                             // option list and the seventh holds the display style.
                             var optionList = x.ChildNodes[1].ChildNodes[5].InnerText;
                             //fro RadioButtons
                             if (x.ChildNodes[1].ChildNodes[6].InnerText == "RadioButtons")
-                                field.TypeID = 11;
+                                field.TypeID = (int)FType.radio;
                             else
-                            field.TypeID = 8;
+                            field.TypeID = (int)FType.box;
                             // Options are split on ';' and each option on ',' into text and value.
                             // For example, "Red,1;Blue,2" gives Red/1 and Blue/2. An option with
                             // no comma throws IndexOutOfRangeException.
                             ops=optionList.Split(';');
                             options = true;
                             break;
-                        case "TextBox": field.TypeID = 2; break;
-                        case "HTML": field.TypeID = 4; break;
+                        case "TextBox": field.TypeID = (int)FType.text; break;
+                        case "HTML": field.TypeID = (int)FType.html; break;
                         case "Date": field.TypeID = 5; break;
                         case "HyperLink": field.TypeID = 7; break;
                     }

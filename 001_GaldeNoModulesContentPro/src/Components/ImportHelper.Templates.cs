@@ -100,7 +100,7 @@ namespace galdeno.Modules.ContentPro.Components
                 temp.CreatedDT = DateTime.Now;
                 temp.LastModifiedDT = DateTime.Now;
                 // Type 1 marks the list template and type 2 the detail template.
-                temp.TemplateTypeID = 1;
+                temp.TemplateTypeID = TemplateTypes.List;
                 // The template record is saved first; the file is written only after a successful
                 // save.
                 tempController.CreateTemplate(temp);
@@ -122,7 +122,7 @@ namespace galdeno.Modules.ContentPro.Components
                     temp1.LastModifiedByUser = UserInfo.UserID;
                     temp1.CreatedDT = DateTime.Now;
                     temp1.LastModifiedDT = DateTime.Now;
-                    temp1.TemplateTypeID = 2;
+                    temp1.TemplateTypeID = TemplateTypes.Details;
                     tempController.CreateTemplate(temp1);
 
                     // create files as well

@@ -212,35 +212,35 @@ namespace galdeno.Modules.ContentPro.Components
                 FieldSet fset = new FieldSet();
                 fset.FieldSetName = "WordPress Import";
                 fset.FieldSetDescription = "WordPress Import";
-                fset.FSetTypeID = 1;
+                fset.FSetTypeID = (int)FSetType.blog;
                 tcController.CreateFieldSet(fset);
                 fieldSetId = fset.FieldSetID;
 
                 //create a Field that would match that of a "WordPress record"
                 FieldsController fc = new FieldsController();
                 Field f1 = new Field();
-                f1.TypeID = 2;
+                f1.TypeID = (int)FType.text;
                 f1.FieldName = "Title";
                 f1.FieldSetID = fset.FieldSetID;
                 f1.Sort = 0;
                 f1.Required = false;
                 fc.CreateField(f1);
                 Field f2 = new Field();
-                f2.TypeID = 4;
+                f2.TypeID = (int)FType.html;
                 f2.FieldName = "Body";
                 f2.FieldSetID = fset.FieldSetID;
                 f2.Sort = 0;
                 f2.Required = false;
                 fc.CreateField(f2);
                 Field f3 = new Field();
-                f3.TypeID = 4;
+                f3.TypeID = (int)FType.html;
                 f3.FieldName = "Extract";
                 f3.FieldSetID = fset.FieldSetID;
                 f3.Sort = 0;
                 f3.Required = false;
                 fc.CreateField(f3);
                 Field f4 = new Field();
-                f4.TypeID = 3;
+                f4.TypeID = (int)FType.file;
                 f4.FieldName = "Image";
                 f4.FieldSetID = fset.FieldSetID;
                 f4.Sort = 0;
@@ -601,7 +601,7 @@ namespace galdeno.Modules.ContentPro.Components
             FieldSet fset = new FieldSet();
             fset.FieldSetName = "CSV Import";
             fset.FieldSetDescription = "CSV Import";
-            fset.FSetTypeID = 1;
+            fset.FSetTypeID = (int)FSetType.blog;
             tcController.CreateFieldSet(fset);
             FieldsController fc = new FieldsController();
             Field f = new Field();
@@ -620,7 +620,7 @@ namespace galdeno.Modules.ContentPro.Components
                     {
                         if (!headerRead)
                         {
-                            f.TypeID = 2;
+                            f.TypeID = (int)FType.text;
                             f.FieldName = line;
                             f.FieldSetID = fset.FieldSetID;
                             f.Sort = arWrite;
