@@ -133,7 +133,7 @@ namespace galdeno.Modules.ContentPro.Components
             int fid = 0;
             string field = "";
             string fname = "";
-            int fid2;
+            int typeID;
             XmlDocument doc = new XmlDocument();
 
             // This throws if the stored ContentXML is null or not well-formed.
@@ -159,10 +159,10 @@ namespace galdeno.Modules.ContentPro.Components
                             }
                             // TypeID picks how the raw text is turned into a display value. For
                             // every handled type, an empty value or "-1" becomes an empty string.
-                            fid2 = Convert.ToInt32(el.GetAttribute("TypeID"));
+                            typeID = Convert.ToInt32(el.GetAttribute("TypeID"));
                             fname = el.GetAttribute("FieldName");
                             string a = "";
-                            if (fid2 == 10)
+                            if (typeID == 10)
                             {
                                 if ((el.InnerText == "") || (el.InnerText == "-1"))
                                 {
@@ -192,7 +192,7 @@ namespace galdeno.Modules.ContentPro.Components
                                     row1[count] = Final;
                                 }
                             }
-                            else if ((fid2 == 11) || (fid2 == 8))
+                            else if ((typeID == 11) || (typeID == 8))
                             {
                                 if ((el.InnerText == "") || (el.InnerText == "-1"))
                                 {
@@ -205,7 +205,7 @@ namespace galdeno.Modules.ContentPro.Components
                                     row1[count] = foController.GetFieldOptionByValue(el.InnerText, fid).Text;
                                 }
                             }
-                            else if ((fid2 == 3) || (fid2 == 6))
+                            else if ((typeID == 3) || (typeID == 6))
                                 //getting file or image path
                             {
                                 if ((el.InnerText == "") || (el.InnerText == "-1"))
@@ -229,7 +229,7 @@ namespace galdeno.Modules.ContentPro.Components
                                     row1[count] = a;
                                 }
                             }
-                            else if (fid2 == 7)
+                            else if (typeID == 7)
                                 //getting page name
                             {
                                 if ((el.InnerText == "") || (el.InnerText == "-1"))
@@ -254,7 +254,7 @@ namespace galdeno.Modules.ContentPro.Components
                                 }
                             }
                             else
-                                if (fid2 == 2 && (fname == "Ventrian Images" || fname == "Ventrian Files"))
+                                if (typeID == 2 && (fname == "Ventrian Images" || fname == "Ventrian Files"))
                                 {
                                     if ((el.InnerText == "") || (el.InnerText == "-1"))
                                     {
@@ -324,14 +324,14 @@ namespace galdeno.Modules.ContentPro.Components
             Templates template = Helper.GetTemplate(objView1.TemplateID);
             string title = template.TemplateName;
             int inventoryId2 = template.FieldSetID;
-            int inventoryId = template.FieldSetID;
+            int fieldSetId = template.FieldSetID;
             Convert.ToInt32(p);
             FieldSetController fsController = new FieldSetController();
 
             // The maximum number of results depends on which branch runs. It is NumArtFor when
             // filtering by a tag or category URL, and MaxArticlesToReturn when using the view's
             // own categories.
-            string[][] intTypeID = new string[fController.Count(inventoryId)][];
+            string[][] intTypeID = new string[fController.Count(fieldSetId)][];
 
             if (objView1.CategoryOneFilter)
             {
@@ -359,7 +359,7 @@ namespace galdeno.Modules.ContentPro.Components
                         dt.Rows.Add(catid);
                         ViewSettingController vsc2 = new ViewSettingController();
                         sortFieldType = GetSortFieldType(objView1.OrderField);
-                        articleList = contentController.GetContentByCategorySortSP(Convert.ToBoolean(vsc2.GetViewSettingByViewName(objView1.ViewID, "SocialGroups").Value), Convert.ToInt32(groupid), dt, sortFieldType, inventoryId, objView1.OrderField, objView1.OrderFilter, NumArtFor).ToList();
+                        articleList = contentController.GetContentByCategorySortSP(Convert.ToBoolean(vsc2.GetViewSettingByViewName(objView1.ViewID, "SocialGroups").Value), Convert.ToInt32(groupid), dt, sortFieldType, fieldSetId, objView1.OrderField, objView1.OrderFilter, NumArtFor).ToList();
                     }
                     else
                     {
@@ -370,7 +370,7 @@ namespace galdeno.Modules.ContentPro.Components
                 {
                     ViewSettingController vsc2 = new ViewSettingController();
                     sortFieldType = GetSortFieldType(objView1.OrderField);
-                    articleList = contentController.GetContentByCategorySortSP(Convert.ToBoolean(vsc2.GetViewSettingByViewName(objView1.ViewID, "SocialGroups").Value), Convert.ToInt32(groupid), vcc.GetCategoriesByView(Convert.ToInt32(objView1.ViewID)), sortFieldType, inventoryId, objView1.OrderField, objView1.OrderFilter, MaxArticlesToReturn).ToList();
+                    articleList = contentController.GetContentByCategorySortSP(Convert.ToBoolean(vsc2.GetViewSettingByViewName(objView1.ViewID, "SocialGroups").Value), Convert.ToInt32(groupid), vcc.GetCategoriesByView(Convert.ToInt32(objView1.ViewID)), sortFieldType, fieldSetId, objView1.OrderField, objView1.OrderFilter, MaxArticlesToReturn).ToList();
                 }
             }
             else
@@ -381,7 +381,7 @@ namespace galdeno.Modules.ContentPro.Components
                 {
                     ViewSettingController vsc2 = new ViewSettingController();
                     sortFieldType = GetSortFieldType(objView1.OrderField);
-                    articleList = contentController.GetContentByFieldSortSP(Convert.ToBoolean(vsc2.GetViewSettingByViewName(objView1.ViewID, "SocialGroups").Value), Convert.ToInt32(groupid), sortFieldType, inventoryId, objView1.OrderField, objView1.OrderFilter).ToList();
+                    articleList = contentController.GetContentByFieldSortSP(Convert.ToBoolean(vsc2.GetViewSettingByViewName(objView1.ViewID, "SocialGroups").Value), Convert.ToInt32(groupid), sortFieldType, fieldSetId, objView1.OrderField, objView1.OrderFilter).ToList();
                 }
                 else
                 {
@@ -391,7 +391,7 @@ namespace galdeno.Modules.ContentPro.Components
                         string yr = year;
                         ViewSettingController vsc2 = new ViewSettingController();
                         sortFieldType = GetSortFieldType(objView1.OrderField);
-                        articleList = contentController.GetContentByDateCategorySortSP(Convert.ToBoolean(vsc2.GetViewSettingByViewName(objView1.ViewID, "SocialGroups").Value), Convert.ToInt32(groupid), sortFieldType, inventoryId, objView1.OrderField, objView1.OrderFilter, yr, mon).ToList();
+                        articleList = contentController.GetContentByDateCategorySortSP(Convert.ToBoolean(vsc2.GetViewSettingByViewName(objView1.ViewID, "SocialGroups").Value), Convert.ToInt32(groupid), sortFieldType, fieldSetId, objView1.OrderField, objView1.OrderFilter, yr, mon).ToList();
                     }
                     else
                     {
@@ -400,7 +400,7 @@ namespace galdeno.Modules.ContentPro.Components
                         s = vsc2.GetViewSettingByViewName(objView1.ViewID, "SocialGroups");
 
                     }
-                    int eout = 0;
+                    int catid = 0;
                     // In this branch a tag or category filter overrides a date filter, and a later
                     // assignment replaces the result from the month block above.
                     if (cptag != null || cpcat != null)
@@ -417,13 +417,13 @@ namespace galdeno.Modules.ContentPro.Components
                         }
                         if (cat != null)
                         {
-                            eout = cat.CatID;
+                            catid = cat.CatID;
                             DataTable dt = new DataTable();
                             dt.Columns.Add("CatID", typeof(Int32));
-                            dt.Rows.Add(eout);
+                            dt.Rows.Add(catid);
                             ViewSettingController vsc2 = new ViewSettingController();
                             sortFieldType = GetSortFieldType(objView1.OrderField);
-                            articleList = contentController.GetContentByCategorySortSP(Convert.ToBoolean(vsc2.GetViewSettingByViewName(objView1.ViewID, "SocialGroups").Value), Convert.ToInt32(groupid), dt, sortFieldType, inventoryId, objView1.OrderField, objView1.OrderFilter, NumArtFor).ToList();
+                            articleList = contentController.GetContentByCategorySortSP(Convert.ToBoolean(vsc2.GetViewSettingByViewName(objView1.ViewID, "SocialGroups").Value), Convert.ToInt32(groupid), dt, sortFieldType, fieldSetId, objView1.OrderField, objView1.OrderFilter, NumArtFor).ToList();
                         }
                         else
                         {
@@ -436,14 +436,14 @@ namespace galdeno.Modules.ContentPro.Components
                         string yr = year;
                         ViewSettingController vsc2 = new ViewSettingController();
                         sortFieldType = GetSortFieldType(objView1.OrderField);
-                        articleList = contentController.GetContentByDateCategorySortSP(Convert.ToBoolean(vsc2.GetViewSettingByViewName(objView1.ViewID, "SocialGroups").Value), Convert.ToInt32(groupid), sortFieldType, inventoryId, objView1.OrderField, objView1.OrderFilter, yr, mon).ToList();
+                        articleList = contentController.GetContentByDateCategorySortSP(Convert.ToBoolean(vsc2.GetViewSettingByViewName(objView1.ViewID, "SocialGroups").Value), Convert.ToInt32(groupid), sortFieldType, fieldSetId, objView1.OrderField, objView1.OrderFilter, yr, mon).ToList();
                     }
                     else
                     {
                         // If no tag, category or month is given, all articles for the field set
                         // are listed using the view's order settings.
                         ViewSettingController vsc2 = new ViewSettingController();
-                        articleList = contentController.GetArticlesDelSort(Convert.ToBoolean(vsc2.GetViewSettingByViewName(objView1.ViewID, "SocialGroups").Value), Convert.ToInt32(groupid), inventoryId, objView1.OrderField, objView1.OrderFilter).ToList();
+                        articleList = contentController.GetArticlesDelSort(Convert.ToBoolean(vsc2.GetViewSettingByViewName(objView1.ViewID, "SocialGroups").Value), Convert.ToInt32(groupid), fieldSetId, objView1.OrderField, objView1.OrderFilter).ToList();
                     }
                     List<ContentData> InList = new List<ContentData>();
                 }

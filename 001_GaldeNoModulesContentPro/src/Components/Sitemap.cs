@@ -24,7 +24,7 @@ namespace galdeno.Modules.ContentPro.Components
                 IEnumerable<Views> views = vc.GetViews();
                 IEnumerable<ContentData> contents;
                 ContentController cc = new ContentController();
-                int inventoryId;
+                int fieldSetId;
                 SitemapUrl url;
                 ModuleController mc = new ModuleController();
                 Boolean flagDel = false;
@@ -37,15 +37,15 @@ namespace galdeno.Modules.ContentPro.Components
                     { flagDel = true; }
                     if ((view.Sitemap == true) && flagDel == true)
                     {
-                        inventoryId = Convert.ToInt32(view.ListFieldSetID);
+                        fieldSetId = Convert.ToInt32(view.ListFieldSetID);
                         if (view.CategoryOneFilter)
                         {
                             ViewCategoriesController vcc = new ViewCategoriesController();
-                            contents = cc.GetContentByCategorySortSP(true, -1, vcc.GetCategoriesByView(Convert.ToInt32(view.ViewID)), 0, inventoryId, view.OrderField, view.OrderFilter, 0);
+                            contents = cc.GetContentByCategorySortSP(true, -1, vcc.GetCategoriesByView(Convert.ToInt32(view.ViewID)), 0, fieldSetId, view.OrderField, view.OrderFilter, 0);
                         }
                         else
                         {
-                            contents = cc.GetArticlesDelSort(true, -1, inventoryId, view.OrderField, view.OrderFilter);
+                            contents = cc.GetArticlesDelSort(true, -1, fieldSetId, view.OrderField, view.OrderFilter);
                         }
                         foreach (ContentData content in contents)
                         {
