@@ -36,7 +36,6 @@ namespace galdeno.Modules.ContentPro
             var ObjViewTemplate1 = GetTemplate(objView1.TemplateID);
             string template1 = ObjViewTemplate1.TemplateName;
             int fieldset1 = ObjViewTemplate1.FieldSetID;
-            int FSID = ObjViewTemplate1.FieldSetID;
             int pagenumber = Convert.ToInt32(Request["p"]);
             int index = 0;
             FieldSetController objFieldSet = new FieldSetController();
@@ -54,7 +53,6 @@ namespace galdeno.Modules.ContentPro
             ObjViewTemplate1 = GetTemplate(objView1.TemplateID);
             template1 = ObjViewTemplate1.TemplateName;
             fieldset1 = ObjViewTemplate1.FieldSetID;
-            FSID = ObjViewTemplate1.FieldSetID;
             path = Utilities.getPath(template1);
             temp_root = PortalSettings.HomeDirectory + Folder + path;
 

@@ -61,7 +61,6 @@ namespace galdeno.Modules.ContentPro
 
 			string templateName = objTemplate.TemplateName;
 			var fieldset = objTemplate.FieldSetID;
-			var fieldCount = objTemplate.FieldSetID;
 			var objFieldSetController = new FieldSetController();
 
 

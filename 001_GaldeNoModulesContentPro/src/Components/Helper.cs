@@ -323,7 +323,6 @@ namespace galdeno.Modules.ContentPro.Components
             FieldsController fController = new FieldsController();
             Templates template = Helper.GetTemplate(objView1.TemplateID);
             string title = template.TemplateName;
-            int inventoryId2 = template.FieldSetID;
             int fieldSetId = template.FieldSetID;
             Convert.ToInt32(p);
             FieldSetController fsController = new FieldSetController();
