@@ -122,7 +122,7 @@ namespace galdeno.Modules.ContentPro
 					sortFieldType = Helper.GetSortFieldType(objView1.OrderField);
 					// With no tag or category in the request, the view's configured categories are
 					// used and the limit is MaxArticlesToReturn.
-					articles = (from c in article.GetContentByCategorySortSP(Convert.ToBoolean(objVSC10.GetViewSettingByViewName(objView1.ViewID, "SocialGroups").Value), Convert.ToInt32(groupid), fcc.GetCategoriesByView(Convert.ToInt32(objView1.ViewID)), sortFieldType, fieldset, objView1.OrderField, objView1.OrderFilter, MaxArticlesToReturn)
+					articles = (from c in article.GetContentByCategorySortSP(Convert.ToBoolean(objVSC10.GetViewSettingByViewName(objView1.ViewID, "SocialGroups").Value), Convert.ToInt32(groupid), fcc.GetCategoriesByView(objView1.ViewID), sortFieldType, fieldset, objView1.OrderField, objView1.OrderFilter, MaxArticlesToReturn)
 								select c).ToList();
 				}
 			}

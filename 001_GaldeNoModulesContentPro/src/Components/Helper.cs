@@ -369,7 +369,7 @@ namespace galdeno.Modules.ContentPro.Components
                 {
                     ViewSettingController vsc2 = new ViewSettingController();
                     sortFieldType = GetSortFieldType(objView1.OrderField);
-                    articleList = contentController.GetContentByCategorySortSP(Convert.ToBoolean(vsc2.GetViewSettingByViewName(objView1.ViewID, "SocialGroups").Value), Convert.ToInt32(groupid), vcc.GetCategoriesByView(Convert.ToInt32(objView1.ViewID)), sortFieldType, fieldSetId, objView1.OrderField, objView1.OrderFilter, MaxArticlesToReturn).ToList();
+                    articleList = contentController.GetContentByCategorySortSP(Convert.ToBoolean(vsc2.GetViewSettingByViewName(objView1.ViewID, "SocialGroups").Value), Convert.ToInt32(groupid), vcc.GetCategoriesByView(objView1.ViewID), sortFieldType, fieldSetId, objView1.OrderField, objView1.OrderFilter, MaxArticlesToReturn).ToList();
                 }
             }
             else

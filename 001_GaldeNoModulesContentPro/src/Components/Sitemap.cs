@@ -41,7 +41,7 @@ namespace galdeno.Modules.ContentPro.Components
                         if (view.CategoryOneFilter)
                         {
                             ViewCategoriesController vcc = new ViewCategoriesController();
-                            contents = cc.GetContentByCategorySortSP(true, -1, vcc.GetCategoriesByView(Convert.ToInt32(view.ViewID)), 0, fieldSetId, view.OrderField, view.OrderFilter, 0);
+                            contents = cc.GetContentByCategorySortSP(true, -1, vcc.GetCategoriesByView(view.ViewID), 0, fieldSetId, view.OrderField, view.OrderFilter, 0);
                         }
                         else
                         {
