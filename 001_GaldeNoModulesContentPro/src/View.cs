@@ -28,7 +28,7 @@ namespace galdeno.Modules.ContentPro
         {
             RazorModel recordMain = new RazorModel();
             recordMain.Content = new Expando(false, true);
-            dynamic obj = recordMain.Content;
+            dynamic content = recordMain.Content;
             Collection<RazorModel> blockList = new Collection<RazorModel>();
             ContentController objContentController = new ContentController();
             TemplatesController objTemplatesController = new TemplatesController();
@@ -84,24 +84,24 @@ namespace galdeno.Modules.ContentPro
                 // empty result adds no entries.
                 if (index <= counter)
                 {
-                    CountCategoriesContent obj1 = objCountCategoriesContents[index];
+                    CountCategoriesContent categoryCount = objCountCategoriesContents[index];
 
                     RazorModel recordSub = new RazorModel();
                     recordSub.Content = new Expando(false, true);
                     dynamic item = recordSub.Content;
 
-                    item["CatID"] = obj1.CatID;
-                    item["CatName"] = obj1.CatName;
-                    item["Count"] = obj1.Count;
+                    item["CatID"] = categoryCount.CatID;
+                    item["CatName"] = categoryCount.CatName;
+                    item["Count"] = categoryCount.Count;
                     if (!objView1.AbsoluteUrl)
                     {
                         // The link filters the target tab by the entry's CatUrl, e.g. "cptag="
                         // plus that value as the query parameter.
-                        item["Url"] = Helper.RelativeURL(Convert.ToInt32(objView1.TabID), PortalSettings, "", param + obj1.CatUrl);
+                        item["Url"] = Helper.RelativeURL(Convert.ToInt32(objView1.TabID), PortalSettings, "", param + categoryCount.CatUrl);
                     }
                     else
                     {
-                        item["Url"] = Globals.NavigateURL(Convert.ToInt32(objView1.TabID), false, PortalSettings, "", "", "", new String[] { param + obj1.CatUrl });
+                        item["Url"] = Globals.NavigateURL(Convert.ToInt32(objView1.TabID), false, PortalSettings, "", "", "", new String[] { param + categoryCount.CatUrl });
                     }
 
                     blockList.Add(recordSub);
@@ -114,7 +114,7 @@ namespace galdeno.Modules.ContentPro
                 }
             }
             // The template reads the entries through the model's List property.
-            obj.List = blockList;
+            content.List = blockList;
             DoRazorEngine(temp_root, recordMain);
         }
     }

@@ -168,7 +168,7 @@ namespace galdeno.Modules.ContentPro.Components
                             // Holds two slots per field in the item's field set. For example, 5
                             // fields give an array of 10.
                             string[] lstFields = new string[FCont.Count(c.FieldSetID) * 2];
-                            var b = Utilities.ConvertStringArrayToString(Utilities.getxmlrazorImg(c.ContentID, c.FieldSetID));
+                            var body = Utilities.ConvertStringArrayToString(Utilities.getxmlrazorImg(c.ContentID, c.FieldSetID));
 
                             int searchLength;
                             // A missing or non-numeric setting falls back to
@@ -180,7 +180,7 @@ namespace galdeno.Modules.ContentPro.Components
 
                             // The lazy pattern removes each tag separately, so the text between
                             // tags is kept. For example, "<p>a</p><p>b</p>" becomes "ab".
-                            string description = Regex.Replace(b, "<.*?>", string.Empty);
+                            string description = Regex.Replace(body, "<.*?>", string.Empty);
                             description = Regex.Replace(description, "<br />", string.Empty);
                             // Text at or under the limit is kept as is. Longer text is shortened
                             // with "..." added.
@@ -199,7 +199,7 @@ namespace galdeno.Modules.ContentPro.Components
                                     PortalId = modInfo.PortalID,
                                     Title = c.Url,
                                     Description = desc,
-                                    Body = b,
+                                    Body = body,
                                     ModifiedTimeUtc = c.LastModifiedDT
                                 };
                                 searchDocuments.Add(searchDoc1);
@@ -212,7 +212,7 @@ namespace galdeno.Modules.ContentPro.Components
                                     PortalId = modInfo.PortalID,
                                     Title = c.Url,
                                     Description = desc,
-                                    Body = b,
+                                    Body = body,
                                     ModifiedTimeUtc = c.LastModifiedDT
                                 };
                                 searchDocuments.Add(searchDoc);
