@@ -220,9 +220,9 @@ namespace galdeno.Modules.ContentPro.Components
                 // Case-sensitive: only "DESC" gives descending order. The sort key here is the
                 // Sort column, not CreatedDT as in GetArticlesActiveSort.
                 if (Sort == "DESC")
-                    ItemRem = ItemRem = rep.Find("WHERE FieldSetID = @0 ORder BY Sort DESC", FieldSetID);
+                    ItemRem = rep.Find("WHERE FieldSetID = @0 ORder BY Sort DESC", FieldSetID);
                 else
-                    ItemRem = ItemRem = rep.Find("WHERE FieldSetID = @0 ORder BY Sort ASC", FieldSetID);
+                    ItemRem = rep.Find("WHERE FieldSetID = @0 ORder BY Sort ASC", FieldSetID);
             }
             return ItemRem;
         }
@@ -233,7 +233,7 @@ namespace galdeno.Modules.ContentPro.Components
             using (IDataContext ctx = DataContext.Instance())
             {
                 var rep = ctx.GetRepository<ContentData>();
-                ItemRem = ItemRem = rep.Find("WHERE FieldSetID = @0 ORder BY Sort", FieldSetID);
+                ItemRem = rep.Find("WHERE FieldSetID = @0 ORder BY Sort", FieldSetID);
             }
             return ItemRem;
         }
