@@ -242,24 +242,24 @@ namespace galdeno.Modules.ContentPro.Components
 
         public ViewSetting GetViewSettingByViewName(int ViewID, string Setting)
         {
-            IEnumerable<ViewSetting> IEnuNRvstng;
-            ViewSetting NRvstng = new ViewSetting();
+            IEnumerable<ViewSetting> matches;
+            ViewSetting viewSetting = new ViewSetting();
             using (IDataContext ctx = DataContext.Instance())
             {
                 var rep = ctx.GetRepository<ViewSetting>();
                 // The Find result is enumerated after the data context is disposed, so the loop
                 // below depends on Find returning an already materialised sequence.
-                IEnuNRvstng = rep.Find("WHERE ViewID = @0 AND Setting = @1", ViewID, Setting);
+                matches = rep.Find("WHERE ViewID = @0 AND Setting = @1", ViewID, Setting);
             }
             
             // When several rows share this ViewID and Setting, the loop leaves the last one
             // enumerated, and no order is requested. With no match the caller gets a new, unsaved
             // ViewSetting whose ViewSettingID is 0, not null.
-            foreach(ViewSetting n in IEnuNRvstng)
+            foreach(ViewSetting n in matches)
             {
-                NRvstng = n;
+                viewSetting = n;
             }
-            return NRvstng;
+            return viewSetting;
 
         }
 		
