@@ -89,44 +89,44 @@ namespace galdeno.Modules.ContentPro.Components
                 // here before anything is saved.
                 FieldSet fSet = fsController.GetFieldSetByID(FSetID);
 
-                Templates temp = new Templates();
-                temp.FieldSetID = FSetID;
+                Templates listTemplate = new Templates();
+                listTemplate.FieldSetID = FSetID;
                 // The list name carries "-List" twice. For the WordPress mode and field set "News
                 // Items" this gives "WordPressList-News-Items-List".
-                temp.TemplateName = lname + "-" + fSet.FieldSetName.Replace(" ", "-") + "-List";
-                temp.TemplateContent = content;
-                temp.CreatedByUser = UserInfo.UserID;
-                temp.LastModifiedByUser = UserInfo.UserID;
-                temp.CreatedDT = DateTime.Now;
-                temp.LastModifiedDT = DateTime.Now;
+                listTemplate.TemplateName = lname + "-" + fSet.FieldSetName.Replace(" ", "-") + "-List";
+                listTemplate.TemplateContent = content;
+                listTemplate.CreatedByUser = UserInfo.UserID;
+                listTemplate.LastModifiedByUser = UserInfo.UserID;
+                listTemplate.CreatedDT = DateTime.Now;
+                listTemplate.LastModifiedDT = DateTime.Now;
                 // Type 1 marks the list template and type 2 the detail template.
-                temp.TemplateTypeID = TemplateTypes.List;
+                listTemplate.TemplateTypeID = TemplateTypes.List;
                 // The template record is saved first; the file is written only after a successful
                 // save.
-                tempController.CreateTemplate(temp);
+                tempController.CreateTemplate(listTemplate);
 
                 // create files as well
-                CreateTemplateFile(temp.TemplateName, content);
+                CreateTemplateFile(listTemplate.TemplateName, content);
 
                 // Every branch above sets dname, so the detail template is always created.
                 if (dname != "")
                 {
                     content = contentDetail;
-                    Templates temp1 = new Templates();
-                    temp1.FieldSetID = FSetID;
+                    Templates detailTemplate = new Templates();
+                    detailTemplate.FieldSetID = FSetID;
                     // Unlike the list name, the detail name has no suffix, e.g.
                     // "WordPressDetail-News-Items".
-                    temp1.TemplateName = dname + "-" + fSet.FieldSetName.Replace(" ", "-");
-                    temp1.TemplateContent = content;
-                    temp1.CreatedByUser = UserInfo.UserID;
-                    temp1.LastModifiedByUser = UserInfo.UserID;
-                    temp1.CreatedDT = DateTime.Now;
-                    temp1.LastModifiedDT = DateTime.Now;
-                    temp1.TemplateTypeID = TemplateTypes.Details;
-                    tempController.CreateTemplate(temp1);
+                    detailTemplate.TemplateName = dname + "-" + fSet.FieldSetName.Replace(" ", "-");
+                    detailTemplate.TemplateContent = content;
+                    detailTemplate.CreatedByUser = UserInfo.UserID;
+                    detailTemplate.LastModifiedByUser = UserInfo.UserID;
+                    detailTemplate.CreatedDT = DateTime.Now;
+                    detailTemplate.LastModifiedDT = DateTime.Now;
+                    detailTemplate.TemplateTypeID = TemplateTypes.Details;
+                    tempController.CreateTemplate(detailTemplate);
 
                     // create files as well
-                    CreateTemplateFile(temp1.TemplateName, content);
+                    CreateTemplateFile(detailTemplate.TemplateName, content);
                 }
             }
             catch (Exception exc)
