@@ -696,12 +696,12 @@ namespace galdeno.Modules.ContentPro.Components
             {
                 archiveCount = 0;
                 DateTime Latest = ContentList.Max(r => (r.LastModifiedDT));
-                int year = Latest.Year;
+                int latestYear = Latest.Year;
                 DateTime Earliest = ContentList.Min(r => (r.LastModifiedDT));
-                int year1 = Earliest.Year;
+                int earliestYear = Earliest.Year;
                 // Each month's count is added, so the returned value is the total from the earliest
                 // to the latest year. An empty list makes Max throw, and the catch returns 0.
-                for (int iYear = year1; iYear <= year; iYear++)
+                for (int iYear = earliestYear; iYear <= latestYear; iYear++)
                 {
                     for (int iMonth = 1; iMonth <= 12; iMonth++)
                     {
