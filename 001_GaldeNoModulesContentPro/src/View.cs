@@ -28,7 +28,7 @@ namespace galdeno.Modules.ContentPro
         {
             RazorModel recordMain = new RazorModel();
             recordMain.Content = new Expando(false, true);
-            dynamic obj = recordMain.Content;
+            dynamic content = recordMain.Content;
             Collection<RazorModel> blockList = new Collection<RazorModel>();
             ContentController objContentController = new ContentController();
             TemplatesController objTemplatesController = new TemplatesController();
@@ -36,7 +36,6 @@ namespace galdeno.Modules.ContentPro
             var ObjViewTemplate1 = GetTemplate(objView1.TemplateID);
             string template1 = ObjViewTemplate1.TemplateName;
             int fieldset1 = ObjViewTemplate1.FieldSetID;
-            int FSID = ObjViewTemplate1.FieldSetID;
             int pagenumber = Convert.ToInt32(Request["p"]);
             int index = 0;
             FieldSetController objFieldSet = new FieldSetController();
@@ -46,7 +45,7 @@ namespace galdeno.Modules.ContentPro
 
             // One slot per field in the template's field set; the array is never filled in this
             // method.
-            string[][] str = new string[Convert.ToInt32(objFieldsController.Count(fieldset1))][];
+            string[][] str = new string[objFieldsController.Count(fieldset1)][];
 
             CategoriesController objCategoriesController = new CategoriesController();
             // Repeats the template lookup above with the same TemplateID, so every value is
@@ -54,7 +53,6 @@ namespace galdeno.Modules.ContentPro
             ObjViewTemplate1 = GetTemplate(objView1.TemplateID);
             template1 = ObjViewTemplate1.TemplateName;
             fieldset1 = ObjViewTemplate1.FieldSetID;
-            FSID = ObjViewTemplate1.FieldSetID;
             path = Utilities.getPath(template1);
             temp_root = PortalSettings.HomeDirectory + Folder + path;
 
@@ -79,44 +77,44 @@ namespace galdeno.Modules.ContentPro
             // Materialised once so entries can be read by index; the loop bound still enumerates
             // the original sequence.
             List<CountCategoriesContent> objCountCategoriesContents = objCountCategoriesContent.ToList();
-            int counter = Convert.ToInt32(objCountCategoriesContents.Count());
-            for (int p = 1; p <= Convert.ToInt32(objCountCategoriesContent.Count()); p++)
+            int counter = objCountCategoriesContents.Count();
+            for (int p = 1; p <= objCountCategoriesContent.Count(); p++)
             {
                 // Index runs from 0 to Count - 1 because the loop makes exactly Count passes; an
                 // empty result adds no entries.
                 if (index <= counter)
                 {
-                    CountCategoriesContent obj1 = objCountCategoriesContents[index];
+                    CountCategoriesContent categoryCount = objCountCategoriesContents[index];
 
                     RazorModel recordSub = new RazorModel();
                     recordSub.Content = new Expando(false, true);
                     dynamic item = recordSub.Content;
 
-                    item["CatID"] = obj1.CatID;
-                    item["CatName"] = obj1.CatName;
-                    item["Count"] = obj1.Count;
+                    item["CatID"] = categoryCount.CatID;
+                    item["CatName"] = categoryCount.CatName;
+                    item["Count"] = categoryCount.Count;
                     if (!objView1.AbsoluteUrl)
                     {
                         // The link filters the target tab by the entry's CatUrl, e.g. "cptag="
                         // plus that value as the query parameter.
-                        item["Url"] = Helper.RelativeURL(Convert.ToInt32(objView1.TabID), PortalSettings, "", param + obj1.CatUrl);
+                        item["Url"] = Helper.RelativeURL(Convert.ToInt32(objView1.TabID), PortalSettings, "", param + categoryCount.CatUrl);
                     }
                     else
                     {
-                        item["Url"] = Globals.NavigateURL(Convert.ToInt32(objView1.TabID), false, PortalSettings, "", "", "", new String[] { param + obj1.CatUrl });
+                        item["Url"] = Globals.NavigateURL(Convert.ToInt32(objView1.TabID), false, PortalSettings, "", "", "", new String[] { param + categoryCount.CatUrl });
                     }
 
                     blockList.Add(recordSub);
                     index++;
                     // After the last entry p is set to Count, so the loop's increment ends it.
-                    if (index >= Convert.ToInt32(objCountCategoriesContents.Count()))
+                    if (index >= objCountCategoriesContents.Count())
                     {
                         p = counter;
                     }
                 }
             }
             // The template reads the entries through the model's List property.
-            obj.List = blockList;
+            content.List = blockList;
             DoRazorEngine(temp_root, recordMain);
         }
     }

@@ -33,11 +33,9 @@ namespace galdeno.Modules.ContentPro.Components
             ContentData artContent;
             // Sized from the field set's count, not from the XML, so an article with more Field
             // elements than the set has fields overflows the array.
-            string[] arrNoGen = new string[Convert.ToInt32(fc.Count(FieldSetID)) * 2];
+            string[] arrNoGen = new string[fc.Count(FieldSetID) * 2];
 
-            int FSContenPintId = ArtID;
-
-            artContent = artController.GetArticlesN(FSContenPintId);
+            artContent = artController.GetArticlesN(ArtID);
 
             string FName = "";
             string FValue = "";
@@ -118,11 +116,9 @@ namespace galdeno.Modules.ContentPro.Components
             ContentController artController = new ContentController();
             FieldsController fc = new FieldsController();
             ContentData artContent;
-            string[] arrNoGen = new string[Convert.ToInt32(fc.Count(FieldSetID)) * 2];
+            string[] arrNoGen = new string[fc.Count(FieldSetID) * 2];
 
-            int FSContenPintId = ArtID;
-
-            artContent = artController.GetArticlesN(FSContenPintId);
+            artContent = artController.GetArticlesN(ArtID);
 
             string FName = "";
             string FValue = "";
@@ -380,14 +376,14 @@ namespace galdeno.Modules.ContentPro.Components
             FieldsController fc = new FieldsController();
             // The array built here is replaced at once by the result of getxmlrazor, so only that
             // result's length and order matter.
-            string[] arrFuckUp = new string[Convert.ToInt32(fc.Count(FieldSetID) - 1) * 2];
-            arrFuckUp = getxmlrazor(ArtID, FieldSetID);
+            string[] storedValues = new string[(fc.Count(FieldSetID) - 1) * 2];
+            storedValues = getxmlrazor(ArtID, FieldSetID);
 
             int s = a.Length;
 
             using (XmlWriter writer = XmlWriter.Create(sb, settings))
             {
-                // Loose fallback: arrFuckUp is the name/value array from getxmlrazor, so stored
+                // Loose fallback: storedValues is the name/value array from getxmlrazor, so stored
                 // values sit at odd indexes 1, 3, 5. With l starting at 1 and rising by 2, field
                 // ii reads the value at index 2*ii+1, e.g. the third field (ii=2) reads index 5.
                 writer.WriteStartDocument(true);
@@ -409,7 +405,7 @@ namespace galdeno.Modules.ContentPro.Components
                     {
                         if (a[ii] == null)
                         {
-                            writer.WriteString(arrFuckUp[l]);
+                            writer.WriteString(storedValues[l]);
                         }
                         else
                         {
@@ -418,7 +414,7 @@ namespace galdeno.Modules.ContentPro.Components
                     }
                     else 
                     { 
-                        writer.WriteString(arrFuckUp[l]);
+                        writer.WriteString(storedValues[l]);
                     }
                     writer.WriteEndElement();
                     ii = ii + 1;
@@ -450,9 +446,7 @@ namespace galdeno.Modules.ContentPro.Components
             ContentController artController = new ContentController();
             ContentData artContent;
 
-            int ident = ArtID;
-
-            artContent = artController.GetArticlesN(ident);
+            artContent = artController.GetArticlesN(ArtID);
 
             XmlDocument articleContentDocument = new XmlDocument();
 
