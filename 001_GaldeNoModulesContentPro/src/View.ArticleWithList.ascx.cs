@@ -69,12 +69,12 @@ namespace galdeno.Modules.ContentPro {
             var fsetc = new FieldSetController();
             string path = Utilities.getPath(templetName);
             string tp = base.PortalSettings.HomeDirectory + resourceFile + path;
-            string[] vresult = new string[Convert.ToInt32(fieldd.Count(fieldSetID))];
+            string[] vresult = new string[fieldd.Count(fieldSetID)];
 
             if (objView1.AllowComments) {
                 // The comments are those of the article shown, also when the link carries no modid.
                 if ((Request["id"] != null) && Request["modid"] == base.ModuleId.ToString()) {
-                    this.CID.Value = Request["id"].ToString();
+                    this.CID.Value = Request["id"];
                 }
                 else {
                     this.CID.Value = art1.ContentID.ToString();
@@ -102,9 +102,9 @@ namespace galdeno.Modules.ContentPro {
                 #region "ColoncoloncoDefault Detail Template"
                 path = Utilities.getPath(templetName);
                 tp = base.PortalSettings.HomeDirectory + resourceFile + path;
-                dynamic[] result = new dynamic[Convert.ToInt32(fieldd.Count(fieldSetID)) * 2];
+                dynamic[] result = new dynamic[fieldd.Count(fieldSetID) * 2];
 
-                result = getxmlrazor(Convert.ToInt32(art1.ContentID), fieldSetID, objView1);
+                result = getxmlrazor(art1.ContentID, fieldSetID, objView1);
 
                 Collection<RazorModel> modelData = new Collection<RazorModel>();
 
@@ -198,7 +198,7 @@ namespace galdeno.Modules.ContentPro {
 
                 var relT = new ContentCategoriesController();
 
-                IEnumerable<ContentCategories> rescc = relT.GetContentCategory(Convert.ToInt32(art1.ContentID));
+                IEnumerable<ContentCategories> rescc = relT.GetContentCategory(art1.ContentID);
                 // Related content is matched on this article's categories, passed as a one-column
                 // table of CatIDs; an article with no categories passes an empty table.
                 DataTable DataCatT = new DataTable();

@@ -46,10 +46,9 @@ namespace galdeno.Modules.ContentPro
 
         protected void lnkReply_Click(object sender, EventArgs e)
         {
-            var product = new LinkButton();
-            product = (LinkButton) sender;
+            var product = (LinkButton) sender;
 
-            ReplyID.Value = product.ID.ToString();
+            ReplyID.Value = product.ID;
             pnlComments.Visible = true;
             PHComments.Visible = true;
             if (HttpContext.Current.User.Identity.IsAuthenticated)
@@ -70,8 +69,7 @@ namespace galdeno.Modules.ContentPro
             Reply.Value = "Edit";
             pnlEditComment.Visible = false;
             PHComments.Visible = true;
-            var product = new LinkButton();
-            product = (LinkButton) sender;
+            var product = (LinkButton) sender;
             var ID = Convert.ToInt32(product.ID.Replace("Edit", ""));
             H_ID.Value = ID.ToString();
             var CommentsController = new CommentsController();
@@ -85,8 +83,7 @@ namespace galdeno.Modules.ContentPro
         {
             if (Request.Form["confirm_value"] == "Yes")
             {
-                var product = new LinkButton();
-                product = (LinkButton) sender;
+                var product = (LinkButton) sender;
                 var ID = Convert.ToInt32(product.ID.Replace("Delete", ""));
                 var CommentsController = new CommentsController();
                 Comments SingleComment;

@@ -69,8 +69,7 @@ namespace galdeno.Modules.ContentPro
             {
                 pnlEditComment.Visible = false;
                 CommentsController c = new CommentsController();
-                Comments objcomm = new Comments();
-                objcomm = c.GetCommentsN(Convert.ToInt32(H_ID.Value));
+                Comments objcomm = c.GetCommentsN(Convert.ToInt32(H_ID.Value));
 
                 objcomm.LastModifiedByUser = (UserController.GetCurrentUserInfo()).UserID;
                 objcomm.LastModifiedOnDate = DateTime.Now;
@@ -173,10 +172,10 @@ namespace galdeno.Modules.ContentPro
                     PHComments.Controls.Add(new LiteralControl("<span class='CommentUserSaidOn'>"));//Said on..
 
 
-                    PHComments.Controls.Add((lbl));
+                    PHComments.Controls.Add(lbl);
                     Label labl = new Label();
                     labl.Text = Localization.GetString("CommentSaidOn", LocalResourceFile) + objC.LastModifiedOnDate.ToShortDateString() + " " + objC.LastModifiedOnDate.ToShortTimeString() + " : ";
-                    PHComments.Controls.Add((labl));
+                    PHComments.Controls.Add(labl);
 
                     if (objView.AllowCommentsLogin != 0)//If theyre enabled, you can reply the comment.
                     {
@@ -250,7 +249,7 @@ namespace galdeno.Modules.ContentPro
                         lblC.Text += HttpUtility.HtmlEncode(objC.Comment);
 
                     lblC.Text += "</div>";
-                    PHComments.Controls.Add((lblC));
+                    PHComments.Controls.Add(lblC);
                     #endregion
                     #region Close
                     PHComments.Controls.Add(new LiteralControl("</div>"));
@@ -381,7 +380,7 @@ namespace galdeno.Modules.ContentPro
             FieldSetController objFieldSetController = new FieldSetController();
             var path = Utilities.getPath(title);
             var templateFile = PortalSettings.HomeDirectory + Folder + path;
-            fieldCount = Convert.ToInt32(objFieldsController.Count(FieldSetID));
+            fieldCount = objFieldsController.Count(FieldSetID);
             string[][] arr = new string[fieldCount][];
             #region Call Archive
             ArchiveController objCt = new ArchiveController();
@@ -394,7 +393,7 @@ namespace galdeno.Modules.ContentPro
 
             path = Utilities.getPath(title);
             templateFile = PortalSettings.HomeDirectory + Folder + path;
-            IEnumerable<Archive> content = objCt.GetArchive(Convert.ToInt32(objView1.ArchiveFSet)).ToList();
+            IEnumerable<Archive> content = objCt.GetArchive(objView1.ArchiveFSet).ToList();
 
 
             #endregion

@@ -51,9 +51,7 @@ namespace galdeno.Modules.ContentPro
             int intfieldset = objtemplate.FieldSetID;
             int intfieldcount = objtemplate.FieldSetID;
 
-            var objContent = new ContentData();
-            objContent = null;
-            objContent = ctlContent.GetArticlesd(Convert.ToInt32(i));
+            var objContent = ctlContent.GetArticlesd(i);
 
             if (objContent != null)
             {
@@ -89,8 +87,8 @@ namespace galdeno.Modules.ContentPro
                 {
                     string path = Utilities.getPath(templatename);
                     string savename = PortalSettings.HomeDirectory + Folder + path;
-                    var RazorData = new dynamic[Convert.ToInt32(ctlFields.Count(intfieldset))*2];
-                    RazorData = getxmlrazor(Convert.ToInt32(i), intfieldset, objView1);
+                    var RazorData = new dynamic[ctlFields.Count(intfieldset)*2];
+                    RazorData = getxmlrazor(i, intfieldset, objView1);
                     var l = new Collection<RazorModel>();
                     var objIRazorModel = new RazorModel();
                     objIRazorModel.Content = new Content.Expando();
@@ -198,7 +196,7 @@ namespace galdeno.Modules.ContentPro
                         }
                         var ctlContentCat = new ContentCategoriesController();
                         IEnumerable<ContentCategories> contentCat = ctlContentCat.GetContentCategory(
-                            Convert.ToInt32(objContent.ContentID));
+                            objContent.ContentID);
                         // The article's category IDs go to the query as a one-column "CatID"
                         // table; an article with no categories passes an empty table.
                         var tblIDs = new DataTable();
@@ -209,7 +207,7 @@ namespace galdeno.Modules.ContentPro
                         }
                         
                         var ctlViewSetting = new ViewSettingController();
-                            Helper.GetSortFieldType((int?)objView1.OrderField);
+                            Helper.GetSortFieldType(objView1.OrderField);
 
                         var items = ctlContent.GetRelatedContent(tblIDs, intfieldset, NumRelatedContent).ToList();
                         ContentObject["RelatedContent"] = items;

@@ -44,7 +44,7 @@ namespace galdeno.Modules.ContentPro
             List<Components.ContentData> objArticleLinks;
             templatePath = Utilities.getPath(strTemplateName);
             string cpPath = PortalSettings.HomeDirectory + Folder + templatePath;
-            string[][] strField = new string[Convert.ToInt32(objFieldsController.Count(iFieldSetID))][];
+            string[][] strField = new string[objFieldsController.Count(iFieldSetID)][];
             int intModuleID = 0;
 
             // The "p" query value is the requested page number, though it is stored in
@@ -82,7 +82,7 @@ namespace galdeno.Modules.ContentPro
             {
                 // Turns the one-based page number from "p" into the zero-based index of the first
                 // article on that page, e.g. page 3 with 10 per page gives 3*10-10 = 20.
-                iPageNumber = (intModuleID * Convert.ToInt32(objView1.NumArticles)) - Convert.ToInt32(objView1.NumArticles);
+                iPageNumber = (intModuleID * objView1.NumArticles) - objView1.NumArticles;
             }
 
             if (Request["cpcat"] != null && Request["cpcat"] != "")
@@ -137,7 +137,7 @@ namespace galdeno.Modules.ContentPro
                 {
                     // Number of pages, rounded up, e.g. 23 articles at 10 per page gives 3.
                     // Decimal division is used so the remainder is not lost before Math.Ceiling.
-                    numRows = Convert.ToInt32(Math.Ceiling(Convert.ToDecimal(Convert.ToDecimal(objArticleLinks.Count()) / Convert.ToDecimal(objView1.NumArticles))));
+                    numRows = Convert.ToInt32(Math.Ceiling(Convert.ToDecimal(objArticleLinks.Count()) / Convert.ToDecimal(objView1.NumArticles)));
                 }
             }     
                         
@@ -189,7 +189,7 @@ namespace galdeno.Modules.ContentPro
                         // The array built here is replaced at once by the result of getxmlrazor,
                         // which holds pairs: a field ID at each even index and that field's value
                         // right after it.
-                        dynamic[] strArticles = new dynamic[Convert.ToInt32(objFieldsController.Count(iFieldSetID)) * 2];
+                        dynamic[] strArticles = new dynamic[objFieldsController.Count(iFieldSetID) * 2];
                         strArticles = getxmlrazor(objItem.ContentID, iFieldSetID, objView1);
 
                         var objRazorModel2 = new Components.RazorModel();

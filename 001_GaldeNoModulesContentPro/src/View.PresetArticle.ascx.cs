@@ -41,7 +41,7 @@ namespace galdeno.Modules.ContentPro {
 
             var folderpath = Utilities.getPath(templateName);
             var Path = PortalSettings.HomeDirectory + Folder + folderpath;
-            string[][] PlaceRazor = new string[Convert.ToInt32(fc.Count(fieldSetId))][];
+            string[][] PlaceRazor = new string[fc.Count(fieldSetId)][];
             //check to see if comments are enabled
             if (objView1.AllowComments)
             {
@@ -49,7 +49,7 @@ namespace galdeno.Modules.ContentPro {
                 // article actually shown.
                 if (Request["id"] != null && Request["modid"] == ModuleId.ToString())
                 {
-                    CID.Value = Request["id"].ToString();
+                    CID.Value = Request["id"];
                 }
                 else
                 {
@@ -107,8 +107,8 @@ namespace galdeno.Modules.ContentPro {
                     #region WhilePassing
                     var folderPath = Utilities.getPath(templateName);
                     var path = PortalSettings.HomeDirectory + Folder + folderPath;
-                    dynamic[] Pl = new dynamic[Convert.ToInt32(fc.Count(fieldSetId)) * 2];
-                    Pl = getxmlrazor(Convert.ToInt32(objCurCnt.ContentID), v,objView1);
+                    dynamic[] Pl = new dynamic[fc.Count(fieldSetId) * 2];
+                    Pl = getxmlrazor(objCurCnt.ContentID, v,objView1);
 
             
 
@@ -192,7 +192,7 @@ namespace galdeno.Modules.ContentPro {
 
 
                         ContentCategoriesController _cat = new ContentCategoriesController();
-                        IEnumerable<ContentCategories> catz = _cat.GetContentCategory(Convert.ToInt32(objCurCnt.ContentID));
+                        IEnumerable<ContentCategories> catz = _cat.GetContentCategory(objCurCnt.ContentID);
                         // The article's category IDs are passed as a one-column table named CatID
                         // to select related content.
                         DataTable table = new DataTable();
@@ -206,7 +206,7 @@ namespace galdeno.Modules.ContentPro {
                         ViewSettingController vc = new ViewSettingController();
 
                         Components.Helper.GetSortFieldType(objView1.OrderField);
-                        relatedcontent = _cont.GetRelatedContent(table, fieldSetId, numContent).ToList<ContentData>().ToList();
+                        relatedcontent = _cont.GetRelatedContent(table, fieldSetId, numContent).ToList();
 
                         content["RelatedContent"] = relatedcontent;
 

@@ -266,7 +266,7 @@ namespace galdeno.Modules.ContentPro
             pnlStepOne.Visible = false;
 
             ViewController objViewController = new ViewController();
-            Views objView = new Views();
+            Views objView;
             FieldSetController objController = new FieldSetController();
             int FSetType = 0;
             objView = objViewController.GetViewModule(ModuleId);
@@ -518,7 +518,7 @@ namespace galdeno.Modules.ContentPro
             FieldsController objFields = new FieldsController();
             ContentData content;
 
-            Object[] xmlContent = new Object[Convert.ToInt32(objFields.Count(FieldSetID)) * 2];
+            Object[] xmlContent = new Object[objFields.Count(FieldSetID) * 2];
 
             List<Field> objFirst = objFields.GetFieldByFSet(FieldSetID).ToList();
             content = my.GetArticlesN(ArtID);
