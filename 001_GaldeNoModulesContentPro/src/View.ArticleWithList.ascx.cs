@@ -62,7 +62,6 @@ namespace galdeno.Modules.ContentPro {
             var templ1 = GetTemplate(objView1.TemplateID);
             var templetName = templ1.TemplateName;
             var fieldSetID = templ1.FieldSetID;
-            var templateID = templ1.FieldSetID;
 
             int pageN = Convert.ToInt32(Request["p"]); ;
 
@@ -92,7 +91,6 @@ namespace galdeno.Modules.ContentPro {
             var templ = GetTemplate(objView1.TemplateDetailsID);
             templetName = templ.TemplateName;
             fieldSetID = templ.FieldSetID;
-            templateID = templ.FieldSetID;
             var resta = fsetc.GetFieldSetByID(tempet.GetTemplated(Convert.ToInt32(objView1.TemplateDetailsID)).FieldSetID);
 
             // The article renders only inside its publishing window, compared by date against

@@ -373,7 +373,6 @@ namespace galdeno.Modules.ContentPro
             cTemplate = GetTemplate(objView1.TemplateID);
             string title = cTemplate.TemplateName;
             int FieldSetID = cTemplate.FieldSetID;
-            int TemplateID = cTemplate.FieldSetID;
             int p;
             p = Convert.ToInt32(Request["p"]);
             int fieldCount;
@@ -389,7 +388,6 @@ namespace galdeno.Modules.ContentPro
             cTemplate = GetTemplate(objView1.TemplateID);
             title = cTemplate.TemplateName;
             FieldSetID = cTemplate.FieldSetID;
-            TemplateID = cTemplate.FieldSetID;
 
             path = Utilities.getPath(title);
             templateFile = PortalSettings.HomeDirectory + Folder + path;

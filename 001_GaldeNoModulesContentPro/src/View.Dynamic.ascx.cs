@@ -49,7 +49,6 @@ namespace galdeno.Modules.ContentPro
             Templates objtemplate = GetTemplate(objView1.TemplateDetailsID);
             var templatename = objtemplate.TemplateName;
             int intfieldset = objtemplate.FieldSetID;
-            int intfieldcount = objtemplate.FieldSetID;
 
             var objContent = ctlContent.GetArticlesd(i);
 

@@ -34,7 +34,6 @@ namespace galdeno.Modules.ContentPro
             Components.FieldSetController objFieldSetController = new Components.FieldSetController();
             string strTemplateName = t1.TemplateName;
             int iFieldSetID = t1.FieldSetID;
-            int? iFieldSetTypeID = t1.FieldSetID;
             int iNumArticles = 0;
             string templatePath = "";
             int numRows = 0;
