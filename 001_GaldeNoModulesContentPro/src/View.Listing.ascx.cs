@@ -39,18 +39,18 @@ namespace galdeno.Modules.ContentPro
             int numRows = 0;
             int numArticlesShow = 0;
             int numArticlesCat = 0;
-            int iPageNumber = 0;
+            int articleIndex = 0;
             List<Components.ContentData> objArticleLinks;
             templatePath = Utilities.getPath(strTemplateName);
             string cpPath = PortalSettings.HomeDirectory + Folder + templatePath;
             string[][] strField = new string[objFieldsController.Count(iFieldSetID)][];
-            int intModuleID = 0;
+            int pageNumber = 0;
 
-            // The "p" query value is the requested page number, though it is stored in
-            // intModuleID; a value that is not an integer goes to Do404.
+            // The "p" query value is the requested page number; a value that is not an integer
+            // goes to Do404.
             if (Request["p"] != null && Request["p"] != "")
             {
-                if (int.TryParse(Request["p"], out intModuleID) == false)
+                if (int.TryParse(Request["p"], out pageNumber) == false)
                 {
                     Do404();
                 }
@@ -67,21 +67,21 @@ namespace galdeno.Modules.ContentPro
                 numberItems = 0;
             }
 
-            objArticleLinks = GetListOfArticles(objView1, numberItems, numberItems, Request["cptag"], Request["cpcat"], Request["month"], Request["year"], intModuleID, Request["groupid"]);
+            objArticleLinks = GetListOfArticles(objView1, numberItems, numberItems, Request["cptag"], Request["cpcat"], Request["month"], Request["year"], pageNumber, Request["groupid"]);
             numRows = 0;
             iNumArticles = 0;
 
             // A missing or empty "p" is treated as page 1, starting at the first article.
-            if (intModuleID == 0)
+            if (pageNumber == 0)
             {
-                intModuleID = 1;
-                iPageNumber = 0;
+                pageNumber = 1;
+                articleIndex = 0;
             }
             else
             {
                 // Turns the one-based page number from "p" into the zero-based index of the first
                 // article on that page, e.g. page 3 with 10 per page gives 3*10-10 = 20.
-                iPageNumber = (intModuleID * objView1.NumArticles) - objView1.NumArticles;
+                articleIndex = (pageNumber * objView1.NumArticles) - objView1.NumArticles;
             }
 
             if (Request["cpcat"] != null && Request["cpcat"] != "")
@@ -108,15 +108,15 @@ namespace galdeno.Modules.ContentPro
                 BasePage.Description += " - " + Request["year"];
             }
 
-            if (intModuleID > 1)
+            if (pageNumber > 1)
             {
-                BasePage.Title += " - Page " + intModuleID;
-                BasePage.Description += " - Page " + intModuleID;
+                BasePage.Title += " - Page " + pageNumber;
+                BasePage.Description += " - Page " + pageNumber;
             }
 
             // A page whose start index lies at or beyond the number of articles found goes to Do404;
             // the first page of an empty list is shown empty.
-            if (objArticleLinks != null && iPageNumber > 0 && iPageNumber >= objArticleLinks.Count())
+            if (objArticleLinks != null && articleIndex > 0 && articleIndex >= objArticleLinks.Count())
             {
                 Do404();
             }
@@ -178,13 +178,13 @@ namespace galdeno.Modules.ContentPro
 
             if(objArticleLinks != null)
             {
-                // i is one-based and counts the items placed on this page; iPageNumber is the
+                // i is one-based and counts the items placed on this page; articleIndex is the
                 // matching index into objArticleLinks and moves forward with it.
                 for (int i = 1; i <= numArticlesShow; i++)
                 {
                     if (i <= numArticlesCat)
                     {
-                        var objItem = objArticleLinks[iPageNumber];
+                        var objItem = objArticleLinks[articleIndex];
                         // The array built here is replaced at once by the result of getxmlrazor,
                         // which holds pairs: a field ID at each even index and that field's value
                         // right after it.
@@ -193,7 +193,7 @@ namespace galdeno.Modules.ContentPro
 
                         var objRazorModel2 = new Components.RazorModel();
                         objRazorModel2.Content = new Expando();
-                        var s = objRazorModel2.Content;
+                        var itemContent = objRazorModel2.Content;
 
                         var columns = objFieldsController.GetFields(iFieldSetID);
 
@@ -208,25 +208,25 @@ namespace galdeno.Modules.ContentPro
                             {
                                 if (f.FieldID.ToString() == strArticles[j])
                                 {
-                                    s[f.FieldName.Replace(" ", "")] = strArticles[j + 1];
+                                    itemContent[f.FieldName.Replace(" ", "")] = strArticles[j + 1];
                                     found = true;
                                 }
                             }
 
                             if (!found)
                             {
-                                s[f.FieldName.Replace(" ", "")] = "";
+                                itemContent[f.FieldName.Replace(" ", "")] = "";
                             }
 
                             found = false;
                         }
 
-                        s["ContentID"] = objItem.ContentID;
-                        s["User"] = GetUser(objItem.CreatedBy);
-                        s["Title"] = objItem.Title;
-                        s["StartDate"] = Convert.ToDateTime(objItem.StartDT).ToShortDateString();
-                        s["EndDate"] = Convert.ToDateTime(objItem.EndDT).ToShortDateString();
-                        s["AllowComments"] = objView1.AllowComments;
+                        itemContent["ContentID"] = objItem.ContentID;
+                        itemContent["User"] = GetUser(objItem.CreatedBy);
+                        itemContent["Title"] = objItem.Title;
+                        itemContent["StartDate"] = Convert.ToDateTime(objItem.StartDT).ToShortDateString();
+                        itemContent["EndDate"] = Convert.ToDateTime(objItem.EndDT).ToShortDateString();
+                        itemContent["AllowComments"] = objView1.AllowComments;
                         // The module path is set on the outer model, not the item, and is written
                         // again for every item.
                         objRazorModel.Content.ModulePath = ControlPath;
@@ -235,19 +235,19 @@ namespace galdeno.Modules.ContentPro
                         {
                             Components.CommentsController objComment = new Components.CommentsController();
                             int comments = objComment.CountCommentsForContent(objItem.ContentID);
-                            s["CommentsNumber"] = comments;
+                            itemContent["CommentsNumber"] = comments;
                         }
                         else
                         {
-                            s["CommentsNumber"] = 0;
+                            itemContent["CommentsNumber"] = 0;
                         }
 
-                        List<Components.Categories> categoriesHolder = new List<Components.Categories>();
-                        List<Components.Categories> terms = new List<Components.Categories>();
-                        GetTagsList(objItem.ContentID, TabId, ref categoriesHolder, ref terms);
+                        List<Components.Categories> tagsList = new List<Components.Categories>();
+                        List<Components.Categories> catList = new List<Components.Categories>();
+                        GetTagsList(objItem.ContentID, TabId, ref tagsList, ref catList);
 
-                        s["TagsList"] = categoriesHolder;
-                        s["CategoriesList"] = terms;
+                        itemContent["TagsList"] = tagsList;
+                        itemContent["CategoriesList"] = catList;
 
                         // With ModUrl set, the link also carries the listing's module ID, so the
                         // detail page can check "modid" against its own module.
@@ -255,12 +255,12 @@ namespace galdeno.Modules.ContentPro
                         {
                             if (objView1.AbsoluteUrl == false)
                             {
-                                s["Url"] = Components.Helper.RelativeURL(Convert.ToInt32(objView1.TabID),
+                                itemContent["Url"] = Components.Helper.RelativeURL(Convert.ToInt32(objView1.TabID),
                                     PortalSettings, objItem.Url, "id=" + objItem.ContentID + "&modid=" + objView1.ModuleID);
                             }
                             else
                             {
-                                s["Url"] = Globals.NavigateURL(Convert.ToInt32(objView1.TabID), false, PortalSettings, "",
+                                itemContent["Url"] = Globals.NavigateURL(Convert.ToInt32(objView1.TabID), false, PortalSettings, "",
                                     "",
                                     objItem.Url, "id=" + objItem.ContentID + "&modid=" + objView1.ModuleID);
                             }
@@ -269,12 +269,12 @@ namespace galdeno.Modules.ContentPro
                         {
                             if (objView1.AbsoluteUrl == false)
                             {
-                                s["Url"] = Components.Helper.RelativeURL(Convert.ToInt32(objView1.TabID),
+                                itemContent["Url"] = Components.Helper.RelativeURL(Convert.ToInt32(objView1.TabID),
                                     PortalSettings, objItem.Url, "id=" + objItem.ContentID);
                             }
                             else
                             {
-                                s["Url"] = Globals.NavigateURL(Convert.ToInt32(objView1.TabID), false, PortalSettings, "",
+                                itemContent["Url"] = Globals.NavigateURL(Convert.ToInt32(objView1.TabID), false, PortalSettings, "",
                                     "", objItem.Url, "id=" + objItem.ContentID);
                             }
                         }
@@ -282,8 +282,8 @@ namespace galdeno.Modules.ContentPro
                         colItems.Add(objRazorModel2);
                         // The loop stops early when the articles run out or the page's count is
                         // reached, by pushing i to its upper bound.
-                        iPageNumber++;
-                        if (iPageNumber == objArticleLinks.Count())
+                        articleIndex++;
+                        if (articleIndex == objArticleLinks.Count())
                         {
                             i = numArticlesShow;
                         }
@@ -305,7 +305,7 @@ namespace galdeno.Modules.ContentPro
                 {
                     if (objView1.Paging)
                     {
-                        Paging(numRows, intModuleID, objView1);
+                        Paging(numRows, pageNumber, objView1);
                     }
                 }
                 else
