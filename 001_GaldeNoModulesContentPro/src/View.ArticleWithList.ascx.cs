@@ -47,28 +47,28 @@ namespace galdeno.Modules.ContentPro {
 
             CheckRedirectOrCanonical(art1);
 
-            // modelAs writes into this model's Content, which is what the Razor template finally
+            // modelContent writes into this model's Content, which is what the Razor template finally
             // receives.
             var modelReg = new RazorModel();
             modelReg.Content = new Expando(false, true, null);
-            dynamic modelAs = modelReg.Content;
+            dynamic modelContent = modelReg.Content;
 
             Collection<RazorModel> modelDataReg = new Collection<RazorModel>();
-            List<ContentData> lr;
+            List<ContentData> relatedContent;
             var resourceFile = Folder;
-            var ctrll = new ContentController();
-            var tempp = new TemplatesController();
-            var fieldd = new FieldsController();
-            var templ1 = GetTemplate(objView1.TemplateID);
-            var templetName = templ1.TemplateName;
-            var fieldSetID = templ1.FieldSetID;
+            var ctlContent = new ContentController();
+            var ctlTemplates = new TemplatesController();
+            var ctlFields = new FieldsController();
+            var listTemplate = GetTemplate(objView1.TemplateID);
+            var templateName = listTemplate.TemplateName;
+            var fieldSetID = listTemplate.FieldSetID;
 
             int pageN = Convert.ToInt32(Request["p"]); ;
 
-            var fsetc = new FieldSetController();
-            string path = Utilities.getPath(templetName);
-            string tp = base.PortalSettings.HomeDirectory + resourceFile + path;
-            string[] vresult = new string[fieldd.Count(fieldSetID)];
+            var ctlFieldSet = new FieldSetController();
+            string path = Utilities.getPath(templateName);
+            string templateFile = base.PortalSettings.HomeDirectory + resourceFile + path;
+            string[] vresult = new string[ctlFields.Count(fieldSetID)];
 
             if (objView1.AllowComments) {
                 // The comments are those of the article shown, also when the link carries no modid.
@@ -87,20 +87,20 @@ namespace galdeno.Modules.ContentPro {
             }
 
             // get content of detail template
-            var tempet = new TemplatesController();
-            var templ = GetTemplate(objView1.TemplateDetailsID);
-            templetName = templ.TemplateName;
-            fieldSetID = templ.FieldSetID;
-            var resta = fsetc.GetFieldSetByID(tempet.GetTemplated(Convert.ToInt32(objView1.TemplateDetailsID)).FieldSetID);
+            var ctlDetailTemplates = new TemplatesController();
+            var detailTemplate = GetTemplate(objView1.TemplateDetailsID);
+            templateName = detailTemplate.TemplateName;
+            fieldSetID = detailTemplate.FieldSetID;
+            var detailFieldSet = ctlFieldSet.GetFieldSetByID(ctlDetailTemplates.GetTemplated(Convert.ToInt32(objView1.TemplateDetailsID)).FieldSetID);
 
             // The article renders only inside its publishing window, compared by date against
             // today; a null start or end leaves that side open. Outside the window nothing is
             // rendered at all, though the comments panel may already be shown above.
             if ((art1.StartDT <= DateTime.Today || art1.StartDT == null) && (art1.EndDT >= DateTime.Today || art1.EndDT == null)) {
-                #region "ColoncoloncoDefault Detail Template"
-                path = Utilities.getPath(templetName);
-                tp = base.PortalSettings.HomeDirectory + resourceFile + path;
-                dynamic[] result = new dynamic[fieldd.Count(fieldSetID) * 2];
+                #region "Default Detail Template"
+                path = Utilities.getPath(templateName);
+                templateFile = base.PortalSettings.HomeDirectory + resourceFile + path;
+                dynamic[] result = new dynamic[ctlFields.Count(fieldSetID) * 2];
 
                 result = getxmlrazor(art1.ContentID, fieldSetID, objView1);
 
@@ -108,9 +108,9 @@ namespace galdeno.Modules.ContentPro {
 
                 var modelReg1 = new RazorModel();
                 modelReg1.Content = new Expando(false, true, null);
-                dynamic modelAs1 = modelReg1.Content;
+                dynamic modelContent1 = modelReg1.Content;
 
-                IEnumerable<Field> resfield = fieldd.GetFields(fieldSetID);
+                IEnumerable<Field> resfield = ctlFields.GetFields(fieldSetID);
                 bool isexists = false;
 
                 // Every field in the detail field set gets a model member, so templates can
@@ -126,13 +126,13 @@ namespace galdeno.Modules.ContentPro {
                         if (item.FieldID.ToString() == result[i] ) {
                             // Spaces are stripped from the field name to form the member name, so
                             // "Main Image" is read in the template as MainImage.
-                            modelAs[item.FieldName.Replace(" ", "")] = result[i + 1];
+                            modelContent[item.FieldName.Replace(" ", "")] = result[i + 1];
                             isexists = true;
                         }
 
                     }
                     if (!isexists) {
-                    modelAs[item.FieldName.Replace(" ", "")] = "";
+                    modelContent[item.FieldName.Replace(" ", "")] = "";
                     }
                     // Reset for the next field; without it one match would mark all later fields
                     // as present.
@@ -141,49 +141,49 @@ namespace galdeno.Modules.ContentPro {
 
 
                 //The Categories
-                List<Categories> cateLstVar = new List<Categories>();
-                List<Categories> catLstCats = new List<Categories>();
-                GetTagsList(art1.ContentID, this.TabId, ref cateLstVar, ref catLstCats);
+                List<Categories> tagsList = new List<Categories>();
+                List<Categories> catList = new List<Categories>();
+                GetTagsList(art1.ContentID, this.TabId, ref tagsList, ref catList);
 
-                modelAs["TagsList"] = cateLstVar;
-                modelAs["CategoriesList"] = catLstCats;
+                modelContent["TagsList"] = tagsList;
+                modelContent["CategoriesList"] = catList;
 
                 //Other ContentRow Variables
-                modelAs["ContentID"] = art1.ContentID;
-                modelAs["Slug"] = art1.Url;
+                modelContent["ContentID"] = art1.ContentID;
+                modelContent["Slug"] = art1.Url;
 
-                modelAs["User"] = GetUser(art1.CreatedBy);
+                modelContent["User"] = GetUser(art1.CreatedBy);
 
-                modelAs["Title"] = art1.Title;
+                modelContent["Title"] = art1.Title;
                 // A null date converts to DateTime.MinValue, so an open-ended article shows that
                 // minimum date rather than an empty string.
-                modelAs["StartDate"] = Convert.ToDateTime(art1.StartDT).ToShortDateString();
-                modelAs["EndDate"] = Convert.ToDateTime(art1.EndDT).ToShortDateString();
+                modelContent["StartDate"] = Convert.ToDateTime(art1.StartDT).ToShortDateString();
+                modelContent["EndDate"] = Convert.ToDateTime(art1.EndDT).ToShortDateString();
 
                 //Other Model Variables (View.View variables)
-                modelAs["AllowComments"] = objView1.AllowComments;
+                modelContent["AllowComments"] = objView1.AllowComments;
                 modelReg.Content.ModulePath = this.ControlPath;
 
                 // modelData is filled here but the engine below is given modelReg, whose Content
-                // holds every value set through modelAs.
+                // holds every value set through modelContent.
                 modelData.Add(modelReg1);
 
                 // With ModuleUrl set, modid is added to the link so the target page can tell which
                 // module the id belongs to.
                 if (objView1.ModuleUrl) {
                     if (!objView1.AbsoluteUrl) {
-                        modelAs["Url"] = Helper.RelativeURL(Convert.ToInt32(objView1.TabID), PortalSettings, art1.Url, "id=" + art1.ContentID + "&modid=" + objView1.ModuleID);
+                        modelContent["Url"] = Helper.RelativeURL(Convert.ToInt32(objView1.TabID), PortalSettings, art1.Url, "id=" + art1.ContentID + "&modid=" + objView1.ModuleID);
                     }
                     else
-                        modelAs["Url"] = DotNetNuke.Common.Globals.NavigateURL(Convert.ToInt32(objView1.TabID), false, PortalSettings, "", "", art1.Url, "id=" + art1.ContentID + "&modid=" + objView1.ModuleID);
+                        modelContent["Url"] = DotNetNuke.Common.Globals.NavigateURL(Convert.ToInt32(objView1.TabID), false, PortalSettings, "", "", art1.Url, "id=" + art1.ContentID + "&modid=" + objView1.ModuleID);
 
                 }
                 else if (!objView1.AbsoluteUrl) {
 
-                    modelAs["Url"] = Helper.RelativeURL(Convert.ToInt32(objView1.TabID), PortalSettings, art1.Url, "id=" + art1.ContentID);
+                    modelContent["Url"] = Helper.RelativeURL(Convert.ToInt32(objView1.TabID), PortalSettings, art1.Url, "id=" + art1.ContentID);
                 }
                 else
-                    modelAs["Url"] = DotNetNuke.Common.Globals.NavigateURL(Convert.ToInt32(objView1.TabID), false, PortalSettings, "", "", art1.Url, "id=" + art1.ContentID);
+                    modelContent["Url"] = DotNetNuke.Common.Globals.NavigateURL(Convert.ToInt32(objView1.TabID), false, PortalSettings, "", "", art1.Url, "id=" + art1.ContentID);
 
                 int numRel = 0;
                 // Zero means unset and falls back to three related articles.
@@ -194,24 +194,24 @@ namespace galdeno.Modules.ContentPro {
                     numRel = objView1.NumRelatedContent;
                 }
 
-                var relT = new ContentCategoriesController();
+                var ctlContentCat = new ContentCategoriesController();
 
-                IEnumerable<ContentCategories> rescc = relT.GetContentCategory(art1.ContentID);
+                IEnumerable<ContentCategories> contentCats = ctlContentCat.GetContentCategory(art1.ContentID);
                 // Related content is matched on this article's categories, passed as a one-column
                 // table of CatIDs; an article with no categories passes an empty table.
                 DataTable DataCatT = new DataTable();
                 DataCatT.Columns.Add("CatID", typeof(int));
-                foreach (var item in rescc) {
+                foreach (var item in contentCats) {
                     DataCatT.Rows.Add(item.CatID);
                 }
                 var objVSC = new ViewSettingController();
                 Helper.GetSortFieldType(objView1.OrderField);
 
 
-                lr = ctrll.GetRelatedContent(DataCatT, fieldSetID, numRel).ToList();
-                modelAs["RelatedContent"] = lr;
+                relatedContent = ctlContent.GetRelatedContent(DataCatT, fieldSetID, numRel).ToList();
+                modelContent["RelatedContent"] = relatedContent;
 
-                DoRazorEngine(tp, modelReg);
+                DoRazorEngine(templateFile, modelReg);
                 #endregion
             }
         }

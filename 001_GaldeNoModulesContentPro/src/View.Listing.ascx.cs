@@ -30,10 +30,10 @@ namespace galdeno.Modules.ContentPro
             Components.ContentController objContent = new Components.ContentController();
             Components.TemplatesController objTemplates = new Components.TemplatesController();
             Components.FieldsController objFieldsController = new Components.FieldsController();
-            Components.Templates t1 = GetTemplate(objView1.TemplateID);
+            Components.Templates objTemplate = GetTemplate(objView1.TemplateID);
             Components.FieldSetController objFieldSetController = new Components.FieldSetController();
-            string strTemplateName = t1.TemplateName;
-            int iFieldSetID = t1.FieldSetID;
+            string strTemplateName = objTemplate.TemplateName;
+            int iFieldSetID = objTemplate.FieldSetID;
             int iNumArticles = 0;
             string templatePath = "";
             int numRows = 0;
