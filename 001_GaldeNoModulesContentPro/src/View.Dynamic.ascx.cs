@@ -38,8 +38,8 @@ namespace galdeno.Modules.ContentPro
             var ctlFields = new FieldsController();
             var ctlFieldSet = new FieldSetController();
 
-            int i;
-            if (!int.TryParse(Request["id"], out i))
+            int contentId;
+            if (!int.TryParse(Request["id"], out contentId))
             {
                 Do404();
             }
@@ -50,13 +50,13 @@ namespace galdeno.Modules.ContentPro
             var templatename = objtemplate.TemplateName;
             int intfieldset = objtemplate.FieldSetID;
 
-            var objContent = ctlContent.GetArticlesd(i);
+            var objContent = ctlContent.GetArticlesd(contentId);
 
             if (objContent != null)
             {
                 if (objView1.AllowComments)
                 {
-                    CID.Value = i.ToString();
+                    CID.Value = contentId.ToString();
                     pnlComments.Visible = true;
                     ShowComments();
                 }
@@ -87,35 +87,34 @@ namespace galdeno.Modules.ContentPro
                     string path = Utilities.getPath(templatename);
                     string savename = PortalSettings.HomeDirectory + Folder + path;
                     var RazorData = new dynamic[ctlFields.Count(intfieldset)*2];
-                    RazorData = getxmlrazor(i, intfieldset, objView1);
+                    RazorData = getxmlrazor(contentId, intfieldset, objView1);
                     var l = new Collection<RazorModel>();
                     var objIRazorModel = new RazorModel();
                     objIRazorModel.Content = new Content.Expando();
                     dynamic IContentObject = objIRazorModel.Content;
                     IEnumerable<Field> itemArray = ctlFields.GetFields(intfieldset);
 
-                    bool MstrGetval = false;
+                    bool fieldFound = false;
                     string urldetail = "";
                     string metavalue = "";
                     foreach (Field Field in itemArray)
                     {
                         metavalue = "";
                         // RazorData holds flat pairs: an even index is a field ID as a string and
-                        // the next index is its value, so the loop steps by two and reads ref_q +
-                        // 1.
-                        for (int ref_q = 0; ref_q < RazorData.Length; ref_q++, ref_q++)
+                        // the next index is its value, so the loop steps by two and reads i + 1.
+                        for (int i = 0; i < RazorData.Length; i++, i++)
                         {
-                            if (Field.FieldID.ToString() == RazorData[ref_q])
+                            if (Field.FieldID.ToString() == RazorData[i])
                             {
                                 // Spaces are stripped to form the member name, so a field named
                                 // "Main Image" becomes ContentObject["MainImage"].
-                                ContentObject[Field.FieldName.Replace(" ", "")] = RazorData[ref_q + 1];
-                                metavalue = RazorData[ref_q + 1];
-                                MstrGetval = true;
+                                ContentObject[Field.FieldName.Replace(" ", "")] = RazorData[i + 1];
+                                metavalue = RazorData[i + 1];
+                                fieldFound = true;
                             }
                         }
 
-                        if (MstrGetval != true)
+                        if (fieldFound != true)
                         {
                             // Every field in the set gets a key, even with no stored value, so
                             // templates can read any field without hitting a missing member.
@@ -123,7 +122,7 @@ namespace galdeno.Modules.ContentPro
                         }
                         // The flag is reset for each field; otherwise a match on one field would
                         // stop the next unmatched field from getting its empty default.
-                        MstrGetval = false;
+                        fieldFound = false;
 
                         // Add MetaField Override Content
                         if (objView1.UseMeta)
@@ -164,11 +163,11 @@ namespace galdeno.Modules.ContentPro
                         head.Controls.Add(meta);
                     }
 
-                    var lt = new List<Categories>();
-                    var lc = new List<Categories>();
-                    GetTagsList(objContent.ContentID, TabId, ref lt, ref lc);
-                    ContentObject["TagsList"] = lt;
-                    ContentObject["CategoriesList"] = lc;
+                    var tagsList = new List<Categories>();
+                    var catList = new List<Categories>();
+                    GetTagsList(objContent.ContentID, TabId, ref tagsList, ref catList);
+                    ContentObject["TagsList"] = tagsList;
+                    ContentObject["CategoriesList"] = catList;
 
                     ContentObject["ContentID"] = objContent.ContentID;
                     ContentObject["Slug"] = objContent.Url;

@@ -23,19 +23,19 @@ namespace galdeno.Modules.ContentPro {
 
             #region Declarations
             List<ContentData> relatedcontent;
-            var _cont = new ContentController();
+            var ctlContent = new ContentController();
             var objTmp = new TemplatesController();
 
             var fc = new FieldsController();
 
             string templateName = null;
             int fieldSetId = 0;
-            int v = 0;
+            int xmlFieldSetId = 0;
             #endregion
-            Templates objTmpA = GetTemplate(objView1.TemplateID);
-            templateName = objTmpA.TemplateName;
-            fieldSetId = objTmpA.FieldSetID;
-            v = objTmpA.FieldSetID;
+            Templates objTemplate = GetTemplate(objView1.TemplateID);
+            templateName = objTemplate.TemplateName;
+            fieldSetId = objTemplate.FieldSetID;
+            xmlFieldSetId = objTemplate.FieldSetID;
 
             FieldSetController fsc = new FieldSetController();
 
@@ -63,23 +63,23 @@ namespace galdeno.Modules.ContentPro {
             {
                 this.pnlComments.Visible = false;
             }
-            TemplatesController tmpF = new TemplatesController();
+            TemplatesController ctlTemplates = new TemplatesController();
 
             // Dynamic views render through the details template; the field set and template name
             // used below come from this second lookup.
             if (objView1.Dynamic)
             {
-                objTmpA = GetTemplate(objView1.TemplateDetailsID);
+                objTemplate = GetTemplate(objView1.TemplateDetailsID);
             }
 
             else
             {
-                objTmpA = GetTemplate(objView1.TemplateID);
+                objTemplate = GetTemplate(objView1.TemplateID);
             }
-            templateName = objTmpA.TemplateName;
-            fieldSetId = objTmpA.FieldSetID;
-            v = objTmpA.FieldSetID;
-            fsc.GetFieldSetByID(tmpF.GetTemplated(objView1.TemplateID).FieldSetID);
+            templateName = objTemplate.TemplateName;
+            fieldSetId = objTemplate.FieldSetID;
+            xmlFieldSetId = objTemplate.FieldSetID;
+            fsc.GetFieldSetByID(ctlTemplates.GetTemplated(objView1.TemplateID).FieldSetID);
 
             ContentData objCurCnt = null;
 
@@ -88,11 +88,11 @@ namespace galdeno.Modules.ContentPro {
             // for another module on the same page do not switch this article.
             if (Request["id"] != null && Request["modid"] == ModuleId.ToString())
             {
-                objCurCnt = _cont.GetArticlesd(Convert.ToInt32(Request["id"]));
+                objCurCnt = ctlContent.GetArticlesd(Convert.ToInt32(Request["id"]));
             }
             else
             {
-                objCurCnt = _cont.GetArticlesd(Convert.ToInt32(objView1.ContentID));
+                objCurCnt = ctlContent.GetArticlesd(Convert.ToInt32(objView1.ContentID));
             }
 
 
@@ -107,8 +107,8 @@ namespace galdeno.Modules.ContentPro {
                     #region WhilePassing
                     var folderPath = Utilities.getPath(templateName);
                     var path = PortalSettings.HomeDirectory + Folder + folderPath;
-                    dynamic[] Pl = new dynamic[fc.Count(fieldSetId) * 2];
-                    Pl = getxmlrazor(objCurCnt.ContentID, v,objView1);
+                    dynamic[] razorData = new dynamic[fc.Count(fieldSetId) * 2];
+                    razorData = getxmlrazor(objCurCnt.ContentID, xmlFieldSetId,objView1);
 
             
 
@@ -117,19 +117,19 @@ namespace galdeno.Modules.ContentPro {
                     RazorModel RM1 = new RazorModel(); RM1.Content = new GaldeNo.Modules.ContentPro.Components.Expando();
                     dynamic content1 = RM1.Content;
                     bool checkField = false;
-                    foreach (Field fxA in fieldSets)
+                    foreach (Field objField in fieldSets)
                     {
-                        // Pl holds pairs laid out as field ID then value, so the index steps by
-                        // two and Pl[I + 1] is the value for Pl[I]. An odd-length array would read
-                        // past the end on the last pair.
-                        for (int I = 0; I < Pl.Length; I++, I++)
+                        // razorData holds pairs laid out as field ID then value, so the index
+                        // steps by two and razorData[i + 1] is the value for razorData[i]. An
+                        // odd-length array would read past the end on the last pair.
+                        for (int i = 0; i < razorData.Length; i++, i++)
                         {
-                            if (fxA.FieldID.ToString() == Pl[I])
+                            if (objField.FieldID.ToString() == razorData[i])
                             {
 
                                 // Spaces are stripped from the field name so a name like "Sub
                                 // Title" becomes the template property SubTitle.
-                                content[fxA.FieldName.Replace(" ", "")] = Pl[I + 1];
+                                content[objField.FieldName.Replace(" ", "")] = razorData[i + 1];
                                 checkField = true;
                             }
 
@@ -138,7 +138,7 @@ namespace galdeno.Modules.ContentPro {
                         // can reference every field in the set without a missing-member error.
                         if (!checkField)
                         {
-                            content[fxA.FieldName.Replace(" ", "")] = "";
+                            content[objField.FieldName.Replace(" ", "")] = "";
 
                         }
                         // The flag is reset for each field; without this, one match would mark
@@ -191,13 +191,13 @@ namespace galdeno.Modules.ContentPro {
 
 
 
-                        ContentCategoriesController _cat = new ContentCategoriesController();
-                        IEnumerable<ContentCategories> catz = _cat.GetContentCategory(objCurCnt.ContentID);
+                        ContentCategoriesController ctlContentCat = new ContentCategoriesController();
+                        IEnumerable<ContentCategories> contentCats = ctlContentCat.GetContentCategory(objCurCnt.ContentID);
                         // The article's category IDs are passed as a one-column table named CatID
                         // to select related content.
                         DataTable table = new DataTable();
                         table.Columns.Add("CatID", typeof(int));
-                        foreach (ContentCategories item in catz)
+                        foreach (ContentCategories item in contentCats)
                         {
                             table.Rows.Add(item.CatID);
                         }
@@ -206,7 +206,7 @@ namespace galdeno.Modules.ContentPro {
                         ViewSettingController vc = new ViewSettingController();
 
                         Components.Helper.GetSortFieldType(objView1.OrderField);
-                        relatedcontent = _cont.GetRelatedContent(table, fieldSetId, numContent).ToList();
+                        relatedcontent = ctlContent.GetRelatedContent(table, fieldSetId, numContent).ToList();
 
                         content["RelatedContent"] = relatedcontent;
 
