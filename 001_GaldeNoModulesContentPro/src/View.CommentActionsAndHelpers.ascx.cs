@@ -46,9 +46,9 @@ namespace galdeno.Modules.ContentPro
 
         protected void lnkReply_Click(object sender, EventArgs e)
         {
-            var product = (LinkButton) sender;
+            var button = (LinkButton) sender;
 
-            ReplyID.Value = product.ID;
+            ReplyID.Value = button.ID;
             pnlComments.Visible = true;
             PHComments.Visible = true;
             if (HttpContext.Current.User.Identity.IsAuthenticated)
@@ -69,9 +69,9 @@ namespace galdeno.Modules.ContentPro
             Reply.Value = "Edit";
             pnlEditComment.Visible = false;
             PHComments.Visible = true;
-            var product = (LinkButton) sender;
-            var ID = Convert.ToInt32(product.ID.Replace("Edit", ""));
-            H_ID.Value = ID.ToString();
+            var button = (LinkButton) sender;
+            var commentId = Convert.ToInt32(button.ID.Replace("Edit", ""));
+            H_ID.Value = commentId.ToString();
             var CommentsController = new CommentsController();
             Comments SingleComment;
             SingleComment = CommentsController.GetCommentsN(Convert.ToInt32(H_ID.Value));
@@ -83,12 +83,12 @@ namespace galdeno.Modules.ContentPro
         {
             if (Request.Form["confirm_value"] == "Yes")
             {
-                var product = (LinkButton) sender;
-                var ID = Convert.ToInt32(product.ID.Replace("Delete", ""));
+                var button = (LinkButton) sender;
+                var commentId = Convert.ToInt32(button.ID.Replace("Delete", ""));
                 var CommentsController = new CommentsController();
                 Comments SingleComment;
 
-                SingleComment = CommentsController.GetCommentsN(ID);
+                SingleComment = CommentsController.GetCommentsN(commentId);
                 SingleComment.IsDeleted = true;
 
                 CommentsController.UpdateComments(SingleComment);

@@ -40,8 +40,8 @@ namespace galdeno.Modules.ContentPro
 
         protected void BNewComment_Click(object sender, EventArgs e)
         {
-            int objU = Convert.ToInt32(userid.Value);
-            UserInfo user = UserController.GetUserById(PortalSettings.PortalId, objU);
+            int intUserId = Convert.ToInt32(userid.Value);
+            UserInfo user = UserController.GetUserById(PortalSettings.PortalId, intUserId);
 
             pnlComments.Visible = true;
             PHComments.Visible = false;
@@ -113,13 +113,13 @@ namespace galdeno.Modules.ContentPro
             {
                 IEnumerable<Comments> objcomm = c.GetCommentsParent(id);//Get the parents comments
 
-                bool marca = false;
-                int objU = 0;
-                ViewController obju = new ViewController();
+                bool replyArrowShown = false;
+                int intUserId = 0;
+                ViewController objViewController = new ViewController();
 
                 UserInfo objUser = null;
                 UserInfo currentUser = UserController.GetCurrentUserInfo();//If its logged it has a user
-                Views objView = obju.GetViewModule(ModuleId);
+                Views objView = objViewController.GetViewModule(ModuleId);
 
 
                 foreach (Comments objC in objcomm)
@@ -131,26 +131,26 @@ namespace galdeno.Modules.ContentPro
                     imgreply.CssClass = "CommentReplyPhoto";
 
                     Image img = new Image();
-                    objU = 0;
+                    intUserId = 0;
                     if (objUser != null)
                     {
-                        objU = objUser.UserID;
+                        intUserId = objUser.UserID;
                     }
-                    img.ImageUrl = "~/profilepic.ashx?userId=" + objU + "&w=75";
+                    img.ImageUrl = "~/profilepic.ashx?userId=" + intUserId + "&w=75";
 
                     #region Open <div>
                     if (objC.ParentID != -1)
                     {
-                        if (marca == false)
+                        if (replyArrowShown == false)
                         {
                             PHComments.Controls.Add(imgreply);
-                            marca = true;
+                            replyArrowShown = true;
                         }
                         PHComments.Controls.Add(new LiteralControl("<div class='ReplyDiv'>"));//To show the reply styles.
                     }
                     else
                     {
-                        marca = false;
+                        replyArrowShown = false;
                         PHComments.Controls.Add(new LiteralControl("<div class='CommentDiv'>"));//Create a div to show the comment
                     }
                     #endregion
@@ -173,44 +173,44 @@ namespace galdeno.Modules.ContentPro
 
 
                     PHComments.Controls.Add(lbl);
-                    Label labl = new Label();
-                    labl.Text = Localization.GetString("CommentSaidOn", LocalResourceFile) + objC.LastModifiedOnDate.ToShortDateString() + " " + objC.LastModifiedOnDate.ToShortTimeString() + " : ";
-                    PHComments.Controls.Add(labl);
+                    Label lblSaidOn = new Label();
+                    lblSaidOn.Text = Localization.GetString("CommentSaidOn", LocalResourceFile) + objC.LastModifiedOnDate.ToShortDateString() + " " + objC.LastModifiedOnDate.ToShortTimeString() + " : ";
+                    PHComments.Controls.Add(lblSaidOn);
 
                     if (objView.AllowCommentsLogin != 0)//If theyre enabled, you can reply the comment.
                     {
                         if (currentUser.UserID == objC.LastModifiedByUser && currentUser.UserID != -1 || (currentUser.IsSuperUser || (currentUser.Roles.Contains("Administrators"))))//If it's the comment's author or an administrator
                         {
                             #region Links
-                            LinkButton l1 = new LinkButton();
+                            LinkButton lnkEditComment = new LinkButton();
 
-                            l1.ID = objC.CommentID.ToString() + "Edit";
-                            l1.Text = "Edit ";
-                            l1.Click += lnkEdit_Click;
-                            PHComments.Controls.Add(l1);
+                            lnkEditComment.ID = objC.CommentID.ToString() + "Edit";
+                            lnkEditComment.Text = "Edit ";
+                            lnkEditComment.Click += lnkEdit_Click;
+                            PHComments.Controls.Add(lnkEditComment);
 
-                            LinkButton l2 = new LinkButton();
+                            LinkButton lnkDeleteComment = new LinkButton();
 
-                            l2.ID = objC.CommentID.ToString() + "Delete";
-                            l2.Text = "Delete ";
-                            l2.OnClientClick = "ConfirmCommDel()";
-                            l2.Click += lnkDelete_Click;
-                            PHComments.Controls.Add(l2);
+                            lnkDeleteComment.ID = objC.CommentID.ToString() + "Delete";
+                            lnkDeleteComment.Text = "Delete ";
+                            lnkDeleteComment.OnClientClick = "ConfirmCommDel()";
+                            lnkDeleteComment.Click += lnkDelete_Click;
+                            PHComments.Controls.Add(lnkDeleteComment);
 
-                            LinkButton l3 = new LinkButton();
-                            l3.ID = objC.CommentID.ToString();
-                            l3.Text = "Reply";
-                            l3.Click += lnkReply_Click;
-                            PHComments.Controls.Add(l3);
+                            LinkButton lnkReplyComment = new LinkButton();
+                            lnkReplyComment.ID = objC.CommentID.ToString();
+                            lnkReplyComment.Text = "Reply";
+                            lnkReplyComment.Click += lnkReply_Click;
+                            PHComments.Controls.Add(lnkReplyComment);
                             #endregion
                         }
                         else if (objView.AllowCommentsLogin == 2 && HttpContext.Current.User.Identity.IsAuthenticated)
                         {
-                            LinkButton l3 = new LinkButton();
-                            l3.ID = objC.CommentID.ToString();
-                            l3.Text = "Reply";
-                            l3.Click += lnkReply_Click;
-                            PHComments.Controls.Add(l3);
+                            LinkButton lnkReplyComment = new LinkButton();
+                            lnkReplyComment.ID = objC.CommentID.ToString();
+                            lnkReplyComment.Text = "Reply";
+                            lnkReplyComment.Click += lnkReply_Click;
+                            PHComments.Controls.Add(lnkReplyComment);
                         }
                     }
                     else
@@ -218,21 +218,21 @@ namespace galdeno.Modules.ContentPro
                         if (currentUser.IsSuperUser || (currentUser.Roles.Contains("Administrators")))
                         {
                             #region Links
-                            LinkButton l1 = new LinkButton();
+                            LinkButton lnkEditComment = new LinkButton();
 
-                            l1.ID = objC.CommentID.ToString() + "Edit";
-                            l1.Text = "Edit ";
-                            l1.Click += lnkEdit_Click;
-                            PHComments.Controls.Add(l1);
+                            lnkEditComment.ID = objC.CommentID.ToString() + "Edit";
+                            lnkEditComment.Text = "Edit ";
+                            lnkEditComment.Click += lnkEdit_Click;
+                            PHComments.Controls.Add(lnkEditComment);
 
-                            LinkButton l2 = new LinkButton();
+                            LinkButton lnkDeleteComment = new LinkButton();
 
-                            l2.CssClass = "BDelete";
-                            l2.ID = objC.CommentID.ToString() + "Delete";
-                            l2.Text = "Delete ";
+                            lnkDeleteComment.CssClass = "BDelete";
+                            lnkDeleteComment.ID = objC.CommentID.ToString() + "Delete";
+                            lnkDeleteComment.Text = "Delete ";
 
-                            l2.Click += lnkDelete_Click;
-                            PHComments.Controls.Add(l2);
+                            lnkDeleteComment.Click += lnkDelete_Click;
+                            PHComments.Controls.Add(lnkDeleteComment);
                             #endregion
                         }
                     }
@@ -362,7 +362,7 @@ namespace galdeno.Modules.ContentPro
             #region Get Single.
             RazorModel objR = new RazorModel();
             objR.Content = new Expando(false, true, null);
-            dynamic objConten = objR.Content;
+            dynamic objModelContent = objR.Content;
             Collection<RazorModel> Navigator = new Collection<RazorModel>();
             ContentController objD = new ContentController();
             TemplatesController objTemplateController = new TemplatesController();
@@ -382,7 +382,7 @@ namespace galdeno.Modules.ContentPro
             fieldCount = objFieldsController.Count(FieldSetID);
             string[][] arr = new string[fieldCount][];
             #region Call Archive
-            ArchiveController objCt = new ArchiveController();
+            ArchiveController objArchiveController = new ArchiveController();
             ContentController objCon = new ContentController();
 
             cTemplate = GetTemplate(objView1.TemplateID);
@@ -391,7 +391,7 @@ namespace galdeno.Modules.ContentPro
 
             path = Utilities.getPath(title);
             templateFile = PortalSettings.HomeDirectory + Folder + path;
-            IEnumerable<Archive> content = objCt.GetArchive(objView1.ArchiveFSet).ToList();
+            IEnumerable<Archive> content = objArchiveController.GetArchive(objView1.ArchiveFSet).ToList();
 
 
             #endregion
@@ -407,7 +407,7 @@ namespace galdeno.Modules.ContentPro
             else
                 objContent["Url"] = Globals.NavigateURL(Convert.ToInt32(objView1.TabID), false, PortalSettings, "", "", "", "year");
             Navigator.Add(objDe);
-            objConten["List"] = Navigator;
+            objModelContent["List"] = Navigator;
             DoRazorEngine(templateFile, objR);
             #endregion
         }
