@@ -178,11 +178,11 @@ namespace galdeno.Modules.ContentPro
                 {
                     if (objView1.ModuleID == ModuleId) 
                     {
-                        ContentData objOny = objContent.GetArticlesd(Convert.ToInt32(Req["id"]));
-                        if (objOny == null)
+                        ContentData objArticle = objContent.GetArticlesd(Convert.ToInt32(Req["id"]));
+                        if (objArticle == null)
                             Do404();
-                        else if (objOny.FieldSetID == objView1.ListFieldSetID)
-                            ArticleWithListTogether(objView1, objOny);
+                        else if (objArticle.FieldSetID == objView1.ListFieldSetID)
+                            ArticleWithListTogether(objView1, objArticle);
                         else
                             Listing(objView1);
 
@@ -324,7 +324,7 @@ namespace galdeno.Modules.ContentPro
 
             List<Field> lst = ctlr.GetFields(FieldSetID).ToList();
 
-            List<string> objFirst = new List<string>();
+            List<string> fieldNames = new List<string>();
 
             for (int t = 1; t < list.Length; t++, t++)
             {
@@ -334,10 +334,10 @@ namespace galdeno.Modules.ContentPro
                         if (list[t - 1] == lst[r].FieldName.Replace(" ", ""))
                         {
 
-                            Field of = lst[r];
+                            Field objField = lst[r];
 
 
-                            objFirst.Add(of.FieldName);
+                            fieldNames.Add(objField.FieldName);
 
                             r = lst.Count();
                         }
@@ -349,10 +349,10 @@ namespace galdeno.Modules.ContentPro
                         if (list[t - 1] == lst[r].FieldName.Replace(" ", ""))
                         {
 
-                            Field of = lst[r];
+                            Field objField = lst[r];
 
 
-                            objFirst.Add(of.FieldName);
+                            fieldNames.Add(objField.FieldName);
 
 
 
@@ -360,7 +360,7 @@ namespace galdeno.Modules.ContentPro
 
                 }
             }
-            return objFirst;
+            return fieldNames;
         }
 
         #region IActionable interface
@@ -514,14 +514,14 @@ namespace galdeno.Modules.ContentPro
         public static object[] getxmlrazor(int ArtID, int FieldSetID, Views objView)
         {
 
-            ContentController my = new ContentController();
+            ContentController objContentController = new ContentController();
             FieldsController objFields = new FieldsController();
             ContentData content;
 
             Object[] xmlContent = new Object[objFields.Count(FieldSetID) * 2];
 
-            List<Field> objFirst = objFields.GetFieldByFSet(FieldSetID).ToList();
-            content = my.GetArticlesN(ArtID);
+            List<Field> fsetFields = objFields.GetFieldByFSet(FieldSetID).ToList();
+            content = objContentController.GetArticlesN(ArtID);
 
 
             string value = "";
@@ -537,40 +537,40 @@ namespace galdeno.Modules.ContentPro
             XmlNodeList listXml = doc.GetElementsByTagName("Field");
 
 
-            int u = 0;
+            int index = 0;
 
             FieldOptionsController objOptions = new FieldOptionsController();
-            foreach (XmlElement lstXml in doc.SelectNodes("//Field"))
+            foreach (XmlElement xmlField in doc.SelectNodes("//Field"))
             {
-                if (objFields.GetFieldsd(Convert.ToInt32(lstXml.GetAttribute("FieldID"))) != null)
+                if (objFields.GetFieldsd(Convert.ToInt32(xmlField.GetAttribute("FieldID"))) != null)
                 {
 
-                    fid = Convert.ToInt32(lstXml.GetAttribute("FieldID"));
+                    fid = Convert.ToInt32(xmlField.GetAttribute("FieldID"));
 
 
-                    if (objFirst.Find(f => f.FieldID == fid) != null)
+                    if (fsetFields.Find(f => f.FieldID == fid) != null)
                     {
-                        if (lstXml.HasAttribute("FieldID"))
+                        if (xmlField.HasAttribute("FieldID"))
                         {
-                            value = lstXml.GetAttribute("FieldID");
+                            value = xmlField.GetAttribute("FieldID");
 
-                            xmlContent[u] = value;
+                            xmlContent[index] = value;
 
-                            u++;
+                            index++;
                         }
 
-                        FieldTypeID = Convert.ToInt32(lstXml.GetAttribute("TypeID"));
-                        FieldName = lstXml.GetAttribute("FieldName");
+                        FieldTypeID = Convert.ToInt32(xmlField.GetAttribute("TypeID"));
+                        FieldName = xmlField.GetAttribute("FieldName");
                         string actValue = "";
                         if (FieldTypeID == 10)
                         {
-                            if (lstXml.InnerText == "" || lstXml.InnerText == "-1")
+                            if (xmlField.InnerText == "" || xmlField.InnerText == "-1")
                             {
-                                xmlContent[u] = "";
+                                xmlContent[index] = "";
                             }
                             else
                             {
-                                actValue = lstXml.InnerText;
+                                actValue = xmlField.InnerText;
                                 string[] CheckList = actValue.Split(',');
 
                                 string tempValue = "";
@@ -587,30 +587,30 @@ namespace galdeno.Modules.ContentPro
                                         tempValue = tempValue + "," + objOptions.GetFieldOptionByValue(CheckList[i], fid).Text;
                                     }
                                 }
-                                xmlContent[u] = tempValue;
+                                xmlContent[index] = tempValue;
                             }
                         }
                         else if (FieldTypeID == 11 || FieldTypeID == 8)
                         {
-                            if (lstXml.InnerText == "" || lstXml.InnerText == "-1")
+                            if (xmlField.InnerText == "" || xmlField.InnerText == "-1")
                             {
-                                xmlContent[u] = "";
+                                xmlContent[index] = "";
                             }
                             else
                             {
-                                actValue = lstXml.InnerText;
-                                xmlContent[u] = objOptions.GetFieldOptionByValue(lstXml.InnerText, fid).Text;
+                                actValue = xmlField.InnerText;
+                                xmlContent[index] = objOptions.GetFieldOptionByValue(xmlField.InnerText, fid).Text;
                             }
                         }
                         else if (FieldTypeID == 3 || FieldTypeID == 6)
                         {
-                            if (lstXml.InnerText == "" || lstXml.InnerText == "-1")
+                            if (xmlField.InnerText == "" || xmlField.InnerText == "-1")
                             {
-                                xmlContent[u] = "";
+                                xmlContent[index] = "";
                             }
                             else
                             {
-                                actValue = lstXml.InnerText;
+                                actValue = xmlField.InnerText;
                                 if (actValue == "No Image")
                                 {
                                     actValue = "";
@@ -619,22 +619,22 @@ namespace galdeno.Modules.ContentPro
                                 {
                                     actValue = GetPath(Convert.ToInt32(actValue));
                                 }
-                                xmlContent[u] = actValue;
+                                xmlContent[index] = actValue;
                             }
                         }
                         else if (FieldTypeID == 7)
                         {
                             
-                            if (lstXml.InnerText == "" || lstXml.InnerText == "-1")
+                            if (xmlField.InnerText == "" || xmlField.InnerText == "-1")
                             {
-                                xmlContent[u] = "";
+                                xmlContent[index] = "";
                             }
                             else
                             {
-                                actValue = lstXml.InnerText;
+                                actValue = xmlField.InnerText;
                                 if (actValue.Contains("http"))
                                 {
-                                    xmlContent[u] = actValue;
+                                    xmlContent[index] = actValue;
 
                                 }
                                 else
@@ -651,49 +651,49 @@ namespace galdeno.Modules.ContentPro
                                     {
                                         actValue = Globals.NavigateURL(Convert.ToInt32(actValue));
                                     }
-                                    xmlContent[u] = actValue;
+                                    xmlContent[index] = actValue;
                                 }
                             }
                         }
                         else if (FieldTypeID == 2 && (FieldName == "Ventrian Images" || FieldName == "Ventrian Files"))
                         {
-                            if (lstXml.InnerText == "" || lstXml.InnerText == "-1")
+                            if (xmlField.InnerText == "" || xmlField.InnerText == "-1")
                             {
-                                xmlContent[u] = "";
+                                xmlContent[index] = "";
                             }
                             else
                             {
-                                actValue = lstXml.InnerText;
+                                actValue = xmlField.InnerText;
                                 string[] ImgList = actValue.Split(',');
 
                                 if (FieldName == "Ventrian Images")
                                 {
-                                    List<IFileInfo> Img = new List<IFileInfo>();
+                                    List<IFileInfo> images = new List<IFileInfo>();
                                     foreach (string imgid in ImgList)
                                     {
-                                        Img.Add(ComponentBase<IFileManager, FileManager>.Instance.GetFile(Convert.ToInt32(imgid)));
+                                        images.Add(ComponentBase<IFileManager, FileManager>.Instance.GetFile(Convert.ToInt32(imgid)));
                                     }
-                                    xmlContent[u] = Img;
+                                    xmlContent[index] = images;
                                 }
                                 else
                                 {
-                                    List<IFileInfo> File = new List<IFileInfo>();
+                                    List<IFileInfo> files = new List<IFileInfo>();
                                     foreach (string Fileid in ImgList)
                                     {
-                                        File.Add(ComponentBase<IFileManager, FileManager>.Instance.GetFile(Convert.ToInt32(Fileid)));
+                                        files.Add(ComponentBase<IFileManager, FileManager>.Instance.GetFile(Convert.ToInt32(Fileid)));
                                     }
-                                    xmlContent[u] = File;
+                                    xmlContent[index] = files;
 
                                 }
                             }
                         }
                         else
                         {
-                            value = lstXml.InnerText;
-                            xmlContent[u] = value;
+                            value = xmlField.InnerText;
+                            xmlContent[index] = value;
 
                         }
-                        u++;
+                        index++;
                     }
                 }
             }
