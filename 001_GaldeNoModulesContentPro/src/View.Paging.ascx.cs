@@ -42,18 +42,18 @@ namespace galdeno.Modules.ContentPro
             pnlNext.Visible = pnlLast.Visible = pnlPrev.Visible = pnlFirst.Visible = true;
             if (TotPages > 1)
             {
-                int i = 1;
-                int x = 11;
-                int y = 1;
+                int windowStart = 1;
+                int lastLinkPage = 11;
+                int firstLinkPage = 1;
                 int allPages = TotPages;
 
 
                 pnlList.Visible = true;
                 pnlPages.Visible = true;
 
-                // catOrtag and cat_tag are refilled in each section from the request before use,
-                // so their values never depend on the order of the sections.
-                string url = "", catOrtag = "", cat_tag = "";
+                // filterParam and filterValue are refilled in each section from the request
+                // before use, so their values never depend on the order of the sections.
+                string url = "", filterParam = "", filterValue = "";
 
                 // Recognition, which pageindex is selected
                 if(NPage == TotPages)
@@ -72,35 +72,36 @@ namespace galdeno.Modules.ContentPro
                     // current page 5 lists 1 to 10, and TotPages becomes 10.
                     if (NPage < 10)
                     {
-                        i = 1; TotPages = 10;
+                        windowStart = 1; TotPages = 10;
                     }
                     else
                     {
-                        // From page 10 on, the window starts one before the current page. Here x
-                        // is the page the last-link jumps to and y is the page the first-link
-                        // jumps to.
-                        i = NPage - 1;
+                        // From page 10 on, the window starts one before the current page. Here
+                        // lastLinkPage is the page the last-link jumps to and firstLinkPage is the
+                        // page the first-link jumps to.
+                        windowStart = NPage - 1;
                         // The window fits, so it spans NPage-1 to NPage+9. Example: 30 pages,
-                        // NPage 12 lists 11 to 21, and gives x = 22 and y = 2.
+                        // NPage 12 lists 11 to 21, and gives lastLinkPage = 22 and
+                        // firstLinkPage = 2.
                         if ((NPage - 1) + 10 <= TotPages)
                         {
                             TotPages = (NPage - 1) + 10;
-                            x = NPage + 10;
-                            y = NPage - 10;
+                            lastLinkPage = NPage + 10;
+                            firstLinkPage = NPage - 10;
                         }
                         else
                         {
                             // The window runs to the real last page, so the last-link points
-                            // there. Example: 15 pages, NPage 12 lists 11 to 15, and gives x = 15
-                            // and y = 2.
-                            x = TotPages; y = NPage - 10;
+                            // there. Example: 15 pages, NPage 12 lists 11 to 15, and gives
+                            // lastLinkPage = 15 and firstLinkPage = 2.
+                            lastLinkPage = TotPages; firstLinkPage = NPage - 10;
                         }
                     }
                 }
 
-                // Pages run from i to the window end inclusive. With i = 1 and no cap, every page
-                // from 1 to TotPages is listed.
-                for (int p = i; p <= TotPages; p++)
+                // Pages run from windowStart to the window end inclusive. With windowStart = 1
+                // and no cap, every page from 1 to TotPages is listed.
+                for (int p = windowStart; p <= TotPages; p++)
                 {
                     switch (p)
                     {
@@ -112,22 +113,22 @@ namespace galdeno.Modules.ContentPro
                             {
                                 if (Request["cptag"] != null)
                                 {
-                                    catOrtag = "cptag=";
-                                    cat_tag = Request["cptag"];
+                                    filterParam = "cptag=";
+                                    filterValue = Request["cptag"];
                                 }
                                 else
                                 {
-                                    catOrtag = "cpcat=";
-                                    cat_tag = Request["cpcat"];
+                                    filterParam = "cpcat=";
+                                    filterValue = Request["cpcat"];
                                 }
 
                                 if (!objView1.AbsoluteUrl)
                                 {
-                                    url = Helper.RelativeURL(TabId, PortalSettings, "", catOrtag+cat_tag);
+                                    url = Helper.RelativeURL(TabId, PortalSettings, "", filterParam+filterValue);
                                 }
                                 else
                                 {
-                                    url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", catOrtag+cat_tag);
+                                    url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", filterParam+filterValue);
                                 }
                             }
                             else if (Request["month"] != null || Request["year"] != null)
@@ -162,22 +163,22 @@ namespace galdeno.Modules.ContentPro
                             {
                                 if (Request["cptag"] != null)
                                 {
-                                    catOrtag = "cptag=";
-                                    cat_tag = Request["cptag"];
+                                    filterParam = "cptag=";
+                                    filterValue = Request["cptag"];
                                 }
                                 else
                                 {
-                                    catOrtag = "cpcat=";
-                                    cat_tag = Request["cpcat"];
+                                    filterParam = "cpcat=";
+                                    filterValue = Request["cpcat"];
                                 }
 
                                 if (!objView1.AbsoluteUrl)
                                 {
-                                    url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + p + "&" + catOrtag + cat_tag);
+                                    url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + p + "&" + filterParam + filterValue);
                                 }
                                 else
                                 {
-                                    url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + p, catOrtag + cat_tag);
+                                    url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + p, filterParam + filterValue);
                                 }
                             }
                             else if (Request["month"] != null || Request["year"] != null)
@@ -207,18 +208,18 @@ namespace galdeno.Modules.ContentPro
 
                     // The ID "link"+p stays unique inside pnlPages, because each page number
                     // appears at most once per window.
-                    HyperLink link1 = new HyperLink();
-                    link1.ID = "link" + p;
-                    link1.Text = p.ToString();
-                    link1.NavigateUrl = url;
+                    HyperLink pageLink = new HyperLink();
+                    pageLink.ID = "link" + p;
+                    pageLink.Text = p.ToString();
+                    pageLink.NavigateUrl = url;
 
                     // Marks the current page so it can be styled apart from the other numbers.
                     if (NPage == p)
                     {
-                        link1.CssClass = "currentPage";
+                        pageLink.CssClass = "currentPage";
                     }
 
-                    pnlPages.Controls.Add(link1);
+                    pnlPages.Controls.Add(pageLink);
                 }
 
                 // ------------- First-Link --------------
@@ -241,52 +242,52 @@ namespace galdeno.Modules.ContentPro
                     linkFirst.Text = "|<";
                 }
 
-                // With a capped window, the first-link jumps ten pages back to y. Otherwise it
-                // goes to page 1 with no p parameter.
+                // With a capped window, the first-link jumps ten pages back to firstLinkPage.
+                // Otherwise it goes to page 1 with no p parameter.
                 if (allPages > 10)
                 {
                     if (Request["cptag"] != null || Request["cpcat"] != null)
                     {
                         if (Request["cptag"] != null)
                         {
-                            catOrtag = "cptag=";
-                            cat_tag = Request["cptag"];
+                            filterParam = "cptag=";
+                            filterValue = Request["cptag"];
                         }
                         else
                         {
-                            catOrtag = "cpcat=";
-                            cat_tag = Request["cpcat"];
+                            filterParam = "cpcat=";
+                            filterValue = Request["cpcat"];
                         }
 
                         if (!objView1.AbsoluteUrl)
                         {
-                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + y + "&" + catOrtag + cat_tag);
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + firstLinkPage + "&" + filterParam + filterValue);
                         }
                         else
                         {
-                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + y, catOrtag + cat_tag);
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + firstLinkPage, filterParam + filterValue);
                         }
                     }
                     else if (Request["month"] != null || Request["year"] != null)
                     {
                         if (!objView1.AbsoluteUrl)
                         {
-                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + y + "&year=" + Request["year"] + "&month=" + Request["month"]);
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + firstLinkPage + "&year=" + Request["year"] + "&month=" + Request["month"]);
                         }
                         else
                         {
-                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p="+y+"&year=" + Request["year"] + "&month=" + Request["month"]);
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p="+firstLinkPage+"&year=" + Request["year"] + "&month=" + Request["month"]);
                         }
                     }
                     else
                     {
                         if (!objView1.AbsoluteUrl)
                         {
-                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p="+y);
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p="+firstLinkPage);
                         }
                         else
                         {
-                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + y);
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + firstLinkPage);
                         }
                     }
                 }
@@ -296,22 +297,22 @@ namespace galdeno.Modules.ContentPro
                     {
                         if (Request["cptag"] != null)
                         {
-                            catOrtag = "cptag=";
-                            cat_tag = Request["cptag"];
+                            filterParam = "cptag=";
+                            filterValue = Request["cptag"];
                         }
                         else
                         {
-                            catOrtag = "cpcat=";
-                            cat_tag = Request["cpcat"];
+                            filterParam = "cpcat=";
+                            filterValue = Request["cpcat"];
                         }
 
                         if (!objView1.AbsoluteUrl)
                         {
-                            url = Helper.RelativeURL(TabId, PortalSettings, "", catOrtag + cat_tag);
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", filterParam + filterValue);
                         }
                         else
                         {
-                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", catOrtag + cat_tag);
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", filterParam + filterValue);
                         }
                     }
                     else if (Request["month"] != null || Request["year"] != null)
@@ -364,22 +365,22 @@ namespace galdeno.Modules.ContentPro
                         {
                             if (Request["cptag"] != null)
                             {
-                                catOrtag = "cptag=";
-                                cat_tag = Request["cptag"];
+                                filterParam = "cptag=";
+                                filterValue = Request["cptag"];
                             }
                             else
                             {
-                                catOrtag = "cpcat=";
-                                cat_tag = Request["cpcat"];
+                                filterParam = "cpcat=";
+                                filterValue = Request["cpcat"];
                             }
 
                             if (!objView1.AbsoluteUrl)
                             {
-                                url = Helper.RelativeURL(TabId, PortalSettings, "", catOrtag + cat_tag);
+                                url = Helper.RelativeURL(TabId, PortalSettings, "", filterParam + filterValue);
                             }
                             else
                             {
-                                url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", catOrtag + cat_tag);
+                                url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", filterParam + filterValue);
                             }
                         }
                         else if (Request["month"] != null || Request["year"] != null)
@@ -411,22 +412,22 @@ namespace galdeno.Modules.ContentPro
                         {
                             if (Request["cptag"] != null)
                             {
-                                catOrtag = "cptag=";
-                                cat_tag = Request["cptag"];
+                                filterParam = "cptag=";
+                                filterValue = Request["cptag"];
                             }
                             else
                             {
-                                catOrtag = "cpcat=";
-                                cat_tag = Request["cpcat"];
+                                filterParam = "cpcat=";
+                                filterValue = Request["cpcat"];
                             }
 
                             if (!objView1.AbsoluteUrl)
                             {
-                                url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + (NPage - 1) + "&" + catOrtag + cat_tag);
+                                url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + (NPage - 1) + "&" + filterParam + filterValue);
                             }
                             else
                             {
-                                url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + (NPage - 1), catOrtag + cat_tag);
+                                url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + (NPage - 1), filterParam + filterValue);
                             }
                         }
                         else if (Request["month"] != null || Request["year"] != null)
@@ -461,22 +462,22 @@ namespace galdeno.Modules.ContentPro
                     {
                         if (Request["cptag"] != null)
                         {
-                            catOrtag = "cptag=";
-                            cat_tag = Request["cptag"];
+                            filterParam = "cptag=";
+                            filterValue = Request["cptag"];
                         }
                         else
                         {
-                            catOrtag = "cpcat=";
-                            cat_tag = Request["cpcat"];
+                            filterParam = "cpcat=";
+                            filterValue = Request["cpcat"];
                         }
 
                         if (!objView1.AbsoluteUrl)
                         {
-                            url = Helper.RelativeURL(TabId, PortalSettings, "", catOrtag + cat_tag);
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", filterParam + filterValue);
                         }
                         else
                         {
-                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", catOrtag + cat_tag);
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", filterParam + filterValue);
                         }
                     }
                     else if (Request["month"] != null || Request["year"] != null)
@@ -516,22 +517,22 @@ namespace galdeno.Modules.ContentPro
                         {
                             if (Request["cptag"] != null)
                             {
-                                catOrtag = "cptag=";
-                                cat_tag = Request["cptag"];
+                                filterParam = "cptag=";
+                                filterValue = Request["cptag"];
                             }
                             else
                             {
-                                catOrtag = "cpcat=";
-                                cat_tag = Request["cpcat"];
+                                filterParam = "cpcat=";
+                                filterValue = Request["cpcat"];
                             }
 
                             if (!objView1.AbsoluteUrl)
                             {
-                                url = Helper.RelativeURL(TabId, PortalSettings, "", catOrtag + cat_tag);
+                                url = Helper.RelativeURL(TabId, PortalSettings, "", filterParam + filterValue);
                             }
                             else
                             {
-                                url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", catOrtag + cat_tag);
+                                url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", filterParam + filterValue);
                             }
                         }
                         else if (Request["month"] != null || Request["year"] != null)
@@ -563,22 +564,22 @@ namespace galdeno.Modules.ContentPro
                         {
                             if (Request["cptag"] != null)
                             {
-                                catOrtag = "cptag=";
-                                cat_tag = Request["cptag"];
+                                filterParam = "cptag=";
+                                filterValue = Request["cptag"];
                             }
                             else
                             {
-                                catOrtag = "cpcat=";
-                                cat_tag = Request["cpcat"];
+                                filterParam = "cpcat=";
+                                filterValue = Request["cpcat"];
                             }
 
                             if (!objView1.AbsoluteUrl)
                             {
-                                url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + (NPage - 1) + "&" + catOrtag + cat_tag);
+                                url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + (NPage - 1) + "&" + filterParam + filterValue);
                             }
                             else
                             {
-                                url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + (NPage - 1), catOrtag + cat_tag);
+                                url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + (NPage - 1), filterParam + filterValue);
                             }
                         }
                         else if (Request["month"] != null || Request["year"] != null)
@@ -625,24 +626,24 @@ namespace galdeno.Modules.ContentPro
                     {
                         if (Request["cptag"] != null)
                         {
-                            catOrtag = "cptag=";
-                            cat_tag = Request["cptag"];
+                            filterParam = "cptag=";
+                            filterValue = Request["cptag"];
                         }
                         else
                         {
-                            catOrtag = "cpcat=";
-                            cat_tag = Request["cpcat"];
+                            filterParam = "cpcat=";
+                            filterValue = Request["cpcat"];
                         }
 
                         if (!objView1.AbsoluteUrl)
                         {
                             // On the last page the next-link would point at the current page, so
                             // it goes nowhere new.
-                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + NPage + "&" + catOrtag + cat_tag);
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + NPage + "&" + filterParam + filterValue);
                         }
                         else
                         {
-                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + NPage, catOrtag + cat_tag);
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + NPage, filterParam + filterValue);
                         }
                     }
                     else if (Request["month"] != null || Request["year"] != null)
@@ -676,22 +677,22 @@ namespace galdeno.Modules.ContentPro
                     {
                         if (Request["cptag"] != null)
                         {
-                            catOrtag = "cptag=";
-                            cat_tag = Request["cptag"];
+                            filterParam = "cptag=";
+                            filterValue = Request["cptag"];
                         }
                         else
                         {
-                            catOrtag = "cpcat=";
-                            cat_tag = Request["cpcat"];
+                            filterParam = "cpcat=";
+                            filterValue = Request["cpcat"];
                         }
 
                         if (!objView1.AbsoluteUrl)
                         {
-                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + (NPage + 1) + "&" + catOrtag + cat_tag);
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + (NPage + 1) + "&" + filterParam + filterValue);
                         }
                         else
                         {
-                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + (NPage + 1), catOrtag + cat_tag);
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + (NPage + 1), filterParam + filterValue);
                         }
                     }
                     else if (Request["month"] != null || Request["year"] != null)
@@ -726,22 +727,22 @@ namespace galdeno.Modules.ContentPro
                     {
                         if (Request["cptag"] != null)
                         {
-                            catOrtag = "cptag=";
-                            cat_tag = Request["cptag"];
+                            filterParam = "cptag=";
+                            filterValue = Request["cptag"];
                         }
                         else
                         {
-                            catOrtag = "cpcat=";
-                            cat_tag = Request["cpcat"];
+                            filterParam = "cpcat=";
+                            filterValue = Request["cpcat"];
                         }
 
                         if (!objView1.AbsoluteUrl)
                         {
-                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + (NPage + 1) + "&" + catOrtag + cat_tag);
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + (NPage + 1) + "&" + filterParam + filterValue);
                         }
                         else
                         {
-                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + (NPage + 1), catOrtag + cat_tag);
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + (NPage + 1), filterParam + filterValue);
                         }
                     }
                     else if (Request["month"] != null || Request["year"] != null)
@@ -796,52 +797,52 @@ namespace galdeno.Modules.ContentPro
                     linkLast.Text = ">|";
                 }
 
-                // With a capped window the last-link jumps to x, which is ten ahead or the real
-                // last page. Otherwise it jumps to the window end.
+                // With a capped window the last-link jumps to lastLinkPage, which is ten ahead
+                // or the real last page. Otherwise it jumps to the window end.
                 if (allPages > 10)
                 {
                     if (Request["cptag"] != null || Request["cpcat"] != null)
                     {
                         if (Request["cptag"] != null)
                         {
-                            catOrtag = "cptag=";
-                            cat_tag = Request["cptag"];
+                            filterParam = "cptag=";
+                            filterValue = Request["cptag"];
                         }
                         else
                         {
-                            catOrtag = "cpcat=";
-                            cat_tag = Request["cpcat"];
+                            filterParam = "cpcat=";
+                            filterValue = Request["cpcat"];
                         }
 
                         if (!objView1.AbsoluteUrl)
                         {
-                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + x + "&" + catOrtag + cat_tag);
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + lastLinkPage + "&" + filterParam + filterValue);
                         }
                         else
                         {
-                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + x, catOrtag + cat_tag);
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + lastLinkPage, filterParam + filterValue);
                         }
                     }
                     else if (Request["month"] != null || Request["year"] != null)
                     {
                         if (!objView1.AbsoluteUrl)
                         {
-                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + x + "&year=" + Request["year"] + "&month=" + Request["month"]);
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + lastLinkPage + "&year=" + Request["year"] + "&month=" + Request["month"]);
                         }
                         else
                         {
-                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + x + "&year=" + Request["year"] + "&month=" + Request["month"]);
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + lastLinkPage + "&year=" + Request["year"] + "&month=" + Request["month"]);
                         }
                     }
                     else
                     {
                         if (!objView1.AbsoluteUrl)
                         {
-                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p="+x);
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p="+lastLinkPage);
                         }
                         else
                         {
-                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + x);
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + lastLinkPage);
                         }
                     }
                 }
@@ -851,22 +852,22 @@ namespace galdeno.Modules.ContentPro
                     {
                         if (Request["cptag"] != null)
                         {
-                            catOrtag = "cptag=";
-                            cat_tag = Request["cptag"];
+                            filterParam = "cptag=";
+                            filterValue = Request["cptag"];
                         }
                         else
                         {
-                            catOrtag = "cpcat=";
-                            cat_tag = Request["cpcat"];
+                            filterParam = "cpcat=";
+                            filterValue = Request["cpcat"];
                         }
 
                         if (!objView1.AbsoluteUrl)
                         {
-                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + TotPages + "&" + catOrtag + cat_tag);
+                            url = Helper.RelativeURL(TabId, PortalSettings, "", "p=" + TotPages + "&" + filterParam + filterValue);
                         }
                         else
                         {
-                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + TotPages, catOrtag + cat_tag);
+                            url = DotNetNuke.Common.Globals.NavigateURL((TabId), false, PortalSettings, "", "", "", "p=" + TotPages, filterParam + filterValue);
                         }
                     }
                     else if (Request["month"] != null || Request["year"] != null)
