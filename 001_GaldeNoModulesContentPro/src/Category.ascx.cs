@@ -105,12 +105,12 @@ namespace galdeno.Modules.ContentPro
         protected void LoadDD(DropDownList DD)
         {
             CategoriesController s = new CategoriesController();
-            CategoriesController t = new CategoriesController();
+            CategoriesController ctlCategories = new CategoriesController();
             List<CategoriesTree> Mylist = new List<CategoriesTree>();
             string padding = "";
             // Each category's name is prefixed with one dash per LEVEL, so a LEVEL 2 item "News"
             // shows as "-- News" and a top-level item as " News".
-            foreach (CategoriesTree c in t.CategoryTreeDash(0))
+            foreach (CategoriesTree c in ctlCategories.CategoryTreeDash(0))
             {
                 padding = "";
                 for (int i = 1; i <= c.LEVEL; i++)
@@ -154,11 +154,11 @@ namespace galdeno.Modules.ContentPro
 
         protected void LoadOne()
         {
-            CategoriesController o = new CategoriesController();
+            CategoriesController ctlCategories = new CategoriesController();
             // Only the count is used here; an empty result hides the tree but the parent list is
             // still reloaded.
-            IEnumerable<Categories> l = o.GetCategoriesParent(0);
-            if (l.Count() == 0)
+            IEnumerable<Categories> topCategories = ctlCategories.GetCategoriesParent(0);
+            if (topCategories.Count() == 0)
             {
                 TreeView1.Visible = false;
                 Label2.Visible = false;
@@ -168,14 +168,14 @@ namespace galdeno.Modules.ContentPro
 
         protected void BAddNewParent_Click(object sender, System.EventArgs e)
         {
-            CategoriesController k = new CategoriesController();
-            Categories m = new Categories();
-            m.ParentID = 0;
+            CategoriesController ctlCategories = new CategoriesController();
+            Categories objCategory = new Categories();
+            objCategory.ParentID = 0;
             if (IsTagchck.Checked == true)
-                m.IsTag = true;
+                objCategory.IsTag = true;
             else
-                m.IsTag = false;
-            k.CreateCategory(m);
+                objCategory.IsTag = false;
+            ctlCategories.CreateCategory(objCategory);
             pnlStepOne.Visible = true;
             LoadOne();
         }
@@ -201,69 +201,69 @@ namespace galdeno.Modules.ContentPro
                 }
                 if (hndCatID.Value == "0")
                 {
-                    CategoriesController d = new CategoriesController();
-                    Categories ca = new Categories();
-                    ca.CatName = txtAdd.Text;
-                    ca.CatUrl = CatUrltxt.Text;
-                    ca.CatDescription = txtCatDescription.Text;
+                    CategoriesController ctlCategories = new CategoriesController();
+                    Categories objCategory = new Categories();
+                    objCategory.CatName = txtAdd.Text;
+                    objCategory.CatUrl = CatUrltxt.Text;
+                    objCategory.CatDescription = txtCatDescription.Text;
 
                     // Index 0 is the "none" entry added in LoadDD, so it maps to a top-level
                     // parent of 0.
                     if (ParentDDL.SelectedIndex == 0)
                     {
-                        ca.ParentID = 0;
+                        objCategory.ParentID = 0;
                     }
                     else
                     {
-                        ca.ParentID = Convert.ToInt32(ParentDDL.SelectedValue);
+                        objCategory.ParentID = Convert.ToInt32(ParentDDL.SelectedValue);
                     }
 
                     if (PublicCatTagChck.Checked == true)
-                        ca.IsPublic = true;
+                        objCategory.IsPublic = true;
                     else
-                        ca.IsPublic = false;
+                        objCategory.IsPublic = false;
 
                     if (IsTagchck.Checked == true)
-                        ca.IsTag = true;
+                        objCategory.IsTag = true;
                     else
-                        ca.IsTag = false;
-                    d.CreateCategory(ca);
+                        objCategory.IsTag = false;
+                    ctlCategories.CreateCategory(objCategory);
                 }
                 else
                 {
-                    CategoriesController dd = new CategoriesController();
-                    Categories ca = new Categories();
+                    CategoriesController ctlCategories = new CategoriesController();
+                    Categories objCategory = new Categories();
                     // The stored record is loaded first so fields not on this form keep their
                     // values when it is updated.
-                    ca = dd.GetCategoriesN(Convert.ToInt32(hndCatID.Value));
-                    ca.CatName = txtAdd.Text;
-                    ca.CatUrl = CatUrltxt.Text;
-                    ca.CatDescription = txtCatDescription.Text;
+                    objCategory = ctlCategories.GetCategoriesN(Convert.ToInt32(hndCatID.Value));
+                    objCategory.CatName = txtAdd.Text;
+                    objCategory.CatUrl = CatUrltxt.Text;
+                    objCategory.CatDescription = txtCatDescription.Text;
 
                     if (ParentDDL.SelectedIndex == 0)
                     {
-                        ca.ParentID = 0;
+                        objCategory.ParentID = 0;
                     }
                     else
                     {
-                        ca.ParentID = Convert.ToInt32(ParentDDL.SelectedValue);
+                        objCategory.ParentID = Convert.ToInt32(ParentDDL.SelectedValue);
                         
                     }
 
                     if (PublicCatTagChck.Checked == true)
-                        ca.IsPublic = true;
+                        objCategory.IsPublic = true;
                     else
-                        ca.IsPublic = false;
+                        objCategory.IsPublic = false;
 
                     if (IsTagchck.Checked == true)
                     {
-                        ca.IsTag = true;
+                        objCategory.IsTag = true;
                     }
                     else
                     {
-                        ca.IsTag = false;
+                        objCategory.IsTag = false;
                     }
-                    dd.UpdateCategories(ca);
+                    ctlCategories.UpdateCategories(objCategory);
                 }
 
                 // The form is cleared only after the save, since the fields above are read from
@@ -313,31 +313,31 @@ namespace galdeno.Modules.ContentPro
         /// </summary>
         protected void OldLoadTreeShow(TreeView n)
         {
-            CategoriesController l = new CategoriesController();
-            IEnumerable<Categories> w;
+            CategoriesController ctlCategories = new CategoriesController();
+            IEnumerable<Categories> topItems;
             // The "Categories" choice starts from top-level items; any other choice lists tags
             // instead.
             if (DDTagCat.SelectedValue=="Categories")
             {       
-                w=l.GetCategoriesParent(0);
+                topItems=ctlCategories.GetCategoriesParent(0);
             }
             else
             {
-                w=l.GetTags();
+                topItems=ctlCategories.GetTags();
             }
-            foreach (Categories c in w)
+            foreach (Categories c in topItems)
             {
                 TreeNode myNode = new TreeNode(c.CatName, c.CatID.ToString());
                 // Only one level of children is added below each top-level item.
-                foreach (Categories i in l.GetCategoriesChild(c.CatID))
+                foreach (Categories child in ctlCategories.GetCategoriesChild(c.CatID))
                 {
-                    myNode.ChildNodes.Add(new TreeNode(i.CatName, i.CatID.ToString()));
+                    myNode.ChildNodes.Add(new TreeNode(child.CatName, child.CatID.ToString()));
 
                 }
                 TreeView1.Nodes.Add(myNode);
             }
 
-            if (w.Count() == 0)
+            if (topItems.Count() == 0)
             {
                 n.Visible = false;
                 Label2.Visible = true;
@@ -358,28 +358,28 @@ namespace galdeno.Modules.ContentPro
         {
             // Nodes are added to TreeView1 whatever is passed as n, so callers clear TreeView1
             // before calling to avoid duplicates.
-            CategoriesController l = new CategoriesController();
-            IEnumerable<Categories> w;
+            CategoriesController ctlCategories = new CategoriesController();
+            IEnumerable<Categories> topItems;
             if (DDTagCat.SelectedValue == "Categories")
             {
-                w = l.GetCategoriesParent(0);
+                topItems = ctlCategories.GetCategoriesParent(0);
             }
             else
             {
-                w = l.GetTags();
+                topItems = ctlCategories.GetTags();
             }
-            IEnumerable<Categories> q;
-            foreach (Categories c in w)
+            IEnumerable<Categories> children;
+            foreach (Categories c in topItems)
             {
                 TreeNode myNode = new TreeNode(c.CatName, c.CatID.ToString());
-                q = l.GetCategoriesChild(c.CatID);
+                children = ctlCategories.GetCategoriesChild(c.CatID);
                 // Descendants below the first level are added by Helper.AddChildnodes.
-                Helper.AddChildnodes(myNode, q, true);
+                Helper.AddChildnodes(myNode, children, true);
                 TreeView1.Nodes.Add(myNode);
 
             }
 
-            if (w.Count() == 0)
+            if (topItems.Count() == 0)
             {
                 n.Visible = false;
                 Label2.Visible = true;
@@ -396,17 +396,17 @@ namespace galdeno.Modules.ContentPro
 
         protected void NewLoadTreeShow(TreeView n)
         {
-            CategoriesController l = new CategoriesController();
-            IEnumerable<Categories> w;
+            CategoriesController ctlCategories = new CategoriesController();
+            IEnumerable<Categories> topItems;
             if (DDTagCat.SelectedValue == "Categories")
             {
-                w = l.GetCategoriesParent(0);
+                topItems = ctlCategories.GetCategoriesParent(0);
             }
             else
             {
-                w = l.GetTags();
+                topItems = ctlCategories.GetTags();
             }
-            foreach (Categories c in w)
+            foreach (Categories c in topItems)
             {
                 // Items that have a parent are skipped, so this shows top-level entries without
                 // children.
@@ -417,7 +417,7 @@ namespace galdeno.Modules.ContentPro
                 }
             }
 
-            if (w.Count() == 0)
+            if (topItems.Count() == 0)
             {
                 n.Visible = false;
                 Label2.Visible = true;
@@ -442,18 +442,18 @@ namespace galdeno.Modules.ContentPro
             AddNewCatlbl.Text = Localization.GetString("TitleEdit", this.LocalResourceFile);
 
 
-            CategoriesController s = new CategoriesController();
-            Categories v = new Categories();
+            CategoriesController ctlCategories = new CategoriesController();
+            Categories objCategory = new Categories();
             // The node value holds the category id as text, as set when the tree was built.
-            v = s.GetCategoriesN(Convert.ToInt32(tView.SelectedNode.Value));
-            txtAdd.Text = v.CatName;
-            CatUrltxt.Text = v.CatUrl;
-            txtCatDescription.Text = v.CatDescription;
+            objCategory = ctlCategories.GetCategoriesN(Convert.ToInt32(tView.SelectedNode.Value));
+            txtAdd.Text = objCategory.CatName;
+            CatUrltxt.Text = objCategory.CatUrl;
+            txtCatDescription.Text = objCategory.CatDescription;
             // The parent must be an entry in ParentDDL, which LoadDD fills; an id not in the list
             // makes this assignment throw.
-            ParentDDL.SelectedValue = v.ParentID.ToString();
-            hndCatID.Value = v.CatID.ToString();
-            if (v.IsTag == true)
+            ParentDDL.SelectedValue = objCategory.ParentID.ToString();
+            hndCatID.Value = objCategory.CatID.ToString();
+            if (objCategory.IsTag == true)
             {
                 IsTagchck.Checked = true;
                 DeleteCat.Text = Localization.GetString("DeleteTagBtn", this.LocalResourceFile);
@@ -466,7 +466,7 @@ namespace galdeno.Modules.ContentPro
                 DeleteCat.Text = Localization.GetString("DeleteCatBtn", this.LocalResourceFile);
                 ParentDDL.Visible = AddCatParentlbl.Visible = true;
             }
-            if (v.IsPublic == true)
+            if (objCategory.IsPublic == true)
                 PublicCatTagChck.Checked = true;
             else
                 PublicCatTagChck.Checked = false;
@@ -479,9 +479,9 @@ namespace galdeno.Modules.ContentPro
         protected void DeleteCat_Click(object sender, System.EventArgs e)
         {
             ContentCategoriesController ctrl = new ContentCategoriesController();
-            CategoriesController c = new CategoriesController();
+            CategoriesController ctlCategories = new CategoriesController();
             Categories cat = new Categories();
-            cat = c.GetCategoriesN(Convert.ToInt32(hndCatID.Value));
+            cat = ctlCategories.GetCategoriesN(Convert.ToInt32(hndCatID.Value));
 
             // Content links are removed before the category itself so no link points at a deleted
             // row.
@@ -494,19 +494,19 @@ namespace galdeno.Modules.ContentPro
             if (cat.ParentID == 0)
             {
 
-                foreach (Categories x in c.GetCategoriesChild(cat.CatID))
+                foreach (Categories child in ctlCategories.GetCategoriesChild(cat.CatID))
                 {
-                    foreach (ContentCategories contCat in ctrl.GetContentCategoryID(x.CatID))
+                    foreach (ContentCategories contCat in ctrl.GetContentCategoryID(child.CatID))
                     {
                         ctrl.DeleteContentCategory(contCat);
                     }
-                    c.DeleteCategories(x);
+                    ctlCategories.DeleteCategories(child);
                 }
-                c.DeleteCategories(cat);
+                ctlCategories.DeleteCategories(cat);
             }
             else
             {
-                c.DeleteCategories(cat);
+                ctlCategories.DeleteCategories(cat);
             }
             
             Categoryprogress.Visible = true;
