@@ -109,8 +109,8 @@ namespace galdeno.Modules.ContentPro
                 DGTemplates.DataBind();
 
                 //Bind the Drop down list
-                FieldSetController objCateoryController = new FieldSetController();
-                DDFilterFSet.DataSource = objCateoryController.GetFieldSet();
+                FieldSetController objFieldSetController = new FieldSetController();
+                DDFilterFSet.DataSource = objFieldSetController.GetFieldSet();
                 DDFilterFSet.DataTextField = "FieldSetName";
                 DDFilterFSet.DataValueField = "FieldSetID";
                 DDFilterFSet.DataBind();
