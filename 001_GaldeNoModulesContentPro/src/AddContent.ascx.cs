@@ -823,18 +823,12 @@ namespace galdeno.Modules.ContentPro
                     }
                     if (c is UrlControl)
                     {
-                        fieldsFilled[i] = ((UrlControl)(c)).Url.ToString();
-                        string YourString = "";
-                        YourString = fieldsFilled[i];
-                        fieldsFilled[i] = YourString;
+                        fieldsFilled[i] = ((UrlControl)(c)).Url;
                         i++;
                     }
                     if (c is DropDownList)
                     {
-                        fieldsFilled[i] = ((DropDownList)(c)).SelectedValue.ToString();
-                        string YourString = "";
-                        YourString = fieldsFilled[i];
-                        fieldsFilled[i] = YourString;
+                        fieldsFilled[i] = ((DropDownList)(c)).SelectedValue;
                         i++;
                     }
                     // Selected values are joined with commas in list order, for example "a,c" when
@@ -859,17 +853,11 @@ namespace galdeno.Modules.ContentPro
                                 }
                             }
                         }
-                        string YourString = "";
-                        YourString = fieldsFilled[i];
-                        fieldsFilled[i] = YourString;
                         i++;
                     }
                     if (c is RadioButtonList)
                     {
-                        fieldsFilled[i] = ((RadioButtonList)(c)).SelectedValue.ToString();
-                        string YourString = "";
-                        YourString = fieldsFilled[i];
-                        fieldsFilled[i] = YourString;
+                        fieldsFilled[i] = ((RadioButtonList)(c)).SelectedValue;
                         i++;
                     }
                 }
@@ -1179,7 +1167,7 @@ namespace galdeno.Modules.ContentPro
                 {
                     xw.WriteStartElement("Field");
                     xw.WriteAttributeString("FieldID", Convert.ToString(f.FieldID));
-                    xw.WriteAttributeString("FieldName", Convert.ToString(f.FieldName));
+                    xw.WriteAttributeString("FieldName", f.FieldName);
                     xw.WriteAttributeString("TypeID", Convert.ToString(f.TypeID));
                     xw.WriteString(a[int1]);
                     xw.WriteEndElement();
@@ -1189,7 +1177,7 @@ namespace galdeno.Modules.ContentPro
                 {
                     xw.WriteStartElement("Field");
                     xw.WriteAttributeString("FieldID", Convert.ToString(f.FieldID));
-                    xw.WriteAttributeString("FieldName", Convert.ToString(f.FieldName));
+                    xw.WriteAttributeString("FieldName", f.FieldName);
                     xw.WriteAttributeString("TypeID", Convert.ToString(f.TypeID));
                     xw.WriteString(a[int1]);
                     xw.WriteEndElement();
