@@ -314,9 +314,9 @@ namespace galdeno.Modules.ContentPro
             }
 
             //Render the date
-            string d = System.Globalization.CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern;
-            string t = "HH:mm";
-            DateTimeFormat.Value = d.ToUpper() + " " + t;
+            string datePattern = System.Globalization.CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern;
+            string timePattern = "HH:mm";
+            DateTimeFormat.Value = datePattern.ToUpper() + " " + timePattern;
 
             // Removes any "TT" an uppercased pattern may contain, so no AM/PM marker appears next
             // to the 24-hour time.
@@ -813,12 +813,12 @@ namespace galdeno.Modules.ContentPro
                     if (c is DnnFilePickerUploader)
                     {
                         fieldsFilled[i] = ((DnnFilePickerUploader)(c)).FileID.ToString();
-                        string YourString = "";
-                        YourString = fieldsFilled[i];
+                        string fileIdText = "";
+                        fileIdText = fieldsFilled[i];
                         //here is how you replace
-                        YourString = YourString.Replace("FileID=", "");
+                        fileIdText = fileIdText.Replace("FileID=", "");
 
-                        fieldsFilled[i] = YourString;
+                        fieldsFilled[i] = fileIdText;
                         i++;
                     }
                     if (c is UrlControl)
@@ -1144,22 +1144,22 @@ namespace galdeno.Modules.ContentPro
         /// </summary>
         protected static string createxml(int FieldSetID, IEnumerable<Field> fs, string[] a)
         {
-            XmlWriterSettings ss = new XmlWriterSettings();
-            ss.Indent = true;
+            XmlWriterSettings settings = new XmlWriterSettings();
+            settings.Indent = true;
             
             
            
             //write this to xml and return xml
             StringBuilder output = new StringBuilder();
 
-            using (XmlWriter xw = XmlWriter.Create(output, ss))
+            using (XmlWriter xw = XmlWriter.Create(output, settings))
             {
                       
 
                 xw.WriteStartDocument(true);
                 xw.WriteStartElement("Article");
                 xw.WriteAttributeString("FieldSetID", Convert.ToString(FieldSetID));
-                int int1 = 0;
+                int valueIndex = 0;
                 foreach (Field f in fs)
                 {
                     
@@ -1169,9 +1169,9 @@ namespace galdeno.Modules.ContentPro
                     xw.WriteAttributeString("FieldID", Convert.ToString(f.FieldID));
                     xw.WriteAttributeString("FieldName", f.FieldName);
                     xw.WriteAttributeString("TypeID", Convert.ToString(f.TypeID));
-                    xw.WriteString(a[int1]);
+                    xw.WriteString(a[valueIndex]);
                     xw.WriteEndElement();
-                    int1++;
+                    valueIndex++;
                 }
                 else
                 {
@@ -1179,9 +1179,9 @@ namespace galdeno.Modules.ContentPro
                     xw.WriteAttributeString("FieldID", Convert.ToString(f.FieldID));
                     xw.WriteAttributeString("FieldName", f.FieldName);
                     xw.WriteAttributeString("TypeID", Convert.ToString(f.TypeID));
-                    xw.WriteString(a[int1]);
+                    xw.WriteString(a[valueIndex]);
                     xw.WriteEndElement();
-                    int1++;
+                    valueIndex++;
                 }
                 }
 
