@@ -778,7 +778,7 @@ namespace galdeno.Modules.ContentPro
 
                 // Dynamic templates are type 2 for the view's content set, the same type the
                 // dynamic handler loads.
-                DDTemplateDyn.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(objFieldSet.FieldSetID, 2);
+                DDTemplateDyn.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(objFieldSet.FieldSetID, TemplateTypes.Details);
                 DDTemplateDyn.DataTextField = "TemplateName";
                 DDTemplateDyn.DataValueField = "TemplateID";
                 DDTemplateDyn.DataBind();
@@ -900,7 +900,7 @@ namespace galdeno.Modules.ContentPro
                         UseMetaCheck.Checked = false;
                     }
 
-                    DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(strFieldSetID, 2);
+                    DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(strFieldSetID, TemplateTypes.Details);
                     DDSelectTemplate.DataTextField = "TemplateName";
                     DDSelectTemplate.DataValueField = "TemplateID";
                     DDSelectTemplate.DataBind();
@@ -1001,7 +1001,7 @@ namespace galdeno.Modules.ContentPro
                             DDSelectFSet.SelectedValue = objView.ArchiveFSet.ToString();
                         }
 
-                        DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(objTemplateIDController.GetFieldSetAdminName(3).FieldSetID, 4);
+                        DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(objTemplateIDController.GetFieldSetAdminName(3).FieldSetID, TemplateTypes.Archive);
                         DDSelectTemplate.DataTextField = "TemplateName";
                         DDSelectTemplate.DataValueField = "TemplateID";
                         DDSelectTemplate.DataBind();
@@ -1018,7 +1018,7 @@ namespace galdeno.Modules.ContentPro
                         // lost.
                         DDSelectTemplate.DataSource = "";
                         DDSelectTemplate.DataBind();
-                        DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(objView.ArchiveFSet, 4);
+                        DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(objView.ArchiveFSet, TemplateTypes.Archive);
                         DDSelectTemplate.DataBind();
                         if (DDSelectTemplate.Items.FindByValue(objView.TemplateID.ToString()) != null)
                         {
@@ -1049,7 +1049,7 @@ namespace galdeno.Modules.ContentPro
                         DDSelectTemplate.Visible = DDSelectFSetDiv.Visible = true;
 
                         TemplatesController objTemplatesController = new TemplatesController();
-                        DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(objCategoryTagFSetController.GetFieldSetAdminName(2).FieldSetID, 3);
+                        DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(objCategoryTagFSetController.GetFieldSetAdminName(2).FieldSetID, TemplateTypes.CatTag);
                         DDSelectTemplate.DataTextField = "TemplateName";
                         DDSelectTemplate.DataValueField = "TemplateID";
                         DDSelectTemplate.DataBind();
@@ -1083,7 +1083,7 @@ namespace galdeno.Modules.ContentPro
                         DDSelectTemplate.DataBind();
                         // Category/tag templates are type 3 of the chosen content set. They
                         // replace the type 3 list from the administrative set bound above.
-                        DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(objView.CategoryTagFSet, 3);
+                        DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(objView.CategoryTagFSet, TemplateTypes.CatTag);
                         DDSelectTemplate.DataBind();
                         if (DDSelectTemplate.Items.FindByValue(objView.TemplateID.ToString()) != null)
                         {
@@ -1179,7 +1179,7 @@ namespace galdeno.Modules.ContentPro
                         SelectTemplatelbl.Text = Localization.GetString("SelectTempList", LocalResourceFile);
                         SelectTempListlbl.Text = Localization.GetString("SelectTemplate", LocalResourceFile);
 
-                        DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(strFieldSetID, 1);
+                        DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(strFieldSetID, TemplateTypes.List);
                         DDSelectTemplate.DataTextField = "TemplateName";
                         DDSelectTemplate.DataValueField = "TemplateID";
                         DDSelectTemplate.DataBind();
@@ -1212,7 +1212,7 @@ namespace galdeno.Modules.ContentPro
                         }
 
                         DDSelectTempListDiv.Visible =  DDTemplateList.Visible = true;
-                        LoadDetailsTemplatesForFieldset(strFieldSetID, 2);
+                        LoadDetailsTemplatesForFieldset(strFieldSetID, TemplateTypes.Details);
 
                         DDTemplateList.ClearSelection();
                         if (DDTemplateList.Items.FindByValue(FieldSetID.ToString()) != null)
@@ -1609,7 +1609,7 @@ namespace galdeno.Modules.ContentPro
             }
 
             TemplatesController objTemplatesController = new TemplatesController();
-            DDTemplateDyn.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(intFieldSetValue, 2);
+            DDTemplateDyn.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(intFieldSetValue, TemplateTypes.Details);
             DDTemplateDyn.DataTextField = "TemplateName";
             DDTemplateDyn.DataValueField = "TemplateID";
             DDTemplateDyn.DataBind();
@@ -1635,7 +1635,7 @@ namespace galdeno.Modules.ContentPro
             TemplatesController objTemplatesController = new TemplatesController();
             if (ListMode.Checked == true)
             {
-                DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(objFieldSet.FieldSetID, 1);
+                DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(objFieldSet.FieldSetID, TemplateTypes.List);
                 
             }
 
@@ -1647,7 +1647,7 @@ namespace galdeno.Modules.ContentPro
                 DDSelectArticle.DataTextField = "Title";
                 DDSelectArticle.DataValueField = "ContentID";
                 DDSelectArticle.DataBind();
-                DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(objFieldSet.FieldSetID, 2);
+                DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(objFieldSet.FieldSetID, TemplateTypes.Details);
 
             }
             // In archive or category/tag mode neither branch above assigns a DataSource, so this
@@ -1659,7 +1659,7 @@ namespace galdeno.Modules.ContentPro
             DDSelectTemplate.Items.Insert(0, objDDListDefaultValue);
 
             // Changes for Detail Templates
-            LoadDetailsTemplatesForFieldset(objFieldSet.FieldSetID, 2);
+            LoadDetailsTemplatesForFieldset(objFieldSet.FieldSetID, TemplateTypes.Details);
 
             TreeOneDiv.Visible = true;
             TreeOnelbl.Text = Localization.GetString("TreeOnelbl", LocalResourceFile);
@@ -1673,7 +1673,7 @@ namespace galdeno.Modules.ContentPro
                 {
                     DDSelectTemplate.DataSource = "";
                     DDSelectTemplate.DataBind();
-                    DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(Convert.ToInt32(DDSelectFSet.SelectedValue), 4);
+                    DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(Convert.ToInt32(DDSelectFSet.SelectedValue), TemplateTypes.Archive);
                     DDSelectTemplate.DataBind();
                 }
 
@@ -1681,7 +1681,7 @@ namespace galdeno.Modules.ContentPro
                 {
                     DDSelectTemplate.DataSource = "";
                     DDSelectTemplate.DataBind();
-                    DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(Convert.ToInt32(DDSelectFSet.SelectedValue), 3);
+                    DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(Convert.ToInt32(DDSelectFSet.SelectedValue), TemplateTypes.CatTag);
                     DDSelectTemplate.DataBind();
                     DDSelectTemplate.Items.Insert(0, objDDListDefaultValue);
                     // This throws if DDCatTagFSet does not contain the chosen value. It returns
@@ -1742,7 +1742,7 @@ namespace galdeno.Modules.ContentPro
 
             TemplatesController objTemplatesController = new TemplatesController();
             FieldSetController objFieldSetContoller = new FieldSetController();
-            DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(objFieldSetContoller.GetFieldSetAdminName(2).FieldSetID, 3);
+            DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(objFieldSetContoller.GetFieldSetAdminName(2).FieldSetID, TemplateTypes.CatTag);
             DDSelectTemplate.DataTextField = "TemplateName";
             DDSelectTemplate.DataValueField = "TemplateID";
             DDSelectTemplate.DataBind();
@@ -1792,7 +1792,7 @@ namespace galdeno.Modules.ContentPro
             DDSelectFSet.DataValueField = "FieldSetID";
             DDSelectFSet.DataBind();
             DDSelectFSet.Items.Insert(0, new ListItem("Please select a content set", "0"));
-            DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(objFieldSetContoller.GetFieldSetAdminName(3).FieldSetID, 4);
+            DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(objFieldSetContoller.GetFieldSetAdminName(3).FieldSetID, TemplateTypes.Archive);
             DDSelectTemplate.DataTextField = "TemplateName";
             DDSelectTemplate.DataValueField = "TemplateID";
             DDSelectTemplate.DataBind();
@@ -1817,7 +1817,7 @@ namespace galdeno.Modules.ContentPro
             TemplatesController objTemplatesController = new TemplatesController();
             DDSelectTemplate.DataSource = "";
             DDSelectTemplate.DataBind();
-            DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(Convert.ToInt32(DDCatTagFSet.SelectedValue), 3);
+            DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(Convert.ToInt32(DDCatTagFSet.SelectedValue), TemplateTypes.CatTag);
             DDSelectTemplate.DataBind();
         }
         #endregion

@@ -601,7 +601,7 @@ namespace galdeno.Modules.ContentPro
                         t.CreatedDT = DateTime.Now;
                         t.LastModifiedDT = DateTime.Now;
             // The list template is stored as type 1 and the detail template as type 2.
-            t.TemplateTypeID = 1;
+            t.TemplateTypeID = TemplateTypes.List;
 
 
                         templateController.CreateTemplate(t);
@@ -625,7 +625,7 @@ namespace galdeno.Modules.ContentPro
                 t1.LastModifiedByUser = this.UserInfo.UserID;
                 t1.CreatedDT = DateTime.Now;
                 t1.LastModifiedDT = DateTime.Now;
-                t1.TemplateTypeID = 2;
+                t1.TemplateTypeID = TemplateTypes.Details;
 
 
                 templateController.CreateTemplate(t1);

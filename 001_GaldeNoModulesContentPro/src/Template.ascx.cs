@@ -263,23 +263,23 @@ namespace galdeno.Modules.ContentPro
             switch (ddlTemplateType.SelectedValue)
             {
                 case "1": // Article
-                    objTemplates.TemplateTypeID = 2;
+                    objTemplates.TemplateTypeID = TemplateTypes.Details;
                     FName = "Article.txt";
                     objTemplates.FieldSetID = Convert.ToInt32(DDAddTFieldSet.SelectedValue);
                     break;
                 case "2": // List
-                    objTemplates.TemplateTypeID = 1;
+                    objTemplates.TemplateTypeID = TemplateTypes.List;
                     FName = "DefaultList.txt";
                     objTemplates.FieldSetID = Convert.ToInt32(DDAddTFieldSet.SelectedValue);
                     break;
                 case "3": // CatTag
-                    objTemplates.TemplateTypeID = 3;
+                    objTemplates.TemplateTypeID = TemplateTypes.CatTag;
                     objTemplates.FieldSetID = Convert.ToInt32(DDAddTFieldSet.SelectedValue);
                     objTemplates.TemplateName = txtAddTName.Text;
                     FName = "DefaultCatTag.txt";
                     break;
                 case "4": // Archive list
-                    objTemplates.TemplateTypeID = 4;
+                    objTemplates.TemplateTypeID = TemplateTypes.Archive;
                     objTemplates.FieldSetID = Convert.ToInt32(DDAddTFieldSet.SelectedValue);
                     objTemplates.TemplateName = txtAddTName.Text;
                     FName = "DefaultArchiveList.txt";
@@ -381,7 +381,7 @@ namespace galdeno.Modules.ContentPro
             // Type 2 is the value BAddTemplates_Click assigns to Article. Every other type takes
             // the item-field branch, and the choice among those depends on the field set's type
             // rather than on the template type.
-            if (objTemplate.TemplateTypeID != 2) // is not article
+            if (objTemplate.TemplateTypeID != TemplateTypes.Details) // is not article
             {
                 // CatTAg and List
                 DGContent.Visible = Modellbl.Visible = false;
