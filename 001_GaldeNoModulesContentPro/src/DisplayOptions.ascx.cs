@@ -88,7 +88,7 @@ namespace galdeno.Modules.ContentPro
                 Relatedlbl.Text = Localization.GetString("Relatedlbl", LocalResourceFile);
                 NumRelatedlbl.Text = Localization.GetString("NumRelatedlbl", LocalResourceFile);
                 AbsoluteUrllbl.Text = Localization.GetString("AbsoluteUrllbl", LocalResourceFile);
-                TemplatesController convert = new galdeno.Modules.ContentPro.Components.TemplatesController();
+                TemplatesController objTemplatesController = new galdeno.Modules.ContentPro.Components.TemplatesController();
                 // Every optional section starts hidden. The mode handlers and the load methods
                 // below turn on only the parts that belong to the chosen display type.
                 NumberOfArticles.Visible = false;
@@ -384,7 +384,7 @@ namespace galdeno.Modules.ContentPro
 
             if (CCategoryTag.Checked == true)
             {
-                TemplatesController objCategoryTag = new TemplatesController();
+                TemplatesController objCatTagTemplatesController = new TemplatesController();
                 TemplatesController objTemplatesController = new TemplatesController();
 
                 // For category/tag views the list template also serves as the detail template, so
@@ -864,16 +864,16 @@ namespace galdeno.Modules.ContentPro
                     // Single-article views store the template ID in the shared MyGlobals.FieldSet,
                     // while list views below store a field set ID there.
                     MyGlobals.FieldSet = objView.TemplateID;
-                    int strFieldSetID = 0;
+                    int intFieldSetID = 0;
                     ContentController objContentController = new ContentController();
                     Templates objTemplates = new Templates();
                     objTemplates = objTemplatesController.GetTemplatesTempDetails(Convert.ToInt32(objView.TemplateID));
-                    strFieldSetID = objTemplates.FieldSetID;
+                    intFieldSetID = objTemplates.FieldSetID;
                     string FieldSetTemplate = objTemplates.TemplateName.ToString();
 
                     FieldSetController objFieldSetController = new FieldSetController();
                     FieldSet objFieldSetByTemplate = new FieldSet();
-                    objFieldSetByTemplate = objFieldSetController.GetFieldSetID(strFieldSetID);
+                    objFieldSetByTemplate = objFieldSetController.GetFieldSetID(intFieldSetID);
                     DDSelectFSet.DataSource = objFieldSetController.GetFieldSet();
                     DDSelectFSet.DataTextField = "FieldSetName";
                     DDSelectFSet.DataValueField = "FieldSetID";
@@ -900,7 +900,7 @@ namespace galdeno.Modules.ContentPro
                         UseMetaCheck.Checked = false;
                     }
 
-                    DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(strFieldSetID, TemplateTypes.Details);
+                    DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(intFieldSetID, TemplateTypes.Details);
                     DDSelectTemplate.DataTextField = "TemplateName";
                     DDSelectTemplate.DataValueField = "TemplateID";
                     DDSelectTemplate.DataBind();
@@ -920,7 +920,7 @@ namespace galdeno.Modules.ContentPro
                     Finishlbl.Visible = false;
                     // Articles come from the content set the saved template belongs to, not from
                     // the set chosen in the list above.
-                    DDSelectArticle.DataSource = objContentController.GetArticlesDel(strFieldSetID);
+                    DDSelectArticle.DataSource = objContentController.GetArticlesDel(intFieldSetID);
                     DDSelectArticle.DataTextField = "Title";
                     DDSelectArticle.DataValueField = "ContentID";
                     DDSelectArticle.DataBind();
@@ -982,7 +982,7 @@ namespace galdeno.Modules.ContentPro
 
                         // Select Template
                         TemplatesController objTemplatesController = new TemplatesController();
-                        FieldSetController objTemplateIDController = new FieldSetController();
+                        FieldSetController objFieldSetController = new FieldSetController();
                         if (objView.AbsoluteUrl == true)
                         {
                             AbsoluteUrlCheck.Checked = true;
@@ -1001,7 +1001,7 @@ namespace galdeno.Modules.ContentPro
                             DDSelectFSet.SelectedValue = objView.ArchiveFSet.ToString();
                         }
 
-                        DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(objTemplateIDController.GetFieldSetAdminName(3).FieldSetID, TemplateTypes.Archive);
+                        DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(objFieldSetController.GetFieldSetAdminName(3).FieldSetID, TemplateTypes.Archive);
                         DDSelectTemplate.DataTextField = "TemplateName";
                         DDSelectTemplate.DataValueField = "TemplateID";
                         DDSelectTemplate.DataBind();
@@ -1153,14 +1153,14 @@ namespace galdeno.Modules.ContentPro
 
                         TemplatesController objTemplatesController = new TemplatesController();
                         Templates objTemplates = new Templates();
-                        int strFieldSetID = 0;
+                        int intFieldSetID = 0;
                         objTemplates = objTemplatesController.GetTemplatesTempDetails(Convert.ToInt32(objView.TemplateID));
-                        strFieldSetID = objTemplates.FieldSetID;
+                        intFieldSetID = objTemplates.FieldSetID;
                         string FieldSetTemplate = objTemplates.TemplateName.ToString();
 
                         FieldSetController objFieldSetController = new FieldSetController();
                         FieldSet objFieldSetByTemplate = new FieldSet();
-                        objFieldSetByTemplate = objFieldSetController.GetFieldSetIDDisplay(strFieldSetID);
+                        objFieldSetByTemplate = objFieldSetController.GetFieldSetIDDisplay(intFieldSetID);
 
                         DDSelectFSet.DataSource = objFieldSetController.GetFieldSet();
                         DDSelectFSet.DataTextField = "FieldSetName";
@@ -1179,7 +1179,7 @@ namespace galdeno.Modules.ContentPro
                         SelectTemplatelbl.Text = Localization.GetString("SelectTempList", LocalResourceFile);
                         SelectTempListlbl.Text = Localization.GetString("SelectTemplate", LocalResourceFile);
 
-                        DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(strFieldSetID, TemplateTypes.List);
+                        DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(intFieldSetID, TemplateTypes.List);
                         DDSelectTemplate.DataTextField = "TemplateName";
                         DDSelectTemplate.DataValueField = "TemplateID";
                         DDSelectTemplate.DataBind();
@@ -1212,7 +1212,7 @@ namespace galdeno.Modules.ContentPro
                         }
 
                         DDSelectTempListDiv.Visible =  DDTemplateList.Visible = true;
-                        LoadDetailsTemplatesForFieldset(strFieldSetID, TemplateTypes.Details);
+                        LoadDetailsTemplatesForFieldset(intFieldSetID, TemplateTypes.Details);
 
                         DDTemplateList.ClearSelection();
                         if (DDTemplateList.Items.FindByValue(FieldSetID.ToString()) != null)
@@ -1463,8 +1463,8 @@ namespace galdeno.Modules.ContentPro
         {
             CategoriesController objCategories = new CategoriesController();
             IEnumerable<Categories> colCategories = objCategories.CategoryTree();
-            // CategoryTree is queried twice, and the list in XX is not read afterwards.
-            var XX = objCategories.CategoryTree().ToList<Categories>();
+            // CategoryTree is queried twice, and the list in categoryTree is not read afterwards.
+            var categoryTree = objCategories.CategoryTree().ToList<Categories>();
             const bool populateLazy = false;
             treeView1.PopulateNodesFromClient = populateLazy;
             treeView1.Nodes.Clear(); // To make sure nothing is loaded in TreeView 
@@ -1476,11 +1476,11 @@ namespace galdeno.Modules.ContentPro
             {
                 if (objCatItem.ParentID == 0)
                 {
-                    TreeNode objTreeN1 = new TreeNode(objCatItem.CatName, objCatItem.CatID.ToString());
+                    TreeNode objRootNode = new TreeNode(objCatItem.CatName, objCatItem.CatID.ToString());
                     // The full category set is passed for every root, so Helper.AddChildnodes must
                     // pick out children by parent itself.
-                    galdeno.Modules.ContentPro.Components.Helper.AddChildnodes(objTreeN1,colCategories,populateLazy);                
-                    treeView1.Nodes.Add(objTreeN1);
+                    galdeno.Modules.ContentPro.Components.Helper.AddChildnodes(objRootNode,colCategories,populateLazy);                
+                    treeView1.Nodes.Add(objRootNode);
                 }
                 
             }
@@ -1699,11 +1699,11 @@ namespace galdeno.Modules.ContentPro
         /// Fills the detail-template list with templates of the given type for a field set and puts
         /// a placeholder with value "0" first.
         /// </summary>
-        private void LoadDetailsTemplatesForFieldset(int fieldsetId, int strListTemplates)
+        private void LoadDetailsTemplatesForFieldset(int fieldsetId, int templateType)
         {
             // Changes for Detail Templates
             TemplatesController objTemplateController = new TemplatesController();
-            DDTemplateList.DataSource = objTemplateController.GetTemplatesByIdAndTemplateType(fieldsetId, strListTemplates);
+            DDTemplateList.DataSource = objTemplateController.GetTemplatesByIdAndTemplateType(fieldsetId, templateType);
             DDTemplateList.DataTextField = "TemplateName";
             DDTemplateList.DataValueField = "TemplateID";
             DDTemplateList.DataBind();
@@ -1741,18 +1741,18 @@ namespace galdeno.Modules.ContentPro
 
 
             TemplatesController objTemplatesController = new TemplatesController();
-            FieldSetController objFieldSetContoller = new FieldSetController();
-            DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(objFieldSetContoller.GetFieldSetAdminName(2).FieldSetID, TemplateTypes.CatTag);
+            FieldSetController objFieldSetController = new FieldSetController();
+            DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(objFieldSetController.GetFieldSetAdminName(2).FieldSetID, TemplateTypes.CatTag);
             DDSelectTemplate.DataTextField = "TemplateName";
             DDSelectTemplate.DataValueField = "TemplateID";
             DDSelectTemplate.DataBind();
 
-            DDCatTagFSet.DataSource = objFieldSetContoller.GetFieldSet();
+            DDCatTagFSet.DataSource = objFieldSetController.GetFieldSet();
             DDCatTagFSet.DataTextField = "FieldSetName";
             DDCatTagFSet.DataValueField = "FieldSetID";
             DDCatTagFSet.DataBind();
 
-            DDSelectFSet.DataSource = objFieldSetContoller.GetFieldSet();
+            DDSelectFSet.DataSource = objFieldSetController.GetFieldSet();
             DDSelectFSet.DataTextField = "FieldSetName";
             DDSelectFSet.DataValueField = "FieldSetID";
             DDSelectFSet.DataBind();
@@ -1786,13 +1786,13 @@ namespace galdeno.Modules.ContentPro
             BFinish.Text = Localization.GetString("BFinish", LocalResourceFile);
             SelectSamePage.Text = Localization.GetString("SelectSamePage", LocalResourceFile);
             TemplatesController objTemplatesController = new TemplatesController();
-            FieldSetController objFieldSetContoller = new FieldSetController();
-            DDSelectFSet.DataSource = objFieldSetContoller.GetFieldSet();
+            FieldSetController objFieldSetController = new FieldSetController();
+            DDSelectFSet.DataSource = objFieldSetController.GetFieldSet();
             DDSelectFSet.DataTextField = "FieldSetName";
             DDSelectFSet.DataValueField = "FieldSetID";
             DDSelectFSet.DataBind();
             DDSelectFSet.Items.Insert(0, new ListItem("Please select a content set", "0"));
-            DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(objFieldSetContoller.GetFieldSetAdminName(3).FieldSetID, TemplateTypes.Archive);
+            DDSelectTemplate.DataSource = objTemplatesController.GetTemplatesByIdAndTemplateType(objFieldSetController.GetFieldSetAdminName(3).FieldSetID, TemplateTypes.Archive);
             DDSelectTemplate.DataTextField = "TemplateName";
             DDSelectTemplate.DataValueField = "TemplateID";
             DDSelectTemplate.DataBind();
