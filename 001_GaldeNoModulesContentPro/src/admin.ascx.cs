@@ -176,13 +176,9 @@ namespace galdeno.Modules.ContentPro
             FieldSetController FSC = new FieldSetController();
 
 
-            System.Web.UI.HtmlControls.HtmlGenericControl pnlStepAdd1 = pnlStepAdd;
-            System.Web.UI.HtmlControls.HtmlGenericControl pnlStepDesign1 = pnlStepDesign;
-            System.Web.UI.HtmlControls.HtmlGenericControl pnlStepAddField1 = pnlStepAddField;
-            System.Web.UI.HtmlControls.HtmlGenericControl pnlStepEditField1 = pnlStepEditField;
             // Every panel except pnlStepOne starts hidden, so the field set list is the first
             // screen.
-            pnlStepShowArticle.Visible = pnlStepAddArtN.Visible = pnlStepEditField1.Visible = pnlStepAddField1.Visible = pnlStepDesign1.Visible = pnlStepAdd1.Visible = false;
+            pnlStepShowArticle.Visible = pnlStepAddArtN.Visible = pnlStepEditField.Visible = pnlStepAddField.Visible = pnlStepDesign.Visible = pnlStepAdd.Visible = false;
 
             DataGrid1.DataSource = FSC.GetFieldSet();
             DataGrid1.DataBind();
@@ -245,14 +241,9 @@ namespace galdeno.Modules.ContentPro
 
     private void HideSteps()
     {
-        System.Web.UI.HtmlControls.HtmlGenericControl pnlStepOne1 = pnlStepOne;
-        System.Web.UI.HtmlControls.HtmlGenericControl pnlStepAdd1 = pnlStepAdd;
-        System.Web.UI.HtmlControls.HtmlGenericControl pnlStepDesign1 = pnlStepDesign;
-        System.Web.UI.HtmlControls.HtmlGenericControl pnlStepAddField1 = pnlStepAddField;
-        System.Web.UI.HtmlControls.HtmlGenericControl pnlStepEditField1 = pnlStepEditField;
-        pnlStepShowArticle.Visible = pnlStepAddArtN.Visible = pnlStepEditField1.Visible = pnlStepAddField1.Visible = pnlStepDesign1.Visible = pnlStepAdd1.Visible = false;
+        pnlStepShowArticle.Visible = pnlStepAddArtN.Visible = pnlStepEditField.Visible = pnlStepAddField.Visible = pnlStepDesign.Visible = pnlStepAdd.Visible = false;
         // Chained assignments evaluate right to left, and each panel receives false.
-        pnlStepOne1.Visible = (pnlStepAdd1.Visible = (pnlStepDesign1.Visible = (pnlStepAddField1.Visible = (pnlStepEditField1.Visible = false))));
+        pnlStepOne.Visible = (pnlStepAdd.Visible = (pnlStepDesign.Visible = (pnlStepAddField.Visible = (pnlStepEditField.Visible = false))));
 
     }
 
@@ -268,29 +259,23 @@ namespace galdeno.Modules.ContentPro
         {
             case CheckoutStep.StepOne:
                 pnlStepOne.Visible = true;
-                System.Web.UI.HtmlControls.HtmlGenericControl pnlStepDesign1 = pnlStepDesign;
-                System.Web.UI.HtmlControls.HtmlGenericControl pnlStepEditField1 = pnlStepEditField;
                 pnlStepShowArticle.Visible = pnlStepAddArtN.Visible = false;
-                pnlStepDesign1.Visible = (pnlStepEditField1.Visible = false);
+                pnlStepDesign.Visible = (pnlStepEditField.Visible = false);
 
                 LoadStepOne();
                 break;
 
             case CheckoutStep.StepTwo:
 
-                System.Web.UI.HtmlControls.HtmlGenericControl pnlStepOne1 = pnlStepOne;
-                System.Web.UI.HtmlControls.HtmlGenericControl pnlStepEditField2 = pnlStepEditField;
                 pnlStepShowArticle.Visible = pnlStepAddArtN.Visible = false;
 
-                pnlStepOne1.Visible = (pnlStepEditField2.Visible = false);
+                pnlStepOne.Visible = (pnlStepEditField.Visible = false);
                 pnlStepAdd.Visible = true;
                 break;
             case CheckoutStep.StepThree:
                 pnlStepOne.Visible = false;
-                System.Web.UI.HtmlControls.HtmlGenericControl pnlStepAdd1 = pnlStepAdd;
-                System.Web.UI.HtmlControls.HtmlGenericControl pnlStepEditField3 = pnlStepEditField;
                 pnlStepShowArticle.Visible = pnlStepAddArtN.Visible = false;
-                pnlStepAdd1.Visible = (pnlStepEditField3.Visible = false);
+                pnlStepAdd.Visible = (pnlStepEditField.Visible = false);
 
                 pnlStepDesign.Visible = true;
 
@@ -300,20 +285,16 @@ namespace galdeno.Modules.ContentPro
             case CheckoutStep.StepFour:
                 pnlStepOne.Visible = false;
                 pnlStepAdd.Visible = false;
-                System.Web.UI.HtmlControls.HtmlGenericControl pnlStepDesign4 = pnlStepDesign;
-                System.Web.UI.HtmlControls.HtmlGenericControl pnlStepEditField4 = pnlStepEditField;
                 pnlStepShowArticle.Visible = pnlStepAddArtN.Visible = false;
-                pnlStepDesign4.Visible = (pnlStepEditField4.Visible = false);
+                pnlStepDesign.Visible = (pnlStepEditField.Visible = false);
                 break;
 
             case CheckoutStep.StepFive:
 
                 pnlStepOne.Visible = false;
                 pnlStepAdd.Visible = false;
-                System.Web.UI.HtmlControls.HtmlGenericControl pnlStepDesign5 = pnlStepDesign;
-                System.Web.UI.HtmlControls.HtmlGenericControl pnlStepEditField5 = pnlStepEditField;
                 pnlStepShowArticle.Visible = pnlStepAddArtN.Visible = false;
-                pnlStepDesign5.Visible = (pnlStepEditField5.Visible = false);
+                pnlStepDesign.Visible = (pnlStepEditField.Visible = false);
                 pnlStepShowArticle.Visible = false;
                 pnlStepAddField.Visible = false;
                 break;
@@ -975,10 +956,8 @@ namespace galdeno.Modules.ContentPro
         DataGrid1.DataSource = null;
         DataGrid1.DataBind();
 
-        System.Web.UI.HtmlControls.HtmlGenericControl pnlStepAdd1 = pnlStepAdd;
-        System.Web.UI.HtmlControls.HtmlGenericControl pnlStepAddField1 = pnlStepAddField;
-        pnlStepDesign.Visible = pnlStepAddField1.Visible = false;
-        pnlStepAdd1.Visible = false;
+        pnlStepDesign.Visible = pnlStepAddField.Visible = false;
+        pnlStepAdd.Visible = false;
         DataGrid1.DataSource = FSC.GetFieldSet();
         DataGrid1.DataBind();
         hdnShowChanges.Value = "false";
