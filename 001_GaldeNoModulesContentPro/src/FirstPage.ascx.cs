@@ -333,9 +333,9 @@ namespace galdeno.Modules.ContentPro
         public void createcontrols()
         {
             int i = 0;
-            FieldsController a = new FieldsController();
+            FieldsController objFieldsController = new FieldsController();
             
-            foreach (galdeno.Modules.ContentPro.Components.Field f in a.GetFields(Convert.ToInt32(hdnFieldSetId.Value)))
+            foreach (galdeno.Modules.ContentPro.Components.Field f in objFieldsController.GetFields(Convert.ToInt32(hdnFieldSetId.Value)))
             {
 
                 Label lbl = new Label();

@@ -967,18 +967,18 @@ namespace galdeno.Modules.ContentPro
     #region Field Options
     protected void FieldOptions_RowDataBound(object sender, GridViewRowEventArgs e)
     {
-        HiddenField h1 = e.Row.Cells[2].FindControl("RowTypeID") as HiddenField;
+        HiddenField hdnRowTypeID = e.Row.Cells[2].FindControl("RowTypeID") as HiddenField;
 
-        if (h1 != null)
+        if (hdnRowTypeID != null)
         {
 
 
             // Only field types 8, 10 and 11 show the link to add options. Header and footer rows
-            // have no RowTypeID control, so h1 is null there.
-            if (h1.Value == "8" || h1.Value == "10" || h1.Value == "11")
+            // have no RowTypeID control, so hdnRowTypeID is null there.
+            if (hdnRowTypeID.Value == "8" || hdnRowTypeID.Value == "10" || hdnRowTypeID.Value == "11")
             {
-                LinkButton l1 = e.Row.Cells[1].FindControl("AddOptions") as LinkButton;
-                l1.Visible = true;
+                LinkButton lnkAddOptions = e.Row.Cells[1].FindControl("AddOptions") as LinkButton;
+                lnkAddOptions.Visible = true;
             }
         }
     }
@@ -986,8 +986,8 @@ namespace galdeno.Modules.ContentPro
     protected void AddOptions_Click(object sender, EventArgs e)
     {
         // The link's CommandArgument is passed on as the FieldID of the options page.
-        string ID = ((LinkButton)sender).CommandArgument;
-        Response.Redirect(Globals.NavigateURL("AddOptions", "mid=" + ModuleId + "&FieldID=" + ID));
+        string fieldId = ((LinkButton)sender).CommandArgument;
+        Response.Redirect(Globals.NavigateURL("AddOptions", "mid=" + ModuleId + "&FieldID=" + fieldId));
     }
     #endregion
     private void LoadStepShowArt()
