@@ -333,9 +333,9 @@ namespace galdeno.Modules.ContentPro
         public void createcontrols()
         {
             int i = 0;
-            FieldsController a = new FieldsController();
+            FieldsController objFieldsController = new FieldsController();
             
-            foreach (galdeno.Modules.ContentPro.Components.Field f in a.GetFields(Convert.ToInt32(hdnFieldSetId.Value)))
+            foreach (galdeno.Modules.ContentPro.Components.Field f in objFieldsController.GetFields(Convert.ToInt32(hdnFieldSetId.Value)))
             {
 
                 Label lbl = new Label();
@@ -601,7 +601,7 @@ namespace galdeno.Modules.ContentPro
                         t.CreatedDT = DateTime.Now;
                         t.LastModifiedDT = DateTime.Now;
             // The list template is stored as type 1 and the detail template as type 2.
-            t.TemplateTypeID = 1;
+            t.TemplateTypeID = TemplateTypes.List;
 
 
                         templateController.CreateTemplate(t);
@@ -625,7 +625,7 @@ namespace galdeno.Modules.ContentPro
                 t1.LastModifiedByUser = this.UserInfo.UserID;
                 t1.CreatedDT = DateTime.Now;
                 t1.LastModifiedDT = DateTime.Now;
-                t1.TemplateTypeID = 2;
+                t1.TemplateTypeID = TemplateTypes.Details;
 
 
                 templateController.CreateTemplate(t1);

@@ -176,13 +176,9 @@ namespace galdeno.Modules.ContentPro
             FieldSetController FSC = new FieldSetController();
 
 
-            System.Web.UI.HtmlControls.HtmlGenericControl pnlStepAdd1 = pnlStepAdd;
-            System.Web.UI.HtmlControls.HtmlGenericControl pnlStepDesign1 = pnlStepDesign;
-            System.Web.UI.HtmlControls.HtmlGenericControl pnlStepAddField1 = pnlStepAddField;
-            System.Web.UI.HtmlControls.HtmlGenericControl pnlStepEditField1 = pnlStepEditField;
             // Every panel except pnlStepOne starts hidden, so the field set list is the first
             // screen.
-            pnlStepShowArticle.Visible = pnlStepAddArtN.Visible = pnlStepEditField1.Visible = pnlStepAddField1.Visible = pnlStepDesign1.Visible = pnlStepAdd1.Visible = false;
+            pnlStepShowArticle.Visible = pnlStepAddArtN.Visible = pnlStepEditField.Visible = pnlStepAddField.Visible = pnlStepDesign.Visible = pnlStepAdd.Visible = false;
 
             DataGrid1.DataSource = FSC.GetFieldSet();
             DataGrid1.DataBind();
@@ -245,14 +241,9 @@ namespace galdeno.Modules.ContentPro
 
     private void HideSteps()
     {
-        System.Web.UI.HtmlControls.HtmlGenericControl pnlStepOne1 = pnlStepOne;
-        System.Web.UI.HtmlControls.HtmlGenericControl pnlStepAdd1 = pnlStepAdd;
-        System.Web.UI.HtmlControls.HtmlGenericControl pnlStepDesign1 = pnlStepDesign;
-        System.Web.UI.HtmlControls.HtmlGenericControl pnlStepAddField1 = pnlStepAddField;
-        System.Web.UI.HtmlControls.HtmlGenericControl pnlStepEditField1 = pnlStepEditField;
-        pnlStepShowArticle.Visible = pnlStepAddArtN.Visible = pnlStepEditField1.Visible = pnlStepAddField1.Visible = pnlStepDesign1.Visible = pnlStepAdd1.Visible = false;
+        pnlStepShowArticle.Visible = pnlStepAddArtN.Visible = pnlStepEditField.Visible = pnlStepAddField.Visible = pnlStepDesign.Visible = pnlStepAdd.Visible = false;
         // Chained assignments evaluate right to left, and each panel receives false.
-        pnlStepOne1.Visible = (pnlStepAdd1.Visible = (pnlStepDesign1.Visible = (pnlStepAddField1.Visible = (pnlStepEditField1.Visible = false))));
+        pnlStepOne.Visible = (pnlStepAdd.Visible = (pnlStepDesign.Visible = (pnlStepAddField.Visible = (pnlStepEditField.Visible = false))));
 
     }
 
@@ -268,29 +259,23 @@ namespace galdeno.Modules.ContentPro
         {
             case CheckoutStep.StepOne:
                 pnlStepOne.Visible = true;
-                System.Web.UI.HtmlControls.HtmlGenericControl pnlStepDesign1 = pnlStepDesign;
-                System.Web.UI.HtmlControls.HtmlGenericControl pnlStepEditField1 = pnlStepEditField;
                 pnlStepShowArticle.Visible = pnlStepAddArtN.Visible = false;
-                pnlStepDesign1.Visible = (pnlStepEditField1.Visible = false);
+                pnlStepDesign.Visible = (pnlStepEditField.Visible = false);
 
                 LoadStepOne();
                 break;
 
             case CheckoutStep.StepTwo:
 
-                System.Web.UI.HtmlControls.HtmlGenericControl pnlStepOne1 = pnlStepOne;
-                System.Web.UI.HtmlControls.HtmlGenericControl pnlStepEditField2 = pnlStepEditField;
                 pnlStepShowArticle.Visible = pnlStepAddArtN.Visible = false;
 
-                pnlStepOne1.Visible = (pnlStepEditField2.Visible = false);
+                pnlStepOne.Visible = (pnlStepEditField.Visible = false);
                 pnlStepAdd.Visible = true;
                 break;
             case CheckoutStep.StepThree:
                 pnlStepOne.Visible = false;
-                System.Web.UI.HtmlControls.HtmlGenericControl pnlStepAdd1 = pnlStepAdd;
-                System.Web.UI.HtmlControls.HtmlGenericControl pnlStepEditField3 = pnlStepEditField;
                 pnlStepShowArticle.Visible = pnlStepAddArtN.Visible = false;
-                pnlStepAdd1.Visible = (pnlStepEditField3.Visible = false);
+                pnlStepAdd.Visible = (pnlStepEditField.Visible = false);
 
                 pnlStepDesign.Visible = true;
 
@@ -300,20 +285,16 @@ namespace galdeno.Modules.ContentPro
             case CheckoutStep.StepFour:
                 pnlStepOne.Visible = false;
                 pnlStepAdd.Visible = false;
-                System.Web.UI.HtmlControls.HtmlGenericControl pnlStepDesign4 = pnlStepDesign;
-                System.Web.UI.HtmlControls.HtmlGenericControl pnlStepEditField4 = pnlStepEditField;
                 pnlStepShowArticle.Visible = pnlStepAddArtN.Visible = false;
-                pnlStepDesign4.Visible = (pnlStepEditField4.Visible = false);
+                pnlStepDesign.Visible = (pnlStepEditField.Visible = false);
                 break;
 
             case CheckoutStep.StepFive:
 
                 pnlStepOne.Visible = false;
                 pnlStepAdd.Visible = false;
-                System.Web.UI.HtmlControls.HtmlGenericControl pnlStepDesign5 = pnlStepDesign;
-                System.Web.UI.HtmlControls.HtmlGenericControl pnlStepEditField5 = pnlStepEditField;
                 pnlStepShowArticle.Visible = pnlStepAddArtN.Visible = false;
-                pnlStepDesign5.Visible = (pnlStepEditField5.Visible = false);
+                pnlStepDesign.Visible = (pnlStepEditField.Visible = false);
                 pnlStepShowArticle.Visible = false;
                 pnlStepAddField.Visible = false;
                 break;
@@ -975,10 +956,8 @@ namespace galdeno.Modules.ContentPro
         DataGrid1.DataSource = null;
         DataGrid1.DataBind();
 
-        System.Web.UI.HtmlControls.HtmlGenericControl pnlStepAdd1 = pnlStepAdd;
-        System.Web.UI.HtmlControls.HtmlGenericControl pnlStepAddField1 = pnlStepAddField;
-        pnlStepDesign.Visible = pnlStepAddField1.Visible = false;
-        pnlStepAdd1.Visible = false;
+        pnlStepDesign.Visible = pnlStepAddField.Visible = false;
+        pnlStepAdd.Visible = false;
         DataGrid1.DataSource = FSC.GetFieldSet();
         DataGrid1.DataBind();
         hdnShowChanges.Value = "false";
@@ -988,18 +967,18 @@ namespace galdeno.Modules.ContentPro
     #region Field Options
     protected void FieldOptions_RowDataBound(object sender, GridViewRowEventArgs e)
     {
-        HiddenField h1 = e.Row.Cells[2].FindControl("RowTypeID") as HiddenField;
+        HiddenField hdnRowTypeID = e.Row.Cells[2].FindControl("RowTypeID") as HiddenField;
 
-        if (h1 != null)
+        if (hdnRowTypeID != null)
         {
 
 
             // Only field types 8, 10 and 11 show the link to add options. Header and footer rows
-            // have no RowTypeID control, so h1 is null there.
-            if (h1.Value == "8" || h1.Value == "10" || h1.Value == "11")
+            // have no RowTypeID control, so hdnRowTypeID is null there.
+            if (hdnRowTypeID.Value == "8" || hdnRowTypeID.Value == "10" || hdnRowTypeID.Value == "11")
             {
-                LinkButton l1 = e.Row.Cells[1].FindControl("AddOptions") as LinkButton;
-                l1.Visible = true;
+                LinkButton lnkAddOptions = e.Row.Cells[1].FindControl("AddOptions") as LinkButton;
+                lnkAddOptions.Visible = true;
             }
         }
     }
@@ -1007,8 +986,8 @@ namespace galdeno.Modules.ContentPro
     protected void AddOptions_Click(object sender, EventArgs e)
     {
         // The link's CommandArgument is passed on as the FieldID of the options page.
-        string ID = ((LinkButton)sender).CommandArgument;
-        Response.Redirect(Globals.NavigateURL("AddOptions", "mid=" + ModuleId + "&FieldID=" + ID));
+        string fieldId = ((LinkButton)sender).CommandArgument;
+        Response.Redirect(Globals.NavigateURL("AddOptions", "mid=" + ModuleId + "&FieldID=" + fieldId));
     }
     #endregion
     private void LoadStepShowArt()
