@@ -1526,7 +1526,7 @@ namespace galdeno.Modules.ContentPro
                     TemplatesController objTemplatesController = new TemplatesController();
                     // MyGlobals.FieldSet was just set from the template name. It decides which
                     // detail templates are offered.
-                    DDTemplateList.DataSource = objTemplatesController.GetTemplateViewNo(2, MyGlobals.FieldSet);
+                    DDTemplateList.DataSource = objTemplatesController.GetTemplateViewNo(TemplateTypes.Details, MyGlobals.FieldSet);
                     DDTemplateList.DataTextField = "TemplateName";
                     DDTemplateList.DataValueField = "TemplateID";
                     DDTemplateList.DataBind();

@@ -266,7 +266,7 @@ namespace galdeno.Modules.ContentPro
             a.FieldSetID = c.FieldSetID;
             a.FieldSetName = txtFieldSetName.Text;
             a.FieldSetDescription = c.FieldSetDescription;
-            a.FSetTypeID = 1;
+            a.FSetTypeID = (int)FSetType.blog;
             // hdnFieldSetName is saved because BFinish_Click builds the view name from it.
             hdnFieldSetName.Value = txtFieldSetName.Text;
             fs.UpdateType(a);
@@ -1134,7 +1134,7 @@ namespace galdeno.Modules.ContentPro
                 SelectArticlelbl.Visible = DDSelectArticle.Visible =  false;
                 galdeno.Modules.ContentPro.Components.TemplatesController tempContr = new galdeno.Modules.ContentPro.Components.TemplatesController();
                 // DDTemplateList is bound here because it depends on the chosen field set.
-                DDTemplateList.DataSource = tempContr.GetTemplateViewNo(2, Convert.ToInt32(hdnFieldSetId.Value));
+                DDTemplateList.DataSource = tempContr.GetTemplateViewNo(TemplateTypes.Details, Convert.ToInt32(hdnFieldSetId.Value));
                 DDTemplateList.DataTextField = "TemplateName";
                 DDTemplateList.DataBind();
             }
@@ -1175,8 +1175,8 @@ namespace galdeno.Modules.ContentPro
                 galdeno.Modules.ContentPro.Components.TemplatesController tempContr = new galdeno.Modules.ContentPro.Components.TemplatesController();
                 
                 // The template lists differ by mode, GetTemplateViewYes for List and
-                // GetTemplateViewNo for Article, both with 2 and the current field set.
-                DDTemplate.DataSource = tempContr.GetTemplateViewYes(2, Convert.ToInt32(hdnFieldSetId.Value));
+                // GetTemplateViewNo for Article, both with Details and the current field set.
+                DDTemplate.DataSource = tempContr.GetTemplateViewYes(TemplateTypes.Details, Convert.ToInt32(hdnFieldSetId.Value));
                 DDTemplate.DataTextField = "TemplateName";
                 DDTemplate.DataBind();
 
@@ -1193,7 +1193,7 @@ namespace galdeno.Modules.ContentPro
                 selectTemplatelbl.Visible = DDTemplate.Visible = BFinish.Visible = false;
                 galdeno.Modules.ContentPro.Components.TemplatesController tempContr = new galdeno.Modules.ContentPro.Components.TemplatesController();
                 galdeno.Modules.ContentPro.Components.ContentController ca = new galdeno.Modules.ContentPro.Components.ContentController();
-                DDTemplate.DataSource = tempContr.GetTemplateViewNo(2, Convert.ToInt32(hdnFieldSetId.Value));
+                DDTemplate.DataSource = tempContr.GetTemplateViewNo(TemplateTypes.Details, Convert.ToInt32(hdnFieldSetId.Value));
                 DDTemplate.DataTextField = "TemplateName";
                 DDTemplate.DataBind();
 

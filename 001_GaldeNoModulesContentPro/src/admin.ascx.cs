@@ -1136,7 +1136,7 @@ namespace galdeno.Modules.ContentPro
 
             FS.FieldSetName = textName.Text;
             FS.FieldSetDescription = txtDescription.Text;
-            FS.FSetTypeID = 1;
+            FS.FSetTypeID = (int)FSetType.blog;
             // An empty box defaults to 5 versions. Non-numeric text makes Convert.ToInt32 throw
             // FormatException.
             if (txtNumberVersions.Text == "")
@@ -1155,7 +1155,7 @@ namespace galdeno.Modules.ContentPro
             FieldSet FS = FSC.GetFieldSetByID(Convert.ToInt32(H_ID.Value));
             FS.FieldSetName = textName.Text;
             FS.FieldSetDescription = txtDescription.Text;
-            FS.FSetTypeID = 1;
+            FS.FSetTypeID = (int)FSetType.blog;
             if (txtNumberVersions.Text == "")
             {
                 FS.Version = 5;
